@@ -1,0 +1,1173 @@
+using System;
+using System.IO;
+using System.Xml.Linq;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.EditorInput;
+using Autodesk.AutoCAD.ApplicationServices;
+using Autodesk.AutoCAD.Runtime;
+using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.GraphicsInterface;
+using Line = Autodesk.AutoCAD.DatabaseServices.Line;
+using Autodesk.AutoCAD.Colors;
+using Autodesk.AECC.Interop.Land;
+using AeccCustomDraw.Logic;
+
+
+namespace AeccCustomDraw
+{
+    public partial class AcrxEntryPoint : DrawableOverrule
+    {
+        /// <summary>
+        /// Draws the horizontal-geometry band of a profile view as a curvature diagram. The
+        /// baseline sits at mid-height of the band (l / 2 above m.Y), and one station unit maps to
+        /// one drawing unit along X, so X = station - j + m.X. Curves are offset from the baseline
+        /// by 1000 * dmScale / R: right-hand (clockwise) curves go up, left-hand curves go down.
+        /// </summary>
+        private static void DrawHeimen2(AeccDisplayOrientation viewMode, IAeccProfileView profileView, int nBandIndex, Point3d varOriginBand, string titletxt, bool Is2009, WorldDraw wd, AcrxEntryPoint acrxEntryPoint)
+        {
+            IAeccProfileView ds = profileView;
+            IAeccAlignment e = ds.Parent;
+            IAeccStationEquations i = e.StationEquations;
+
+
+
+            double j;
+            double k;
+            double l = 50;
+            j = ds.StationStart;
+            k = ds.StationEnd;
+            // These two calls run with false before their results are taken by the calls below.
+            // Only the second pair is assigned back to j and k, and the order of end before start
+            // is kept as it stands.
+            acrxEntryPoint.getBackSta(k, ref i, false);  //视图的结束桩号
+            acrxEntryPoint.getBackSta1(j, ref i, false);  //视图的起点桩号
+            // From here on, j and k are the view's start and end stations after the
+            // station-equation mapping. Every in-view test below compares entity stations against
+            // this pair.
+            j = acrxEntryPoint.getBackSta1(j, ref i);
+            k = acrxEntryPoint.getBackSta(k, ref i);
+            Point3d m = varOriginBand;
+
+            AeccProfileViewBandSetItem dt = ds.BandSet.Item(nBandIndex);
+            double n = 0;
+            n = dt.BandStyle.Height;
+            // The band height is converted into drawing units. l then decides the baseline
+            // position (l / 2) and the vertical room available to the curve offsets.
+            l = acrxEntryPoint.processunits(n);
+            IAeccDisplayStyle o = null;
+            IAeccDisplayStyle p = null;
+            IAeccDisplayStyle q = null;
+            IAeccBandTitleStyle r = null;
+            IAeccProfile s = null;
+            IAeccProfile t = null;
+            // The call fills these by reference. q must come back non-null, because its layer is
+            // read on the next line and every line and label in the band is placed on it.
+            acrxEntryPoint.getBandCommonStyle(profileView, nBandIndex, ref o, ref p, ref q, ref r, ref titletxt, ref s, ref t);
+            string COLOR;
+            COLOR = string.Empty;
+            String strLayer = q.Layer;
+            // In the Is2009 path, the band's X origin is moved to the X of the view start station
+            // j (at elevation 0), and Y and Z stay as they were. In the other path, DrawObiFrame
+            // draws the frame and can adjust m by reference.
+            if (Is2009)
+            {
+                double xOrigin;
+                double yOrigin;
+                object gridProjectStation;
+                profileView.FindXYAtStationAndElevation(j, 0, out xOrigin, out yOrigin, out gridProjectStation);
+                m = new Point3d(xOrigin, m.Y, m.Z);
+            }
+            else
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m, wd, 7);
+            
+
+            // These are initial placeholders. The arc branches overwrite pStart and pEnd before
+            // any use.
+            Point3d pStart = new Point3d(m.X, l / 2 + m.Y, 0);
+            Point3d pEnd = new Point3d(k - j + m.X, l / 2 + m.Y, 0);
+            int color = 256;
+            double bandtxtheight = acrxEntryPoint.bandtxtheight;
+            string strForm = acrxEntryPoint.dbstrForm;
+            // Color, text height and number format are read from the band style. They are written
+            // back to the shared fields, so later draws in this pass start from these values.
+            acrxEntryPoint.getBandStyle(profileView, "horizontalgeometry", acrxEntryPoint.bandName, ref color, ref bandtxtheight, ref strForm);
+            acrxEntryPoint.bandtxtheight = bandtxtheight;
+            acrxEntryPoint.dbstrForm = strForm;
+            IAeccAlignmentEntities me = e.Entities;
+            int en_Before = 0;
+            int en_After = 0;
+            IAeccAlignmentEntity az = null;
+            IAeccAlignmentEntity aza = null;
+            AeccAlignmentEntityType bz = AeccAlignmentEntityType.aeccArc;
+            AeccAlignmentEntityType bza = AeccAlignmentEntityType.aeccArc;
+            int ecount = 0;
+            int mcount = 0;
+            // The first pass over the entities picks a vertical scale so that the sharpest curve
+            // still fits. It starts at 10 and halves dmScale until 1000 * dmScale / |R| < 0.9 * l
+            // / 2. For example, with l = 20 and R = 200: 10 gives an offset of 50 (too big), 5
+            // gives 25, 2.5 gives 12.5, 1.25 gives 6.25, and 0.625 gives 3.125, which is below 9.
+            // A radius of 0 would never leave the loop.
+            double dmScale = 10;
+            ecount = me.Count;
+            mcount = 0;
+            while (mcount < ecount)
+            {
+                IAeccAlignmentEntity hc = me.Item(mcount);
+                AeccAlignmentEntityType ht = hc.Type;
+                if (ht == AeccAlignmentEntityType.aeccArc)
+                {
+                    IAeccAlignmentArc hqa = (IAeccAlignmentArc)hc;
+                    if (hqa != null)
+                    {
+                        double ldbR = 0;
+                        ldbR = hqa.Radius;
+                        // The test is rewritten as |R| < 2000 * dmScale / (0.9 * l), which means
+                        // the offset 1000 * dmScale / |R| must stay under 90% of half the band
+                        // height.
+                        while (Math.Abs(ldbR) < 1000 * dmScale * 2 / (l * 9 / 10))
+                        {
+                            dmScale = dmScale / 2;
+                        }
+                    }
+                }
+                else if (ht == AeccAlignmentEntityType.aeccSpiralCurveSpiralGroup)
+                {
+                    // For a spiral-curve-spiral group, only the inner arc's radius counts, because
+                    // the spirals run to that radius and never go past it.
+                    IAeccAlignmentArc hqa = ((IAeccAlignmentSCSGroup)hc).Arc;
+                    if (hqa != null)
+                    {
+                        double ldbR = 0;
+                        ldbR = hqa.Radius;
+                        while (Math.Abs(ldbR) < 1000 * dmScale * 2 / (l * 9 / 10))
+                        {
+                            dmScale = dmScale / 2;
+                        }
+                    }
+                }
+                mcount++;
+            }
+
+
+                double dmStationStart = 0, dmStationEnd = 0;
+            // pStart1 and pEnd1 carry over from one entity to the next. Several branches below
+            // only replace X, or only Y, so stale values from the previous entity can stay in the
+            // untouched coordinate.
+            Point3d pStart1 = new Point3d(), pEnd1 = new Point3d();
+            Point3d ptmp = new Point3d();
+            pStart1 = new Point3d(m.X, l / 2 + m.Y, pStart1.Z);
+            pEnd1 = new Point3d(m.X, l / 2 + m.Y, pEnd1.Z);
+            // This is the running IP number shown in the curve labels. It goes up only for arcs
+            // and for complete spiral-curve-spiral groups, and tangents and standalone spirals do
+            // not advance it.
+            int isstart = 0;
+            mcount = 0;
+            // The second pass draws each entity, clipped to [j, k]. Three overlap cases are tested
+            // in order: the start is inside the view; only the end is inside; or the entity spans
+            // the whole view. Anything else is skipped.
+            while (mcount < ecount)
+            {
+                IAeccAlignmentEntity hc = me.Item(mcount);
+                AeccAlignmentEntityType ht = hc.Type;
+                if (ht == AeccAlignmentEntityType.aeccTangent)
+                {
+                    IAeccAlignmentTangent hta = (IAeccAlignmentTangent)hc;
+                    //切线
+                    if (hta != null)//直线
+                    {
+                        dmStationStart = hta.StartingStation;
+                        dmStationEnd = hta.EndingStation;
+                        bool isdogline = false;
+                        // Tangents are drawn on the baseline itself, because their curvature is
+                        // zero.
+                        if (dmStationStart >= j && dmStationStart < k)
+                        {
+                            pStart1 = new Point3d(dmStationStart - j + m.X, pStart1.Y, pStart1.Z);
+                            if (dmStationEnd >= j && dmStationEnd <= k)
+                            {
+                                pEnd1 = new Point3d(pStart1.X + dmStationEnd - dmStationStart, pEnd1.Y, pEnd1.Z);
+
+                            }
+                            else
+                            {
+                                pEnd1 = new Point3d(pStart1.X + k - dmStationStart, pEnd1.Y, pEnd1.Z);
+                            }
+                            isdogline = true;
+                        }
+                        else if (dmStationEnd > j && dmStationEnd < k)
+                        {
+                            isdogline = true;
+                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + dmStationEnd - j, pEnd1.Y, pEnd1.Z);
+                        }
+                        else if (j > dmStationStart && j < dmStationEnd)
+                        {
+                            isdogline = true;
+                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + k - j, pEnd1.Y, pEnd1.Z);
+
+                        }
+                        else
+                            isdogline = false;
+                        if (isdogline)
+                        {
+                            pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
+                            pStart1 = new Point3d(pStart1.X, l / 2 + m.Y, pStart1.Z);
+                            Line line = new Line(pStart1, pEnd1);
+                            line.Layer = strLayer;
+                            line.ColorIndex = color;
+                            wd.Geometry.Draw(line);
+                        }
+                    }
+
+                }
+                else if (ht == AeccAlignmentEntityType.aeccArc)
+                {
+                    IAeccAlignmentArc hqa = (IAeccAlignmentArc)hc;
+                    //圆曲线
+                    if (hqa != null)//arc
+                    {
+                        isstart++;
+                        double ldbR = 0;
+                        ldbR = hqa.Radius;
+                        dmStationStart = hqa.StartingStation;
+                        dmStationEnd = hqa.EndingStation;
+
+                        // ldbR is signed: positive for clockwise (right-hand) and negative for
+                        // counterclockwise (left-hand). That sign decides whether the offset goes
+                        // up or down, and it also picks the label alignment and the (L)/(R) tag.
+                        if (!hqa.Clockwise)
+                        {
+                            //逆时针
+                            ldbR = -1 * ldbR;
+                        }
+                        bool isdogline = false;
+                        if (dmStationStart >= j && dmStationStart < k)
+                        {
+                            pStart1 = new Point3d(dmStationStart - j + m.X, pStart1.Y, pStart1.Z);
+                            if (dmStationEnd >= j && dmStationEnd <= k)
+                            {
+                                pEnd1 = new Point3d(pStart1.X + dmStationEnd - dmStationStart, pEnd1.Y, pEnd1.Z);
+                                // A vertical tick is drawn at the arc end, from the curve offset
+                                // down to the baseline. It is drawn only when neither neighbour is
+                                // a spiral. Next to a spiral, the sloped spiral line already joins
+                                // the baseline to the offset.
+                                pStart = new Point3d(dmStationEnd - j + m.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart.Z);
+                                pEnd = new Point3d(pStart.X, l / 2 + m.Y, pEnd.Z);
+                                en_Before = 0;
+                                en_After = 0;
+                                // EntityBefore and EntityAfter are entity ids, and 0 or less means
+                                // there is no neighbour. When there is no neighbour, the type
+                                // stays aeccArc, so the tick is drawn. The after-id is also
+                                // required to be no greater than ecount.
+                                en_Before = hqa.EntityBefore;
+                                en_After = hqa.EntityAfter;
+                                az = null;
+                                aza = null;
+                                if (en_Before > 0)
+                                {
+                                    az = me.EntityAtId(en_Before);
+                                }
+                                if (en_After <= ecount && en_After > 0)
+                                {
+                                    aza = me.EntityAtId(en_After);
+                                }
+                                bz = AeccAlignmentEntityType.aeccArc;
+                                bza = AeccAlignmentEntityType.aeccArc;
+                                if (az != null)
+                                {
+                                    bz = az.Type;
+                                }
+                                if (aza != null)
+                                {
+                                    bza = aza.Type;
+                                }
+                                if (bz != AeccAlignmentEntityType.aeccSpiral
+                                       && bza != AeccAlignmentEntityType.aeccSpiral)
+                                {
+                                    Line line = new Line(pStart, pEnd);
+                                    line.ColorIndex = color;
+                                    line.Layer = strLayer;
+                                    wd.Geometry.Draw(line);
+                                }
+                            }
+                            else
+                            {
+                                pEnd1 = new Point3d(pStart1.X + k - dmStationStart, pEnd1.Y, pEnd1.Z);
+                            }
+                            // isdogline stays false in this branch. The horizontal offset line is
+                            // drawn only in the two partial-view branches below, and here the
+                            // arc's start and end ticks and the BC and EC labels are drawn
+                            // instead.
+                            isdogline = false;
+                            en_Before = 0;
+                            en_After = 0;
+                            en_Before = hqa.EntityBefore;
+                            en_After = hqa.EntityAfter;
+                            az = null;
+                            aza = null;
+                            if (en_Before > 0)
+                            {
+                                az = me.EntityAtId(en_Before);
+                            }
+                            if (en_After <= ecount && en_After > 0)
+                            {
+                                aza = me.EntityAtId(en_After);
+                            }
+                            bz = AeccAlignmentEntityType.aeccArc;
+                            bza = AeccAlignmentEntityType.aeccArc;
+                            if (az != null)
+                            {
+                                bz = az.Type;
+                            }
+                            if (aza != null)
+                            {
+                                bza = aza.Type;
+                            }
+                            // This is the start tick at the arc's BC, following the same
+                            // no-adjacent-spiral rule as the end tick.
+                            if (bz != AeccAlignmentEntityType.aeccSpiral
+                                   && bza != AeccAlignmentEntityType.aeccSpiral)
+                            {
+                                pStart = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart.Z);
+                                pEnd = new Point3d(pStart1.X, l / 2 + m.Y, pEnd.Z);
+                                Line line = new Line(pStart, pEnd);
+                                line.ColorIndex = color;
+                                line.Layer = strLayer;
+                                wd.Geometry.Draw(line);
+                            }
+                            CMText ct = new CMText();
+                            ct.LayerName = strLayer;
+                            ct.Color = (ushort)color;
+                            // Left-hand curves hang below the baseline, so their labels anchor on
+                            // the other side from right-hand curves. Each label sits 0.1 text
+                            // heights off the baseline, on the side away from the curve.
+                            if (ldbR < 0)
+                                ct.Align = 3;
+                            else
+                                ct.Align = 9;
+
+                            COLOR = string.Empty;
+                            COLOR = "BC={0}";
+
+                            // Labels show the ahead station, meaning the station-equation-adjusted
+                            // value of the raw station, to 3 decimals.
+                            ct.TextString = string.Format(COLOR, acrxEntryPoint.getAheadSta(dmStationStart, ref i).ToString("F3"));
+                            ct.TextHeight = acrxEntryPoint.bandtxtheight;
+                            if (ldbR > 0)
+                                ptmp = new Point3d(pStart1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pStart1.Z);
+                            else
+                                ptmp = new Point3d(pStart1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pStart1.Z);
+                            ct.Location = ptmp;
+                            ct.Create(wd);
+
+                            CMText ct1 = new CMText();
+                            ct1.LayerName = strLayer;
+                            ct1.Color = (ushort)color;
+                            if (ldbR < 0)
+                                ct1.Align = 1;
+                            else
+                                ct1.Align = 7;
+                            COLOR = "EC={0}";
+                            ct1.TextString = string.Format(COLOR, acrxEntryPoint.getAheadSta(dmStationEnd, ref i).ToString("F3"));
+                            ct1.TextHeight = acrxEntryPoint.bandtxtheight;
+                            if (ldbR > 0)
+                                ptmp = new Point3d(pEnd1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                            else
+                                ptmp = new Point3d(pEnd1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                            ct1.Location = ptmp;
+                            ct1.Create(wd);
+
+                        }
+                        else if (dmStationEnd > j && dmStationEnd < k)
+                        {
+                            isdogline = true;
+                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + dmStationEnd - j, pEnd1.Y, pEnd1.Z);
+                            pStart = new Point3d(dmStationEnd - j + m.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart.Z);
+                            pEnd = new Point3d(pStart.X, l / 2 + m.Y, pEnd.Z);
+                            en_Before = 0;
+                            en_After = 0;
+                            en_Before = hqa.EntityBefore;
+                            en_After = hqa.EntityAfter;
+                            az = null;
+                            aza = null;
+                            if (en_Before > 0)
+                            {
+                                az = me.EntityAtId(en_Before);
+                            }
+                            if (en_After <= ecount && en_After > 0)
+                            {
+                                aza = me.EntityAtId(en_After);
+                            }
+                            bz = AeccAlignmentEntityType.aeccArc;
+                            bza = AeccAlignmentEntityType.aeccArc;
+                            if (az != null)
+                            {
+                                bz = az.Type;
+                            }
+                            if (aza != null)
+                            {
+                                bza = aza.Type;
+                            }
+                            if (bz != AeccAlignmentEntityType.aeccSpiral
+                                   && bza != AeccAlignmentEntityType.aeccSpiral)
+                            {
+                                Line line = new Line(pStart, pEnd);
+                                line.ColorIndex = color;
+                                line.Layer = strLayer;
+                                wd.Geometry.Draw(line);
+                            }
+                            CMText ct1 = new CMText();
+                            ct1.LayerName = strLayer;
+                            ct1.Color = (ushort)color;
+                            if (ldbR < 0)
+                                ct1.Align = 1;
+                            else
+                                ct1.Align = 7;
+                            COLOR = string.Empty;
+                            COLOR = "EC={0}";
+                            ct1.TextString = string.Format(COLOR, acrxEntryPoint.getAheadSta(dmStationEnd, ref i).ToString("F3"));
+                            ct1.TextHeight = acrxEntryPoint.bandtxtheight;
+                            if (ldbR > 0)
+                                ptmp = new Point3d(pEnd1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                            else
+                                ptmp = new Point3d(pEnd1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                            ct1.Location = ptmp;
+                            ct1.Create(wd);
+                        }
+                        else if (j > dmStationStart && j < dmStationEnd)
+                        {
+                            isdogline = true;
+                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + k - j, pEnd1.Y, pEnd1.Z);
+                        }
+                        else
+                        {
+                            isdogline = false;
+                        }
+                        if (isdogline)
+                        {
+                            pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
+                            pStart1 = new Point3d(pStart1.X, l / 2 + m.Y, pStart1.Z);
+                            // This horizontal line at the curve offset is the curvature-diagram
+                            // level for a constant radius R.
+                            pStart = new Point3d(pStart1.X, pStart1.Y + 1000 * dmScale / ldbR, pStart.Z);
+                            pEnd = new Point3d(pEnd1.X, pStart.Y, pEnd.Z);
+                            Line line = new Line(pStart, pEnd);
+                            line.Layer = strLayer;
+                            line.ColorIndex = color;
+                            wd.Geometry.Draw(line);
+                            CMText ct1 = new CMText();
+                            ct1.LayerName = strLayer;
+                            ct1.Color = (ushort)color;
+                            string string_X;
+                            if (ldbR < 0)
+                            {
+                                string_X = "(L)";
+                                ct1.Align = 8;
+                            }
+                            else
+                            {
+                                string_X = "(R)";
+                                ct1.Align = 2;
+                            }
+                            double IA = 0;
+                            IA = hqa.DeflectedAngle;
+                            double TL = 0;
+                            TL = hqa.ExternalTangent;
+                            double CL = 0;
+                            CL = hqa.Length;
+                            double SL = 0;
+                            SL = hqa.ExternalSecant;
+                            COLOR = string.Empty;
+                            strForm.Substring(2);
+                            // These are the label fields: the IP number and side, then IA, R as
+                            // |R|, TL, CL and SL, each to 3 decimals.
+                            COLOR = "IP.{0} {1}\nIA={2} R={3}\nTL={4} CL={5} SL={6}";
+
+                            string chinese = string.Format(COLOR, isstart, string_X, (IA).ToString("F3"), (Math.Abs(ldbR)).ToString("F3"), (TL).ToString("F3"), (CL).ToString("F3"), (SL).ToString("F3"));
+                            ct1.TextString = chinese;
+                            ct1.TextHeight = acrxEntryPoint.bandtxtheight;
+                            // The curve-data block is centred over the offset line. It sits 0.1
+                            // text heights outside it, above for left curves and below for right
+                            // curves, so it stays inside the band.
+                            ptmp = new Point3d((pStart.X + pEnd.X) / 2, l / 2 + 1000 * dmScale / ldbR + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+                            if (ldbR > 0)
+                                ptmp = new Point3d(ptmp.X, l / 2 + 1000 * dmScale / ldbR - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+                            ct1.Location = ptmp;
+                            ct1.Create(wd);
+                        }
+
+                    }
+                }
+                else if (ht == AeccAlignmentEntityType.aeccSpiral)
+                {
+                    IAeccAlignmentSpiral hsa = (IAeccAlignmentSpiral)hc;
+                    //缓和曲线
+                    if (hsa != null)//spiral
+                    {
+                        AeccAlignmentSpiralDirectionType dir;
+                        double ldbR = 0;
+                        double ldbl = 0;
+                        double ldbRI = 0;
+                        double ldbRO = 0;
+                        double ldbA = 0;
+                        int iType = 0;
+                        ldbl = hsa.Length;
+
+                        ldbA = hsa.A;
+                        ldbRI = hsa.RadiusIn;
+                        // This is a "#" check on the three-decimal text of the radius. When it
+                        // matches, that end is treated as having zero radius (the tangent side),
+                        // and iType records which end. iType 0 means RadiusIn is the tangent side,
+                        // so the spiral rises from the baseline to R at its end. iType 1 means the
+                        // curve is at the start and it falls back to the baseline.
+                        string num = $"{ldbRI:0.000}";
+                        if (num.IndexOf("#") >= 0)
+                        {
+                            ldbRI = 0;
+                            iType = 0;
+                        }
+
+                        ldbRO = hsa.RadiusOut;
+                        num = $"{ldbRO:0.000}";
+                        if (num.IndexOf("#") >= 0)
+                        {
+                            ldbRO = 0;
+                            iType = 1;
+                        }
+                        dir = hsa.Direction;
+                        dmStationStart = (double)hsa.StartingStation;
+                        dmStationEnd = (double)hsa.EndingStation;
+                        // The signed radius comes from the curved end: RadiusOut for iType 0 and
+                        // RadiusIn for iType 1. It is negated for left-hand spirals so that the
+                        // offset direction matches the arcs.
+                        if (iType == 0)
+                        {
+                            if (dir == AeccAlignmentSpiralDirectionType.aeccAlignmentSpiralDirectionLeft)
+                                ldbR = -1 * ldbRO;
+                            else
+                                ldbR = ldbRO;
+                        }
+                        else
+                        {
+                            if (dir == AeccAlignmentSpiralDirectionType.aeccAlignmentSpiralDirectionLeft)
+                                ldbR = -1 * ldbRI;
+                            else
+                                ldbR = ldbRI;
+                        }
+                        bool flagtype = false;
+                        if (dmStationStart >= j && dmStationStart < k)
+                        {
+                            pStart1 = new Point3d(dmStationStart - j + m.X, pStart1.Y, pStart1.Z);
+                            if (dmStationEnd >= j && dmStationEnd <= k)
+                            {
+                                pEnd1 = new Point3d(pStart1.X + dmStationEnd - dmStationStart, pEnd1.Y, pEnd1.Z);
+                                if (iType == 0)
+                                {
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + m.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pEnd1.Z);
+                                }
+                                else
+                                {
+                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart1.Z);
+                                }
+
+                            }
+                            else
+                            {
+                                pEnd1 = new Point3d(pStart1.X + k - dmStationStart, pEnd1.Y, pEnd1.Z);
+                                if (iType == 0)
+                                {
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + m.Y, pStart1.Z);
+                                    // The spiral is cut at k, and Y is scaled by the fraction of
+                                    // its length inside the view. For example, if a 100-long
+                                    // spiral has 40 units past k, then (k - start) / length = 0.6.
+                                    // This product scales l / 2 together with the offset, not just
+                                    // the offset, and it adds m.Y afterwards.
+                                    pEnd1 = new Point3d(pEnd1.X, (l / 2 + 1000 * dmScale / ldbR) * (k - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
+                                }
+                                else
+                                {
+                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
+                                    pStart1 = new Point3d(pStart1.X, (l / 2 + 1000 * dmScale / ldbR) * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                }
+
+                            }
+                            flagtype = true;
+
+                        }
+                        else if (dmStationEnd > j && dmStationEnd < k)
+                        {
+                            flagtype = true;
+                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + dmStationEnd - j, pEnd1.Y, pEnd1.Z);
+                            if (iType == 0)
+                            {
+                                pStart1 = new Point3d(pStart1.X, (l / 2 + 1000 * dmScale / ldbR) * (j - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pEnd1.Z);
+                            }
+                            else
+                            {
+                                pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
+                                pStart1 = new Point3d(pStart1.X, (l / 2 + 1000 * dmScale / ldbR) * (dmStationEnd - j) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                            }
+                        }
+                        else if (j > dmStationStart && j < dmStationEnd)
+                        {
+                            flagtype = true;
+                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + k - j, pEnd1.Y, pEnd1.Z);
+                            if (iType == 0)
+                            {
+                                // The spiral spans the view, so both ends are interpolated
+                                // linearly along its length at j and k.
+                                pStart1 = new Point3d(pStart1.X, (l / 2 + 1000 * dmScale / ldbR) * (j - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                pEnd1 = new Point3d(pEnd1.X, (l / 2 + 1000 * dmScale / ldbR) * (k - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
+                            }
+                            else
+                            {
+                                pEnd1 = new Point3d(pEnd1.X, (l / 2 + 1000 * dmScale / ldbR) * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
+                                pStart1 = new Point3d(pStart1.X, (l / 2 + 1000 * dmScale / ldbR) * (dmStationEnd - j) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                            }
+
+                        }
+                        else
+                        {
+                            flagtype = false;
+                        }
+                        if (flagtype)
+                        {
+                            if (iType == 0)
+                            {
+                                // KA is labelled only where the tangent-side start is strictly
+                                // inside the view. For iType 1 spirals, KE is labelled only where
+                                // the end is strictly inside.
+                                if (dmStationStart > j && dmStationStart < k)
+                                {
+                                    CMText ct = new CMText();
+                                    ct.LayerName = strLayer;
+                                    ct.Color = (ushort)color;
+                                    if (ldbR < 0)
+                                        ct.Align = 3;
+                                    else
+                                        ct.Align = 9;
+                                    COLOR = string.Empty;
+                                    COLOR = "KA={0}";
+
+                                    ct.TextString = string.Format(COLOR, acrxEntryPoint.getAheadSta(dmStationStart, ref i).ToString("F3"));
+
+                                    ct.TextHeight = acrxEntryPoint.bandtxtheight;
+                                    if (ldbR > 0)
+                                        ptmp = new Point3d(pStart1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+                                    else
+                                        ptmp = new Point3d(pStart1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+
+                                    ct.Location = ptmp;
+                                    ct.Create(wd);
+                                }
+                            }
+                            else
+                            {
+                                if (dmStationEnd > j && dmStationEnd < k)
+                                {
+                                    CMText ct1 = new CMText();
+                                    ct1.LayerName = strLayer;
+                                    ct1.Color = (ushort)color;
+                                    if (ldbR < 0)
+                                        ct1.Align = 1;
+                                    else
+                                        ct1.Align = 7;
+                                    COLOR = string.Empty;
+                                    COLOR = "KE={0}";
+                                    ct1.TextString = string.Format(COLOR, acrxEntryPoint.getAheadSta(dmStationEnd, ref i).ToString("F3"));
+                                    ct1.TextHeight = acrxEntryPoint.bandtxtheight;
+                                    if (ldbR > 0)
+                                        ptmp = new Point3d(pEnd1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                                    else
+                                        ptmp = new Point3d(pEnd1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                                    ct1.Location = ptmp;
+                                    ct1.Create(wd);
+                                }
+                            }
+                            pStart = new Point3d(pStart1.X, pStart1.Y, pStart.Z);
+                            pEnd = new Point3d(pEnd1.X, pEnd1.Y, pEnd.Z);
+                            Line line = new Line(pStart, pEnd);
+                            line.ColorIndex = color;
+                            line.Layer = strLayer;
+                            wd.Geometry.Draw(line);
+                            CMText ct1o = new CMText();
+                            ct1o.LayerName = strLayer;
+                            ct1o.Color = (ushort)color;
+                            ct1o.Align = 8;
+                            COLOR = string.Empty;
+                            COLOR = "A={0}";
+                            COLOR = string.Format(COLOR, Math.Abs(ldbA).ToString("F3"));
+                            ct1o.TextString = COLOR;
+                            // Text angle is the slope of the spiral line in degrees. A zero-length
+                            // clipped segment gives a zero X difference, and that division
+                            // produces NaN or infinity.
+                            ct1o.Angle = 180 * Math.Atan((pEnd.Y - pStart.Y) / (pEnd.X - pStart.X)) / Math.PI;
+                            ct1o.TextHeight = acrxEntryPoint.bandtxtheight;
+                            ptmp = new Point3d((pStart.X + pEnd.X) / 2, (pEnd.Y + pStart.Y) / 2, ptmp.Z);
+                            double mValue13 = (pEnd.Y - pStart.Y) / (pEnd.X - pStart.X);
+                            // A and L are placed on opposite sides of the sloped line, 0.1 text
+                            // heights away along its unit normal (-m, 1) / sqrt(1 + m²). For a
+                            // slope of m = 0.5, the shift is (-0.045, 0.089) times the text
+                            // height.
+                            Point3d pTmp13 = new Point3d(ptmp.X - acrxEntryPoint.bandtxtheight * 0.1 * mValue13 / Math.Sqrt(1 + mValue13 * mValue13), ptmp.Y + acrxEntryPoint.bandtxtheight * 0.1 / Math.Sqrt(1 + mValue13 * mValue13), ptmp.Z);
+                            ct1o.Location = pTmp13;
+                            ct1o.Create(wd);
+
+                            CMText spiralD = new CMText() { LayerName = strLayer, Color = (ushort)color, Angle = 180 * Math.Atan((pEnd.Y - pStart.Y) / (pEnd.X - pStart.X)) / Math.PI, Align = 2 };
+                            COLOR = "L={0}";
+                            COLOR = string.Format(COLOR, ldbl.ToString("F3"));
+                            spiralD.TextString = COLOR;
+                            spiralD.TextHeight = acrxEntryPoint.bandtxtheight;
+                            pTmp13 = new Point3d(ptmp.X + acrxEntryPoint.bandtxtheight * 0.1 * mValue13 / Math.Sqrt(1 + mValue13 * mValue13), ptmp.Y - acrxEntryPoint.bandtxtheight * 0.1 / Math.Sqrt(1 + mValue13 * mValue13), ptmp.Z);
+                            spiralD.Location = pTmp13;
+                            spiralD.Create(wd);
+                        }
+                    }
+                }
+                else if (ht == AeccAlignmentEntityType.aeccSpiralCurveSpiralGroup)
+                {
+                    IAeccAlignmentSCSGroup hsa = (IAeccAlignmentSCSGroup)hc;
+                    if (hsa != null)
+                    {
+                        IAeccAlignmentSpiral lac;
+                        lac = hsa.SpiralIn;
+                        IAeccAlignmentArc hqa;
+                        hqa = hsa.Arc;
+                        IAeccAlignmentSpiral loa;
+                        loa = hsa.SpiralOut;
+                        // The group is drawn only when both spirals and the arc are present.
+                        // gdbSta and gdbSte then become the arc's own start and end, taken from
+                        // the spiral ends, wherever a spiral has a positive length.
+                        if (lac != null && loa != null && hqa != null)
+                        {
+                            isstart++;
+                            double gdbLR = 0;
+                            bool isdogline = true;
+                            bool isdogline2 = true;
+                            bool isdogline3 = true;
+                            gdbLR = hqa.Radius;
+                            double gdbSta = 0;
+                            double gdbSte = 0;
+                            gdbSta = hsa.StartingStation;
+                            gdbSte = hsa.EndingStation;
+                            double gdblength = 0;
+                            double gdblengtho = 0;
+                            gdblength = lac.Length;
+                            gdblengtho = loa.Length;
+                            if (gdblength > 0)
+                            {
+                                gdbSta = lac.EndingStation;
+                                // The group's side is taken from the incoming spiral's direction.
+                                // When that spiral has zero length, gdbLR keeps the positive arc
+                                // radius.
+                                if (lac.Direction == AeccAlignmentSpiralDirectionType.aeccAlignmentSpiralDirectionLeft)
+                                    gdbLR = gdbLR * -1;
+                            }
+                            if (gdblengtho > 0)
+                            {
+                                gdbSte = loa.StartingStation;
+                            }
+                            double dStaStart = 0;
+                            double dStaEnd = 0;
+                            dStaStart = hsa.StartingStation;
+                            dStaEnd = hsa.EndingStation;
+                            // Part 1 is the incoming spiral, from the group start (baseline) to
+                            // the arc start (offset). When the spiral has zero length, the divisor
+                            // is 0, so those branches use the full offset directly.
+                            if (dStaStart >= j && dStaStart < k)
+                            {
+                                pStart1 = new Point3d(dStaStart - j + m.X, l / 2 + m.Y, 0);
+                                if (gdbSta >= j && gdbSta < k)
+                                {
+                                    pEnd1 = new Point3d(gdbSta - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                }
+                                else
+                                {
+                                    pEnd1 = new Point3d(k - j + m.X, pEnd1.Y, pEnd1.Z);
+                                    if (gdbSta - dStaStart == 0)
+                                        pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                    else
+                                        pEnd1 = new Point3d(pEnd1.X, l / 2 + ((k - dStaStart)) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + m.Y, pEnd1.Z);
+                                }
+                            }
+                            else if (gdbSta > j && gdbSta < k)
+                            {
+                                if (gdbSta - dStaStart == 0)
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pStart1.Z);
+                                else
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + ((j - dStaStart)) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + m.Y, pStart1.Z);
+                                pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
+                                pEnd1 = new Point3d(gdbSta - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
+                            }
+                            else if (j > dStaStart && j < gdbSta)
+                            {
+                                if (gdbSta - dStaStart == 0)
+                                {
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                }
+                                else
+                                {
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + (j - dStaStart) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + m.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + (k - dStaStart) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + m.Y, pEnd1.Z);
+                                }
+                                pStart1 = new Point3d(m.X, pStart1.Y, 0);
+                                pEnd1 = new Point3d(k - j + m.X, pEnd1.Y, 0);
+                            }
+                            else
+                                isdogline = false;
+                            // The spiral labels are drawn only when the in-spiral has length.
+                            // Otherwise the group begins directly with a curve, and only a BC
+                            // label is placed at the start.
+                            if (isdogline)
+                            {
+                                Line linetmp = new Line(pStart1, pEnd1);
+                                linetmp.Layer = strLayer;
+                                linetmp.ColorIndex = color;
+                                wd.Geometry.Draw(linetmp);
+                                double scsLength = 0;
+                                scsLength = lac.Length;
+                                if (scsLength > 0)
+                                {
+                                    CMText scs = new CMText() { LayerName = strLayer, Color = (ushort)color, Angle = 180 * Math.Atan((pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X)) / Math.PI, Align = 8 };
+                                    double dStaStart1 = lac.A;
+                                    COLOR = "A={0}";
+                                    COLOR = string.Format(COLOR, dStaStart1.ToString("F3"));
+
+
+                                    scs.TextString = COLOR;
+                                    scs.TextHeight = acrxEntryPoint.bandtxtheight;
+                                    ptmp = new Point3d((pStart1.X + pEnd1.X) / 2, (pEnd1.Y + pStart1.Y) / 2, ptmp.Z);
+                                    double mValue = (pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X);
+                                    Point3d pTmp = new Point3d(ptmp.X - acrxEntryPoint.bandtxtheight * 0.1 * mValue / Math.Sqrt(1 + mValue * mValue), ptmp.Y + acrxEntryPoint.bandtxtheight * 0.1 / Math.Sqrt(1 + mValue * mValue), ptmp.Z);
+
+                                    scs.Location = pTmp;
+                                    scs.Create(wd);
+                                    CMText sLength = new CMText() { Color = (ushort)color, LayerName = strLayer, Align = 2, Angle = 180 * Math.Atan((pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X)) / Math.PI };
+                                    COLOR = "L={0}";
+                                    COLOR = string.Format(COLOR, scsLength.ToString("F3"));
+
+
+                                    sLength.TextString = COLOR;
+                                    sLength.TextHeight = acrxEntryPoint.bandtxtheight;
+                                    pTmp = new Point3d(ptmp.X + acrxEntryPoint.bandtxtheight * 0.1 * mValue / Math.Sqrt(1 + mValue * mValue), ptmp.Y - acrxEntryPoint.bandtxtheight * 0.1 / Math.Sqrt(1 + mValue * mValue), ptmp.Z);
+                                    sLength.Location = pTmp;
+                                    sLength.Create(wd);
+                                    if (dStaStart >= j && dStaStart < k)
+                                    {
+                                        CMText ctScsStartKA = new CMText();
+                                        ctScsStartKA.LayerName = strLayer;
+                                        ctScsStartKA.Color = (ushort)color;
+                                        COLOR = "KA={0}";
+                                        COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(dStaStart, ref i).ToString("F3"));
+
+                                        ctScsStartKA.TextString = COLOR;
+                                        ctScsStartKA.TextHeight = acrxEntryPoint.bandtxtheight;
+                                        if (gdbLR < 0)
+                                        {
+                                            ctScsStartKA.Align = 8;
+                                            pTmp = new Point3d(pStart1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pTmp.Z);
+                                        }
+                                        else
+                                        {
+                                            ctScsStartKA.Align = 2;
+                                            pTmp = new Point3d(pStart1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pTmp.Z);
+                                        }
+                                        ctScsStartKA.Location = pTmp;
+                                        ctScsStartKA.Create(wd);
+                                    }
+                                    if (gdbSta >= j && gdbSta < k)
+                                    {
+                                        CMText rowsScsStartBC = new CMText();
+                                        rowsScsStartBC.Color = (ushort)color;
+                                        rowsScsStartBC.LayerName = strLayer;
+                                        COLOR = "BC={0}";
+                                        COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(gdbSta, ref i).ToString("F3"));
+
+                                        rowsScsStartBC.TextString = COLOR;
+                                        rowsScsStartBC.TextHeight = acrxEntryPoint.bandtxtheight;
+                                        if (gdbLR < 0)
+                                        {
+                                            rowsScsStartBC.Align = 2;
+                                            pTmp = new Point3d(pEnd1.X, pEnd1.Y - acrxEntryPoint.bandtxtheight * 0.1, pTmp.Z);
+                                        }
+                                        else
+                                        {
+                                            rowsScsStartBC.Align = 8;
+                                            pTmp = new Point3d(pEnd1.X, pEnd1.Y + acrxEntryPoint.bandtxtheight * 0.1, pTmp.Z);
+                                        }
+
+                                        rowsScsStartBC.Location = pTmp;
+                                        rowsScsStartBC.Create(wd);
+                                    }
+                                }
+                                else
+                                {
+                                    CMText rowsBC = new CMText();
+                                    rowsBC.Color = (ushort)color;
+                                    rowsBC.LayerName = strLayer;
+                                    if (gdbLR < 0)
+                                    {
+                                        ptmp = new Point3d(pStart1.X, pEnd1.Y - acrxEntryPoint.bandtxtheight * 0.1, ptmp.Z);
+                                        rowsBC.Align = 3;
+                                    }
+                                    else
+                                    {
+                                        ptmp = new Point3d(pStart1.X, pEnd1.Y + acrxEntryPoint.bandtxtheight * 0.1, ptmp.Z);
+                                        rowsBC.Align = 9;
+
+                                    }
+                                    COLOR = "BC={0}";
+                                    COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(dStaStart, ref i).ToString("F3"));
+
+                                    rowsBC.TextString = COLOR;
+                                    rowsBC.TextHeight = acrxEntryPoint.bandtxtheight;
+                                    rowsBC.Location = ptmp;
+                                    rowsBC.Create(wd);
+                                }
+                            }
+                            // Part 2 is the constant-radius arc, a horizontal line at the offset
+                            // carrying the IP data block.
+                            if (gdbSta >= j && gdbSta < k)
+                            {
+                                pStart1 = new Point3d(gdbSta - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
+                                if (gdbSte >= j && gdbSte < k)
+                                {
+                                    pEnd1 = new Point3d(gdbSte - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                }
+                                else
+                                {
+                                    pEnd1 = new Point3d(k - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                }
+                            }
+                            else if (gdbSte > j && gdbSte < k)
+                            {
+                                pStart1 = new Point3d(m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
+                                pEnd1 = new Point3d(gdbSte - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                            }
+                            else if (j > gdbSta && j < gdbSte)
+                            {
+                                pStart1 = new Point3d(m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
+                                pEnd1 = new Point3d(k - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
+                            }
+                            else
+                                isdogline2 = false;
+                            if (isdogline2)
+                            {
+                                Line linetmp1 = new Line(pStart1, pEnd1);
+                                linetmp1.Layer = strLayer;
+                                linetmp1.ColorIndex = color;
+                                wd.Geometry.Draw(linetmp1);
+                                CMText scs = new CMText();
+                                scs.Color = (ushort)color;
+                                scs.LayerName = strLayer;
+                                string str_x;
+                                if (gdbLR < 0)
+                                {
+                                    str_x = "(L)";
+                                    scs.Align = 8;
+                                }
+                                else
+                                {
+                                    str_x = "(R)";
+                                    scs.Align = 2;
+                                }
+                                double IA = 0;
+                                IA = hqa.DeflectedAngle;
+                                double TL = 0;
+                                TL = hqa.ExternalTangent;
+                                double CL = 0;
+                                CL = hqa.Length;
+                                double SL = 0;
+                                SL = hqa.ExternalSecant;
+                                COLOR = string.Empty;
+                                strForm.Substring(2);
+
+                                COLOR = "IP.{0} {1}\nIA={2} R={3}\nTL={4} CL={5} SL={6}";
+
+                                string chinese = string.Format(COLOR, isstart.ToString("D"), str_x, (IA).ToString("F3"), (Math.Abs(gdbLR)).ToString("F3"), (TL).ToString("F3"), (CL).ToString("F3"), (SL).ToString("F3"));
+                                scs.TextString = chinese;
+                                scs.TextHeight = acrxEntryPoint.bandtxtheight;
+                                ptmp = new Point3d((pStart1.X + pEnd1.X) / 2, l / 2 + 1000 * dmScale / gdbLR + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+                                if (gdbLR > 0)
+                                    ptmp = new Point3d(ptmp.X, l / 2 + 1000 * dmScale / gdbLR - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+                                scs.Location = ptmp;
+                                scs.Create(wd);
+                            }
+                            // Part 3 is the outgoing spiral, from the arc end (offset) back down
+                            // to the baseline at the group end. Its clipping mirrors Part 1 but
+                            // interpolates from dStaEnd backwards.
+                            if (gdbSte >= j && gdbSte < k)
+                            {
+                                pStart1 = new Point3d(gdbSte - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
+                                if (dStaEnd >= j && dStaEnd < k)
+                                {
+                                    pEnd1 = new Point3d(dStaEnd - j + m.X, l / 2 + m.Y, pEnd1.Z);
+                                }
+                                else
+                                {
+                                    pEnd1 = new Point3d(k - j + m.X, pEnd1.Y, pEnd1.Z);
+                                    if (dStaEnd - gdbSte == 0)
+                                        pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
+                                    else
+                                        pEnd1 = new Point3d(pEnd1.X, l / 2 + (dStaEnd - k) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + m.Y, pEnd1.Z);
+                                }
+                            }
+                            else if (dStaEnd > j && dStaEnd < k)
+                            {
+                                if (dStaEnd - gdbSte == 0)
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pStart1.Z);
+                                else
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + (dStaEnd - j) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + m.Y, pStart1.Z);
+                                pStart1 = new Point3d(m.X, pStart1.Y, 0);
+                                pEnd1 = new Point3d(dStaEnd - j + m.X, l / 2 + m.Y, 0);
+                            }
+                            else if (j > gdbSte && k < dStaEnd)
+                            {
+                                if (dStaEnd - gdbSte == 0)
+                                {
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                }
+                                else
+                                {
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + (dStaEnd - j) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + m.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + (dStaEnd - k) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + m.Y, pEnd1.Z);
+                                }
+                                pStart1 = new Point3d(m.X, pStart1.Y, 0);
+                                pEnd1 = new Point3d(k - j + m.X, pEnd1.Y, 0);
+                            }
+
+                            else
+                                isdogline3 = false;
+                            if (isdogline3)
+                            {
+                                Line linetmp4 = new Line(pStart1, pEnd1);
+                                linetmp4.Layer = strLayer;
+                                linetmp4.ColorIndex = color;
+                                wd.Geometry.Draw(linetmp4);
+                                double scsLengthO = 0;
+                                scsLengthO = loa.Length;
+                                // With a zero-length out-spiral, only an EC label at the group end
+                                // is placed. Otherwise the A and L labels go along the spiral,
+                                // plus EC at the arc end and KE at the group end, each drawn only
+                                // when it falls inside [j, k).
+                                if (scsLengthO > 0)
+                                {
+                                    CMText scs = new CMText() { Color = (ushort)color, LayerName = strLayer, Angle = 180 * Math.Atan((pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X)) / Math.PI, Align = 8 };
+
+                                    double dStaStart1 = loa.A;
+
+
+                                    COLOR = "A={0}";
+                                    COLOR = string.Format(COLOR, dStaStart1.ToString("F3"));
+
+                                    scs.TextString = COLOR;
+                                    scs.TextHeight = acrxEntryPoint.bandtxtheight;
+                                    ptmp = new Point3d((pStart1.X + pEnd1.X) / 2, (pEnd1.Y + pStart1.Y) / 2, ptmp.Z);
+                                    double mValue = (pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X);
+                                    Point3d pTmp = new Point3d(ptmp.X - acrxEntryPoint.bandtxtheight * 0.1 * mValue / Math.Sqrt(1 + mValue * mValue), ptmp.Y + acrxEntryPoint.bandtxtheight * 0.1 / Math.Sqrt(1 + mValue * mValue), ptmp.Z);
+
+                                    scs.Location = pTmp;
+                                    scs.Create(wd);
+                                    CMText sLength = new CMText() { Color = (ushort)color, LayerName = strLayer, Align = 2, Angle = 180 * Math.Atan((pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X)) / Math.PI };
+
+
+                                    COLOR = "L={0}";
+                                    COLOR = string.Format(COLOR, scsLengthO.ToString("F3"));
+                                    sLength.TextString = COLOR;
+                                    sLength.TextHeight = acrxEntryPoint.bandtxtheight;
+                                    pTmp = new Point3d(ptmp.X + acrxEntryPoint.bandtxtheight * 0.1 * mValue / Math.Sqrt(1 + mValue * mValue), ptmp.Y - acrxEntryPoint.bandtxtheight * 0.1 / Math.Sqrt(1 + mValue * mValue), ptmp.Z);
+                                    sLength.Location = pTmp;
+                                    sLength.Create(wd);
+                                    if (gdbSte >= j && gdbSte < k)
+                                    {
+                                        CMText rowsScsStartEC = new CMText();
+                                        rowsScsStartEC.Color = (ushort)color;
+                                        rowsScsStartEC.LayerName = strLayer;
+                                        COLOR = "EC={0}";
+                                        COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(gdbSte, ref i).ToString("F3"));
+
+                                        rowsScsStartEC.TextString = COLOR;
+                                        rowsScsStartEC.TextHeight = acrxEntryPoint.bandtxtheight;
+                                        if (gdbLR < 0)
+                                        {
+                                            rowsScsStartEC.Align = 2;
+                                            pTmp = new Point3d(pStart1.X, pStart1.Y - acrxEntryPoint.bandtxtheight * 0.1, pTmp.Z);
+                                        }
+                                        else
+                                        {
+                                            rowsScsStartEC.Align = 8;
+                                            pTmp = new Point3d(pStart1.X, pStart1.Y + acrxEntryPoint.bandtxtheight * 0.1, pTmp.Z);
+                                        }
+                                        rowsScsStartEC.Location = pTmp;
+                                        rowsScsStartEC.Create(wd);
+                                    }
+                                    if (dStaEnd >= j && dStaEnd < k)
+                                    {
+                                        CMText rowsScsStartKE = new CMText();
+                                        rowsScsStartKE.Color = (ushort)color;
+                                        rowsScsStartKE.LayerName = strLayer;
+                                        COLOR = "KE={0}";
+                                        COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(dStaEnd, ref i).ToString("F3"));
+
+                                        rowsScsStartKE.TextString = COLOR;
+                                        rowsScsStartKE.TextHeight = acrxEntryPoint.bandtxtheight;
+                                        if (gdbLR < 0)
+                                        {
+                                            rowsScsStartKE.Align = 8;
+                                            pTmp = new Point3d(pEnd1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pTmp.Z);
+                                        }
+                                        else
+                                        {
+                                            rowsScsStartKE.Align = 2;
+                                            pTmp = new Point3d(pEnd1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pTmp.Z);
+                                        }
+                                        rowsScsStartKE.Location = pTmp;
+                                        rowsScsStartKE.Create(wd);
+                                    }
+                                }
+                                else
+                                {
+                                    CMText rowsEC = new CMText();
+                                    rowsEC.Color = (ushort)color;
+                                    rowsEC.LayerName = strLayer;
+                                    if (gdbLR < 0)
+                                    {
+                                        ptmp = new Point3d(pEnd1.X, pEnd1.Y - acrxEntryPoint.bandtxtheight * 0.1, ptmp.Z);
+                                        rowsEC.Align = 1;
+                                    }
+                                    else
+                                    {
+                                        ptmp = new Point3d(pEnd1.X, pEnd1.Y + acrxEntryPoint.bandtxtheight * 0.1, ptmp.Z);
+                                        rowsEC.Align = 7;
+                                    }
+
+                                    COLOR = "EC={0}";
+                                    COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(dStaEnd, ref i).ToString("F3"));
+
+                                    rowsEC.TextString = COLOR;
+                                    rowsEC.TextHeight = acrxEntryPoint.bandtxtheight;
+                                    rowsEC.Location = ptmp;
+                                    rowsEC.Create(wd);
+                                }
+                            }
+
+                        }
+
+                    }
+                }
+                mcount++;
+            }
+
+        }
+    }
+}

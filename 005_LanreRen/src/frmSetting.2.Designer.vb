@@ -1,0 +1,57 @@
+Partial Class frmSetting
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TabControl1 As TabControl
+    Friend WithEvents TabPage1 As TabPage
+    Friend WithEvents TabPage2 As TabPage
+    Friend WithEvents MenuStrip1 As MenuStrip
+    Friend WithEvents OpenFileDialog1 As OpenFileDialog
+    Friend WithEvents btn_Export As Button
+    Friend WithEvents btn_CreateChikei As Button
+    Friend WithEvents bnt_CreateTinSurface As Button
+    Friend WithEvents Panel1 As Panel
+    Friend WithEvents Label2 As Label
+    Friend WithEvents dgvDesignArea As DataGridView
+    Friend WithEvents btn_DesignArea As Button
+    Friend WithEvents btn_GridSurface As Button
+    Friend WithEvents btn_2DTrans As Button
+    Friend WithEvents btn_Make3D As Button
+    Friend WithEvents btnImportDataFolder As Button
+    Friend WithEvents txtImportFolder As TextBox
+    Friend WithEvents Label5 As Label
+    Friend WithEvents 保存ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents 一時保管ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents 書出ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents txtDesignSurface As TextBox
+    Friend WithEvents txtPointXloudSurface As TextBox
+    Friend WithEvents btn_ConfirmationSurface As Button
+    Friend WithEvents TabPage3 As TabPage
+    Friend WithEvents dgvGridVolSurface As DataGridView
+    Friend WithEvents btn_ConfirmationDesignArea As Button
+    Friend WithEvents btn_OutputGouhi As Button
+    Friend WithEvents 保存ToolStripMenuItem1 As ToolStripMenuItem
+    Friend WithEvents 保存ToolStripMenuItem2 As ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem1 As ToolStripSeparator
+    Friend WithEvents 終了ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents 読込ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents Panel3 As Panel
+    Friend WithEvents TabPage4 As TabPage
+    Friend WithEvents dgvKanrikijunchi As DataGridView
+    Friend WithEvents btnExportDataFolder As Button
+    Friend WithEvents txtExportFolder As TextBox
+    Friend WithEvents Label10 As Label
+    Friend WithEvents btnSetLegendTableIni As Button
+    Friend WithEvents Panel6 As Panel
+    Friend WithEvents Panel5 As Panel
+    Friend WithEvents btnLegendTableIni As Button
+    Friend WithEvents txtLegendTableIni As TextBox
+    Friend WithEvents Column6 As DataGridViewTextBoxColumn
+    Friend WithEvents Column7 As DataGridViewTextBoxColumn
+    Friend WithEvents Column8 As DataGridViewTextBoxColumn
+    Friend WithEvents Column10 As DataGridViewTextBoxColumn
+    Friend WithEvents Column11 As DataGridViewTextBoxColumn
+    Friend WithEvents Column12 As DataGridViewTextBoxColumn
+    Friend WithEvents Column13 As DataGridViewTextBoxColumn
+    Friend WithEvents Label11 As Label
+    Friend WithEvents ToolStripMenuItem2 As ToolStripMenuItem
+End Class

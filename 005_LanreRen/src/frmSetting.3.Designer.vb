@@ -1,0 +1,55 @@
+Partial Class frmSetting
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents FLno As DataGridViewCheckBoxColumn
+    Friend WithEvents Column2 As DataGridViewTextBoxColumn
+    Friend WithEvents TabPage5 As TabPage
+    Friend WithEvents Panel7 As Panel
+    Friend WithEvents btnKanriKijunFile As Button
+    Friend WithEvents txtKanriKijunFile As TextBox
+    Friend WithEvents Label9 As Label
+    Friend WithEvents btnXLSXTemplate As Button
+    Friend WithEvents txtTemplateFolder As TextBox
+    Friend WithEvents Label4 As Label
+    Friend WithEvents lblNote1 As Label
+    Friend WithEvents Panel8 As Panel
+    Friend WithEvents Label13 As Label
+    Friend WithEvents CheckBox1 As CheckBox
+    Friend WithEvents ToolStripSeparator1 As ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem3 As ToolStripMenuItem
+    Friend WithEvents ヘルプ表示ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As ToolStripSeparator
+    Friend WithEvents バージョン情報ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents No As DataGridViewTextBoxColumn
+    Friend WithEvents Column9 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn1 As DataGridViewTextBoxColumn
+    Friend WithEvents Column3 As DataGridViewTextBoxColumn
+    Friend WithEvents Column4 As DataGridViewTextBoxColumn
+    Friend WithEvents Column5 As DataGridViewTextBoxColumn
+    Friend WithEvents Column1 As DataGridViewTextBoxColumn
+    Friend WithEvents Column16 As DataGridViewTextBoxColumn
+    Friend WithEvents Column14 As DataGridViewTextBoxColumn
+    Friend WithEvents Column15 As DataGridViewTextBoxColumn
+    Friend WithEvents ZoomToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents 設計サーフェスzoomToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents 選択表示ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents イメージ出力ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents Panel2 As Panel
+    Friend WithEvents btn_OpenCloudFile As Button
+    Friend WithEvents txtCloudFile As TextBox
+    Friend WithEvents Label3 As Label
+    Friend WithEvents btn_OpenLandXMLFile As Button
+    Friend WithEvents txtLandXMLFileName As TextBox
+    Friend WithEvents Label1 As Label
+    Friend WithEvents Panel4 As Panel
+    Friend WithEvents rdo_KasenEmbankmentHigh As RadioButton
+    Friend WithEvents txtTemplateFile As TextBox
+    Friend WithEvents rdo_KasenEmbankmentLow As RadioButton
+    Friend WithEvents rdo_DoroEmbankment As RadioButton
+    Friend WithEvents Label8 As Label
+    Friend WithEvents rdo_KasenDrilling As RadioButton
+    Friend WithEvents rdo_DoroDrilling As RadioButton
+    Friend WithEvents btn_MakeCSV As Button
+    Friend WithEvents btn_Heatmap As Button
+    Friend WithEvents btn_MakeImage As Button
+End Class
