@@ -1,0 +1,51 @@
+// Plain stand-in of the CAD host's map extension API (the project of the active drawing), only what the add-ins call.
+using System.Collections.Generic;
+using Autodesk.Gis.Map.ObjectData;
+using AcApp = Autodesk.AutoCAD.ApplicationServices.Application;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public partial class Database
+    {
+        /// <summary>The map coordinate system code of the drawing ("" when none is set).</summary>
+        public string MapCoordinateSystem { get; set; } = "";
+
+        public List<Table> ObjectDataTables { get; } = new List<Table>();
+    }
+}
+
+namespace Autodesk.Gis.Map
+{
+    public static class HostMapApplicationServices
+    {
+        public static MapApplication Application { get; } = new MapApplication();
+    }
+
+    public class MapApplication
+    {
+        /// <summary>The project of the active drawing.</summary>
+        public ProjectModel ActiveProject => new ProjectModel(AcApp.DocumentManager.MdiActiveDocument.Database);
+    }
+
+    public class ProjectModel
+    {
+        private readonly Autodesk.AutoCAD.DatabaseServices.Database db;
+        internal ProjectModel(Autodesk.AutoCAD.DatabaseServices.Database db) { this.db = db; }
+
+        /// <summary>The drawing's coordinate system code.</summary>
+        public string Projection
+        {
+            get => db.MapCoordinateSystem;
+            set => db.MapCoordinateSystem = value ?? "";
+        }
+
+        public Tables ODTables => new Tables(db.ObjectDataTables);
+
+        public MapUtility MapUtility { get; } = new MapUtility();
+    }
+
+    public class MapUtility
+    {
+        public FieldDefinitions NewODFieldDefinitions() => new FieldDefinitions();
+    }
+}
