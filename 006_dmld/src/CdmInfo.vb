@@ -11,7 +11,6 @@ Public Class CdmInfo
     Public Structure StHeader
         Public name As String
         Public version As String
-        Public crdSystem As Integer
     End Structure
 
     ''' <summary>分類（ツリーと画層一覧の1行）</summary>
@@ -29,24 +28,20 @@ Public Class CdmInfo
         Public ObjCode As Integer
         Public FigTyp As Integer
         Public DivType As Integer
-        ''' <summary>2次元の点列の標高</summary>
+        ''' <summary>2次元データの標高 (E3/E5/E7 では位置の Z)</summary>
         Public ContElv As Double
-        ''' <summary>E1/E2/E6: 点列, E3/E4: 中心, E5/E7: 位置 (Point2d または Point3d, 1から)</summary>
+        ''' <summary>E1/E2/E6: 点列, E3: 中心, E4: 始点・中間点・終点, E5/E7: 位置 (Point2d または Point3d, 1から)</summary>
         Public figData As Collection
-        ''' <summary>E3/E4 の半径</summary>
+        ''' <summary>E3 の半径</summary>
         Public Radius As Double
-        ''' <summary>E4 の開始・終了角 (ラジアン, 反時計回り)</summary>
-        Public StartAngle As Double
-        Public EndAngle As Double
         ''' <summary>E5/E7 の方向 (ラジアン)</summary>
         Public Angle As Double
-        ''' <summary>E7 の注記文字列と字高, E8 の属性</summary>
+        ''' <summary>E7 の注記文字列</summary>
         Public Text As String = ""
-        Public TextHeight As Double
     End Class
 
     ''' <summary>図郭の分類コード</summary>
-    Public Const FrameCode As Integer = 0
+    Public Const FrameCode As Integer = -1
 
     ''' <summary>0: 大分類番号の画層 (存在する場合のみ) / 1: 画層設定一覧 / 2: PSTD テンプレート</summary>
     Public LayerMode As Integer = 2
@@ -59,36 +54,43 @@ Public Class CdmInfo
 
     Private Shared ReadOnly sjis As Encoding = Encoding.GetEncoding("shift_jis")
 
-    ''' <summary>レイヤコードと分類名</summary>
+    ''' <summary>分類（レイヤコードの上2桁, 図郭は FrameCode）と分類名</summary>
     Private Shared ReadOnly codeNames As New SortedDictionary(Of Integer, String) From {
-        {FrameCode, "図郭"},
+        {FrameCode, "図郭"}, {0, "未分類"},
         {11, "境界"}, {21, "道路"}, {22, "道路施設"}, {23, "鉄道"}, {24, "鉄道施設"},
         {31, "建物"}, {32, "建物付属物"}, {34, "建物記号"}, {41, "小物体"},
         {51, "水部"}, {52, "水部構造物"}, {61, "法面・構造物"}, {62, "構囲"},
         {63, "諸地"}, {64, "場地"}, {65, "植生"}, {71, "等高線"}, {72, "変形地"},
         {73, "基準点"}, {74, "数値地形"}, {81, "注記"}}
 
-    Public Function figCodeName(ByVal layCode As Integer) As String
+    Private Shared Function CategoryOf(ByVal layCode As Integer) As Integer
+        Return If(layCode = FrameCode, FrameCode, layCode \ 100)
+    End Function
+
+    Private Shared Function CategoryName(ByVal cat As Integer) As String
         Dim nm As String = Nothing
-        If codeNames.TryGetValue(layCode, nm) Then Return nm
-        Return "分類" & CStr(layCode)
+        If codeNames.TryGetValue(cat, nm) Then Return nm
+        Return "分類" & CStr(cat)
+    End Function
+
+    Public Function figCodeName(ByVal layCode As Integer) As String
+        Return CategoryName(CategoryOf(layCode))
     End Function
 
     Public Function figCodeLayName(ByVal layCode As Integer, ByVal objCode As Integer,
                                    ByVal figTyp As Integer, ByVal divType As Integer) As String
+        Dim pstd As String = If(layCode = FrameCode, optdm.LayFrame, Format(layCode, "0000"))
         Select Case LayerMode
             Case 0
-                Dim nm As String = Format(layCode, "00")
-                If layCode = FrameCode Then nm = optdm.LayFrame
-                Return If(LayerExists(nm), nm, "0")
+                Dim nm As String = If(layCode = FrameCode, optdm.LayFrame, Format(CategoryOf(layCode), "00"))
+                Return If(LayerExists(nm), nm, pstd)
             Case 1
                 For Each st As StElmCodeName In ElmCode
-                    If st.Code = layCode AndAlso st.LayerName <> "" Then Return st.LayerName
+                    If st.Code = CategoryOf(layCode) AndAlso st.LayerName <> "" Then Return st.LayerName
                 Next
-                Return figCodeName(layCode)
+                Return pstd
             Case Else
-                If layCode = FrameCode Then Return optdm.LayFrame
-                Return Format(objCode, "0000")
+                Return pstd
         End Select
     End Function
 
@@ -101,10 +103,10 @@ Public Class CdmInfo
         End Using
     End Function
 
-    ' ---- 読み込み ----
+    ' ---- 読み込み (レコード様式は 002_DMOut の DmWriter.cs 冒頭の説明に同じ) ----
 
+    ''' <summary>レコードの桁 (1から数えるバイト位置) の文字列</summary>
     Private Function Fld(ByVal rec As Byte(), ByVal start As Integer, ByVal len As Integer) As String
-        ' start は1から数える桁位置
         If start - 1 >= rec.Length Then Return ""
         len = Math.Min(len, rec.Length - (start - 1))
         Return sjis.GetString(rec, start - 1, len).Trim()
@@ -112,6 +114,11 @@ Public Class CdmInfo
 
     Private Function Num(ByVal rec As Byte(), ByVal start As Integer, ByVal len As Integer) As Integer
         Return CdmlUtil.TryStrToInt(Fld(rec, start, len))
+    End Function
+
+    ''' <summary>mm の桁を m に (数字でなければ例外)</summary>
+    Private Function Metres(ByVal rec As Byte(), ByVal start As Integer) As Double
+        Return Double.Parse(Fld(rec, start, 10), Globalization.CultureInfo.InvariantCulture) / 1000.0
     End Function
 
     ''' <summary>ファイルをレコード（行）に分ける</summary>
@@ -136,72 +143,52 @@ Public Class CdmInfo
         Elmnts = New List(Of ElemRec)
         Dim recs As List(Of Byte()) = ReadRecords(path)
         Dim i As Integer = 0
-        Dim org As New Point2d(0, 0)
-        Dim last As ElemRec = Nothing
         Do While i < recs.Count
             Dim rec As Byte() = recs(i)
             Dim typ As String = Fld(rec, 1, 2)
             i += 1
             Select Case typ
-                Case "H"
-                    fheaders.name = Fld(rec, 5, 20)
-                    fheaders.version = Fld(rec, 25, 4)
-                    fheaders.crdSystem = Num(rec, 29, 2)
+                Case "H1"
+                    fheaders.name = Fld(rec, 3, 20)
+                    fheaders.version = Fld(rec, 31, 4)
                 Case "M"
-                    ' 図郭: 左下・右上 (m) を閉じた枠の要素にする
-                    Dim x0 As Double = Num(rec, 31, 7), y0 As Double = Num(rec, 38, 7)
-                    Dim x1 As Double = Num(rec, 45, 7), y1 As Double = Num(rec, 52, 7)
-                    org = New Point2d(x0, y0)
+                    ' 図郭: 範囲を閉じた枠 (始点を最後に繰り返す) の要素にする
                     Dim fr As New ElemRec With {.RecType = "E1", .LayCode = FrameCode, .ObjCode = FrameCode}
                     If ReadReal Then
+                        Dim x0 As Double = Metres(rec, 31), y0 As Double = Metres(rec, 41)
+                        Dim x1 As Double = Metres(rec, 51), y1 As Double = Metres(rec, 61)
                         fr.figData = New Collection
-                        For Each c As Double() In {New Double() {x0, y0}, New Double() {x0, y1}, New Double() {x1, y1},
-                                                   New Double() {x1, y0}, New Double() {x0, y0}}
-                            fr.figData.Add(RealPoint2d(c(0), c(1)))
-                        Next
+                        fr.figData.Add(RealPoint2d(x0, y0))
+                        fr.figData.Add(RealPoint2d(x0, y1))
+                        fr.figData.Add(RealPoint2d(x1, y1))
+                        fr.figData.Add(RealPoint2d(x1, y0))
+                        fr.figData.Add(RealPoint2d(x0, y0))
                     End If
                     Elmnts.Add(fr)
                 Case "E1", "E2", "E3", "E4", "E5", "E6", "E7", "E8"
                     Dim el As New ElemRec With {.RecType = typ}
-                    el.LayCode = Num(rec, 3, 2)
-                    el.ObjCode = Num(rec, 5, 4)
-                    el.FigTyp = Num(rec, 9, 1)
-                    el.DivType = Num(rec, 10, 1)
-                    Dim is3d As Boolean = (Num(rec, 11, 1) = 1)
-                    Dim attr As Integer = Num(rec, 12, 7)
-                    Dim nPts As Integer = Num(rec, 19, 4)
-                    Dim nRecs As Integer = Num(rec, 23, 4)
-                    Select Case typ
-                        Case "E3", "E4"
-                            el.Radius = Num(rec, 27, 7) / 100.0 * optdm.GeoScale
-                            el.StartAngle = Num(rec, 34, 7) / 10000.0
-                            el.EndAngle = Num(rec, 41, 7) / 10000.0
-                        Case "E5", "E7"
-                            el.Angle = Num(rec, 27, 7) / 10000.0
-                            el.TextHeight = Num(rec, 34, 7) / 100.0 * optdm.GeoScale
-                    End Select
-                    Dim body As New List(Of Byte())
-                    For k As Integer = 1 To nRecs
-                        If i >= recs.Count Then Exit For
-                        body.Add(recs(i))
-                        i += 1
-                    Next
-                    If typ = "E8" Then
-                        ' 属性: 直前の要素の属性として読むだけで作図はしない
-                        el.Text = String.Join("", body.ConvertAll(Function(b) sjis.GetString(b).TrimEnd()))
-                    ElseIf typ = "E7" AndAlso body.Count > 1 Then
-                        el.Text = sjis.GetString(body(1)).Trim()
-                        body.RemoveAt(1)
+                    el.LayCode = Num(rec, 3, 4)
+                    el.ObjCode = Num(rec, 7, 4)
+                    el.FigTyp = Num(rec, 11, 2)
+                    Dim is3d As Boolean = (Fld(rec, 13, 1) = "3")
+                    Dim nPts As Integer = Num(rec, 14, 6)
+                    Dim nRecs As Integer = Num(rec, 20, 6)
+                    Dim elev As Integer = Num(rec, 26, 10)
+                    Dim param As Integer = Num(rec, 36, 10)
+                    el.Text = Fld(rec, 46, 35)
+                    If ReadReal Then
+                        Dim body As New List(Of Byte())
+                        For k As Integer = 1 To nRecs
+                            body.Add(recs(i + k - 1))
+                        Next
+                        el.figData = ReadPoints(body, nPts, is3d)
+                        ' 2次元データの標高は三次元・属性値のときだけ属性値 (単位は ZokuseiUnit) から
+                        If optdm.Draw3D AndAlso optdm.HasAttributes AndAlso Not is3d Then el.ContElv = elev / ZokuseiDiv()
+                        If typ = "E3" Then el.Radius = param / 1000.0 * optdm.GeoScale
+                        If typ = "E5" OrElse typ = "E7" Then el.Angle = param * Math.PI / 1800.0
                     End If
-                    If ReadReal AndAlso typ <> "E8" Then
-                        el.figData = ReadPoints(body, nPts, is3d, org)
-                        If Not optdm.Draw3D OrElse Not is3d Then
-                            ' 2次元: 属性値を標高にする（三次元・属性値のときだけ）
-                            If optdm.Draw3D AndAlso optdm.HasAttributes Then el.ContElv = attr / ZokuseiDiv()
-                        End If
-                    End If
+                    i += nRecs
                     Elmnts.Add(el)
-                    last = el
             End Select
         Loop
         CountCodes()
@@ -218,25 +205,22 @@ Public Class CdmInfo
         End Select
     End Function
 
-    ''' <summary>DM の X は北, Y は東: 図面の x に Y, y に X を置く</summary>
+    ''' <summary>DM の X は北, Y は東 (基準点からの m): 図面の x に Y, y に X を置く</summary>
     Private Function RealPoint2d(ByVal dmX As Double, ByVal dmY As Double) As Point2d
         Return New Point2d(optdm.BaseX + dmY * optdm.GeoScale, optdm.BaseY + dmX * optdm.GeoScale)
     End Function
 
-    Private Function ReadPoints(ByVal body As List(Of Byte()), ByVal nPts As Integer, ByVal is3d As Boolean,
-                               ByVal org As Point2d) As Collection
+    ''' <summary>座標レコード: 2次元は1レコード4点 X(10) Y(10), 3次元は2点 X(10) Y(10) Z(10)</summary>
+    Private Function ReadPoints(ByVal body As List(Of Byte()), ByVal nPts As Integer, ByVal is3d As Boolean) As Collection
         Dim pts As New Collection
-        Dim w As Integer = If(is3d, 21, 14)
-        Dim perRec As Integer = If(is3d, 4, 6)
+        Dim w As Integer = If(is3d, 30, 20)
+        Dim perRec As Integer = If(is3d, 2, 4)
         For n As Integer = 0 To nPts - 1
-            Dim r As Integer = n \ perRec
-            If r >= body.Count Then Exit For
+            Dim rec As Byte() = body(n \ perRec)
             Dim p As Integer = 1 + (n Mod perRec) * w
-            Dim x As Double = org.X + Num(body(r), p, 7) / 100.0
-            Dim y As Double = org.Y + Num(body(r), p + 7, 7) / 100.0
-            Dim p2 As Point2d = RealPoint2d(x, y)
+            Dim p2 As Point2d = RealPoint2d(Metres(rec, p), Metres(rec, p + 10))
             If is3d AndAlso optdm.Draw3D Then
-                pts.Add(New Point3d(p2.X, p2.Y, Num(body(r), p + 14, 7) / 100.0))
+                pts.Add(New Point3d(p2.X, p2.Y, Metres(rec, p + 20)))
             Else
                 pts.Add(p2)
             End If
@@ -253,21 +237,22 @@ Public Class CdmInfo
             Next
         End If
         Dim counts As New SortedDictionary(Of Integer, Integer)
-        For Each code As Integer In codeNames.Keys
-            counts(code) = 0
+        For Each cat As Integer In codeNames.Keys
+            counts(cat) = 0
         Next
         For Each el As ElemRec In Elmnts
             Dim c As Integer = 0
-            counts.TryGetValue(el.LayCode, c)
-            counts(el.LayCode) = c + 1
+            counts.TryGetValue(CategoryOf(el.LayCode), c)
+            counts(CategoryOf(el.LayCode)) = c + 1
         Next
         ElmCode = New Collection
         For Each kv In counts
             Dim st As StElmCodeName
             st.Code = kv.Key
-            st.Name = figCodeName(kv.Key)
+            st.Name = CategoryName(kv.Key)
             st.Count = kv.Value
-            If Not layNames.TryGetValue(kv.Key, st.LayerName) Then st.LayerName = st.Name
+            Dim ln As String = Nothing
+            st.LayerName = If(layNames.TryGetValue(kv.Key, ln), ln, st.Name)
             ElmCode.Add(st, st.Name)
         Next
     End Sub

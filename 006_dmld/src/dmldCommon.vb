@@ -17,8 +17,8 @@ Public Module dmldCommon
     Public Const DmODTableName As String = "DM"
     ''' <summary>未定義の地図記号を円で描くときの半径</summary>
     Public Const SymbolRadius As Double = 0.5
-    ''' <summary>分類番号を文字で描くときの字高</summary>
-    Public Const SymbolTextHeight As Double = 1.0
+    ''' <summary>分類番号や注記を描くときの字高</summary>
+    Public Const DmTextHeight As Double = 1.0
 
     Private odTable As Table = Nothing
 
@@ -119,10 +119,11 @@ Public Module dmldCommon
         Return id
     End Function
 
-    Private Function To3d(ByVal pt As Object) As Point3d
+    ''' <summary>Point3d はそのまま, Point2d は標高 elevation を Z にする</summary>
+    Private Function To3d(ByVal pt As Object, ByVal elevation As Double) As Point3d
         If TypeOf pt Is Point3d Then Return CType(pt, Point3d)
         Dim p2 As Point2d = CType(pt, Point2d)
-        Return New Point3d(p2.X, p2.Y, 0)
+        Return New Point3d(p2.X, p2.Y, elevation)
     End Function
 
     ''' <summary>2次元の点列を標高付きのポリラインで描く</summary>
@@ -154,26 +155,42 @@ Public Module dmldCommon
     ''' <summary>円 (figData(1) 中心, Sta.Radius 半径)</summary>
     Public Function drwCircle(ByVal figData As Collection, ByVal layName As String, ByVal colorIdx As Integer,
                               ByVal Sta As CdmInfo.ElemRec, ByVal withOD As Boolean) As ObjectId
-        Dim c As New Circle(To3d(figData(1)), Vector3d.ZAxis, Sta.Radius)
+        Dim c As New Circle(To3d(figData(1), Sta.ContElv), Vector3d.ZAxis, Sta.Radius)
         Return AddEntity(c, layName, colorIdx, Sta, withOD)
     End Function
 
-    ''' <summary>円弧 (figData(1) 中心, Sta.Radius 半径, Sta.StartAngle～Sta.EndAngle 反時計回り)</summary>
+    ''' <summary>円弧 (figData の始点・中間点・終点を通る)</summary>
     Public Function drwArc(ByVal figData As Collection, ByVal layName As String, ByVal colorIdx As Integer,
                            ByVal Sta As CdmInfo.ElemRec, ByVal withOD As Boolean) As ObjectId
-        Dim a As New Arc(To3d(figData(1)), Sta.Radius, Sta.StartAngle, Sta.EndAngle)
+        Dim p1 As Point3d = To3d(figData(1), Sta.ContElv)
+        Dim p2 As Point3d = To3d(figData(2), Sta.ContElv)
+        Dim p3 As Point3d = To3d(figData(3), Sta.ContElv)
+        ' 3点を通る円の中心
+        Dim bx As Double = p2.X - p1.X, by As Double = p2.Y - p1.Y
+        Dim cx As Double = p3.X - p1.X, cy As Double = p3.Y - p1.Y
+        Dim d As Double = 2 * (bx * cy - by * cx)
+        Dim ux As Double = (cy * (bx * bx + by * by) - by * (cx * cx + cy * cy)) / d
+        Dim uy As Double = (bx * (cx * cx + cy * cy) - cx * (bx * bx + by * by)) / d
+        Dim ctr As New Point3d(p1.X + ux, p1.Y + uy, p1.Z)
+        Dim a1 As Double = Math.Atan2(p1.Y - ctr.Y, p1.X - ctr.X)
+        Dim a3 As Double = Math.Atan2(p3.Y - ctr.Y, p3.X - ctr.X)
+        ' 円弧は反時計回り: 中間点が時計回り側 (d < 0) なら終点から始点へ
+        If d < 0 Then
+            Dim t As Double = a1 : a1 = a3 : a3 = t
+        End If
+        Dim a As New Arc(ctr, Math.Sqrt(ux * ux + uy * uy), a1, a3)
         Return AddEntity(a, layName, colorIdx, Sta, withOD)
     End Function
 
     ''' <summary>
-    ''' 点記号: 分類コード名のブロックが定義されていれば挿入し、無ければ mapSym (COptionDm.eMapSymbole) に従う
+    ''' 点記号: レイヤコード (4桁) 名のブロックが定義されていれば挿入し、無ければ mapSym (COptionDm.eMapSymbole) に従う
     ''' </summary>
     Public Sub dmSymbol(ByVal figData As Collection, ByVal LayCode As Integer, ByVal ObjCode As Integer,
                         ByVal layName As String, ByVal colorIdx As Integer, ByVal mapSym As Integer,
                         ByVal Sta As CdmInfo.ElemRec, ByVal withOD As Boolean, ByVal LayerMode As Integer)
-        Dim pt As Point3d = To3d(figData(1))
+        Dim pt As Point3d = To3d(figData(1), Sta.ContElv)
         Dim db As Database = AcadApp.DocumentManager.MdiActiveDocument.Database
-        Dim blkName As String = CStr(ObjCode)
+        Dim blkName As String = Format(LayCode, "0000")
         Dim blkId As ObjectId = ObjectId.Null
         Using tr As Transaction = db.TransactionManager.StartTransaction
             Dim bt As BlockTable = CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
@@ -194,20 +211,20 @@ Public Module dmldCommon
             Case COptionDm.eMapSymbole.NoSymbol
                 Dim txt As New DBText
                 txt.Position = pt
-                txt.Height = SymbolTextHeight
+                txt.Height = DmTextHeight
                 txt.Rotation = Sta.Angle
                 txt.TextString = blkName
                 AddEntity(txt, layName, colorIdx, Sta, withOD)
         End Select
     End Sub
 
-    ''' <summary>注記 (figData(1) 位置, Sta.Text, Sta.TextHeight, Sta.Angle) を文字スタイル DM で描く</summary>
+    ''' <summary>注記 (figData(1) 位置, Sta.Text, Sta.Angle) を文字スタイル DM で描く</summary>
     Public Sub dmDrwDescript(ByVal figData As Collection, ByVal LayCode As Integer, ByVal ObjCode As Integer,
                              ByVal layName As String, ByVal colorIdx As Integer, ByVal version As String,
                              ByVal Sta As CdmInfo.ElemRec, ByVal withOD As Boolean)
         Dim txt As New DBText
-        txt.Position = To3d(figData(1))
-        txt.Height = Sta.TextHeight
+        txt.Position = To3d(figData(1), Sta.ContElv)
+        txt.Height = DmTextHeight
         txt.Rotation = Sta.Angle
         txt.TextString = Sta.Text
         txt.TextStyleId = CheckTextStyle()

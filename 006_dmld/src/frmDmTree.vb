@@ -72,12 +72,14 @@ Public Class frmDmTree
             Dim layName As String, layKeyCode As String
             Dim fType As String
             ' The preview read from SelectDmfile is replaced by a full read (ReadReal = True, with
-            ' the drawing options), and only its LayerMode is carried over. The path comes from
-            ' the label, so it must still hold the selected file.
+            ' the drawing options); its LayerMode and the layer list (ElmCode) are carried over. The
+            ' path comes from the label, so it must still hold the selected file.
             Dim lm_renamed As Integer = oDmInfo.LayerMode
+            Dim ec_renamed As Collection = oDmInfo.ElmCode
             oDmInfo = Nothing
             oDmInfo = New CdmInfo()
             oDmInfo.LayerMode = lm_renamed
+            oDmInfo.ElmCode = ec_renamed
             With oDmInfo
                 .ReadReal = True
                 .optdm = fDmOpt

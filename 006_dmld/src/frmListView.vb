@@ -112,6 +112,7 @@ Public Class frmListView
     End Sub
 
     Private Sub initLayerListCombo(ByRef cmbLayLst As ComboBox)
+        cmbLayLst.Items.Clear()
         Dim db As Database = AcadApp.DocumentManager.MdiActiveDocument.Database
         Using Trans As Transaction = db.TransactionManager.StartTransaction
             Try

@@ -1,5 +1,5 @@
 // Plain stand-in of the CAD host's map extension API (object data tables), only what the add-ins call.
-// The tables live on the drawing's Database (Database.ObjectDataTables), so the runner's drawing print shows them.
+// A table is an object of the drawing's Database (no owner), so the runner's drawing print shows it with its records.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -109,7 +109,7 @@ namespace Autodesk.Gis.Map.ObjectData
         public void Dispose() { }
     }
 
-    public class Table
+    public class Table : DBObject
     {
         public string Name { get; set; } = "";
         public string Description { get; set; } = "";
@@ -141,7 +141,7 @@ namespace Autodesk.Gis.Map.ObjectData
             AttachedRecords.Add(record);
         }
 
-        public Records GetObjectTableRecords(uint filter, ObjectId id, OpenMode mode, bool openErasedRecords)
+        public Records GetObjectTableRecords(uint filter, ObjectId id, Constants.OpenMode mode, bool openErasedRecords)
         {
             return new Records(this, AttachedRecords.FindAll(r => r.ObjectId == id));
         }
@@ -150,8 +150,9 @@ namespace Autodesk.Gis.Map.ObjectData
     /// <summary>The object data tables of one drawing.</summary>
     public class Tables : IEnumerable<Table>
     {
-        private readonly List<Table> list;
-        internal Tables(List<Table> list) { this.list = list; }
+        private readonly Database db;
+        internal Tables(Database db) { this.db = db; }
+        private List<Table> list => new List<Table>(System.Linq.Enumerable.OfType<Table>(db.Objects));
 
         public bool IsTableDefined(string name) => list.Exists(t => string.Equals(t.Name, name, StringComparison.OrdinalIgnoreCase));
 
@@ -171,7 +172,7 @@ namespace Autodesk.Gis.Map.ObjectData
                 throw new ArgumentException("Object data table " + name + " exists already.");
             var t = new Table { Name = name, Description = description };
             t.Fields.AddRange(fields);
-            list.Add(t);
+            db.Register(t);
         }
 
         public IEnumerator<Table> GetEnumerator() => list.GetEnumerator();

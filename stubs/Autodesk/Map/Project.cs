@@ -1,5 +1,4 @@
 // Plain stand-in of the CAD host's map extension API (the project of the active drawing), only what the add-ins call.
-using System.Collections.Generic;
 using Autodesk.Gis.Map.ObjectData;
 using AcApp = Autodesk.AutoCAD.ApplicationServices.Application;
 
@@ -9,8 +8,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         /// <summary>The map coordinate system code of the drawing ("" when none is set).</summary>
         public string MapCoordinateSystem { get; set; } = "";
-
-        public List<Table> ObjectDataTables { get; } = new List<Table>();
     }
 }
 
@@ -39,7 +36,7 @@ namespace Autodesk.Gis.Map
             set => db.MapCoordinateSystem = value ?? "";
         }
 
-        public Tables ODTables => new Tables(db.ObjectDataTables);
+        public Tables ODTables => new Tables(db);
 
         public MapUtility MapUtility { get; } = new MapUtility();
     }
