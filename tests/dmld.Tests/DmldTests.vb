@@ -216,18 +216,24 @@ Public Class DmldTests
             none.Dispose()
             Assert.Equal({"ファイルがロードされていません"}, Ui.Messages.ToArray())
             Dim rows As String() = Nothing
+            Dim pstd As Boolean, layers As Integer
             Ui.Answering(Sub() f.MnuOptLay.PerformClick(),
                          Sub(d)
                              Dim lv = CType(d, frmListView)
                              Ui.WaitFor(Function() lv.ListView1.Items.Count > 0)
                              rows = lv.ListView1.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text & "=" & i.SubItems(2).Text).ToArray()
-                             Assert.True(lv.rgpPSTD.Checked)
+                             pstd = lv.rgpPSTD.Checked
+                             ' Activated again, as when the window gets the focus back: the layer list is not doubled.
+                             GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lv, {EventArgs.Empty})
+                             layers = lv.cmbLayList.Items.Count
                              Dim road = lv.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.SubItems(1).Text = "道路")
                              road.Selected = True
                              lv.cmbLayList.SelectedIndex = lv.cmbLayList.Items.IndexOf("道路線")
                              lv.rgpLayerList.Checked = True
                              lv.Close()
                          End Sub)
+            Assert.True(pstd)
+            Assert.Equal(2, layers)
             Assert.Contains("道路=道路", rows)
             Assert.Contains("図郭=図郭", rows)
             Load(f)

@@ -6,8 +6,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public partial class Database
     {
-        /// <summary>The map coordinate system code of the drawing ("" when none is set).</summary>
-        public string MapCoordinateSystem { get; set; } = "";
+        /// <summary>The map coordinate system code of the drawing (null when none is set).</summary>
+        public string MapCoordinateSystem { get; set; }
     }
 }
 
@@ -32,7 +32,7 @@ namespace Autodesk.Gis.Map
         /// <summary>The drawing's coordinate system code.</summary>
         public string Projection
         {
-            get => db.MapCoordinateSystem;
+            get => db.MapCoordinateSystem ?? "";
             set => db.MapCoordinateSystem = value ?? "";
         }
 
