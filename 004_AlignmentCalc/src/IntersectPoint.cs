@@ -37,8 +37,8 @@ namespace AlignmentCalc
             if (directionBefore is not null)
             {
                 // Delta is the absolute difference of the two leg directions, e.g. 30 and 75 give
-                // 45; no wrap at 360 is applied.
-                delta = System.Math.Round(System.Math.Abs((direction - directionBefore).Value), 6);
+                // 45, taken the short way round, so 350 and 10 give 20.
+                delta = System.Math.Round(180 - System.Math.Abs(180 - System.Math.Abs((direction - directionBefore).Value)), 6);
             }
         }
     }

@@ -52,9 +52,9 @@ namespace AlignmentCalc
         protected private double CalculateDirection(double startPointX, double startPointY, double endPointX, double endPointY)
         {
             Vector direction = new(endPointX - startPointX, endPointY - startPointY);
-            // AngleBetween measures counterclockwise, so negating it gives a bearing clockwise
-            // from north. East (1,0) yields 90, and the result is kept within [0,360).
-            double result = Vector.AngleBetween(new(0, 1), direction) * -1;
+            // The bearing is measured clockwise from north. East (1,0) yields 90, and the result
+            // is kept within [0,360).
+            double result = Math.Atan2(direction.X, direction.Y) * 180 / Math.PI;
             return result < 0 ? result + 360 : result;
         }
 
@@ -91,8 +91,8 @@ namespace AlignmentCalc
                 // For 30.1530, d=30, m=0.15 and s=0.0030, giving 30 + 0.25 + 0.008333 = 30.258333
                 // decimal degrees.
                 double d = Math.Floor(angle);
-                double m = Math.Floor(angle * 100) * 0.01 - d;
-                double s = Math.Floor(angle * 10000) * 0.0001 - d - m;
+                double m = Math.Floor(Math.Round(angle * 100, 6)) * 0.01 - d;
+                double s = Math.Floor(Math.Round(angle * 10000, 6)) * 0.0001 - d - m;
                 return d + m / 0.6 + s / 0.36;
             }
 

@@ -22,9 +22,9 @@ namespace AlignmentCalc
             pointY = System.Math.Round(cgPoint.Easting, 8);
             // A NaN elevation is kept as null so the cell is left blank.
             elevation = double.IsNaN(cgPoint.Elevation) ? null : System.Math.Round(cgPoint.Elevation, 6);
-            // Cuts the group description one character before the first newline; with no newline
-            // IndexOf gives -1 and the slice throws.
-            description = pg.Description[..(pg.Description.IndexOf("\n") - 1)];
+            // Cuts the group description one character before the first newline; a description
+            // with no newline is kept whole.
+            description = pg.Description.Contains("\n") ? pg.Description[..(pg.Description.IndexOf("\n") - 1)] : pg.Description;
             // The closure type is "close" when the whole description matches 接合 followed later by
             // close, otherwise "open".
             closureType = Regex.IsMatch(pg.Description, @"接合.*close.*") ? "close" : "open";

@@ -142,8 +142,7 @@ namespace AlignmentCalc._Commands
             var wideningCol = new List<AlignmentCalc.Widening>();
             foreach(var(region,  index) in AlignOffsetRegions.Select((region, index) => (region, index)))
             {
-                // Every region except the last ends with an explicit NoTransition row; the last
-                // region's end row keeps the Widening constructor's default transition type.
+                // Every region's end row keeps the Widening constructor's default transition type.
                 if(index == AlignOffsetRegions.Count - 1)
                 {
                     wideningCol.Add(new AlignmentCalc.Widening(side, region.StartStation, Math.Abs(region.Offset - NominalOffset)));
@@ -151,7 +150,7 @@ namespace AlignmentCalc._Commands
                 } else
                 {
                     wideningCol.Add(new AlignmentCalc.Widening(side, region.StartStation, Math.Abs(region.Offset - NominalOffset)));
-                    wideningCol.Add(new AlignmentCalc.Widening(side, region.EndStation, Math.Abs(region.Offset - NominalOffset), TransitionType.NoTransition));
+                    wideningCol.Add(new AlignmentCalc.Widening(side, region.EndStation, Math.Abs(region.Offset - NominalOffset)));
                 }
                 
             }

@@ -141,7 +141,7 @@ namespace AlignmentCalc._Utils
             // differ in column count. Values are joined as-is, so a comma inside a cell splits
             // into extra columns.
             var csv = worksheet.RowsUsed().Select(
-                row => string.Join(",", row.Cells(1, row.CellCount()).Select(cell => cell.GetString())));
+                row => string.Join(",", row.Cells(1, row.LastCellUsed().Address.ColumnNumber).Select(cell => cell.GetString())));
 
             // BOM 付き UTF8 で保存する
             File.WriteAllLines(csvName, csv, new UTF8Encoding(encoderShouldEmitUTF8Identifier: true));
