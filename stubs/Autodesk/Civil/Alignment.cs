@@ -79,7 +79,7 @@ namespace Autodesk.Civil.DatabaseServices
         public string Description { get; set; } = "";
         public AlignmentType AlignmentType { get; set; }
         public double StartingStation { get; set; }
-        public double StationIndexIncrement { get; set; } = 1000;
+        public double StationIndexIncrement { get; set; } = 100;
 
         /// <summary>The entities in travel order; each one starts where the one before ends unless it sets StartPoint.</summary>
         public List<AlignmentEntity> Entities { get { Lay(); return _entities; } set => _entities = value; }

@@ -106,47 +106,58 @@ namespace Autodesk.Civil.DatabaseServices
         }
     }
 
+    /// <summary>An arc from StartPoint to EndPoint; with no EndPoint it follows on tangentially from the
+    /// entity before and turns through Delta (radians).</summary>
     public class AlignmentArc : AlignmentCurve
     {
-        private Point2d _end;
+        private Point2d? _end;
+        private double _delta;
         public override AlignmentEntityType EntityType => AlignmentEntityType.Arc;
-        public override Point2d EndPoint { get => _end; set => _end = value; }
+        public override Point2d EndPoint { get => _end ?? End.Point; set => _end = value; }
         public double Radius { get; set; }
         public bool Clockwise { get; set; }
         /// <summary>Set when the arc spans more than 180 degrees.</summary>
         public bool GreaterThan180 { get; set; }
+        public double Delta { get => Len / Radius; set => _delta = value; }
 
         public Point2d CenterPoint
         {
             get
             {
-                var s = StartPoint;
-                double c = s.GetDistanceTo(_end), h = Math.Sqrt(Math.Max(Radius * Radius - c * c / 4, 0));
-                double ux = (_end.X - s.X) / c, uy = (_end.Y - s.Y) / c;
-                double side = (Clockwise ? -1 : 1) * (GreaterThan180 ? -1 : 1);
-                return new Point2d((s.X + _end.X) / 2 - uy * h * side, (s.Y + _end.Y) / 2 + ux * h * side);
+                double side = Clockwise ? -1 : 1;
+                return new Point2d(Start.X - side * Radius * Math.Sin(Start.Dir), Start.Y + side * Radius * Math.Cos(Start.Dir));
             }
         }
-        public double Delta => Len / Radius;
         public double StartDirection => Start.Dir;
         public double EndDirection => End.Dir;
-        public double ChordLength => StartPoint.GetDistanceTo(_end);
+        public double ChordLength => StartPoint.GetDistanceTo(EndPoint);
         /// <summary>Where the tangents at both ends meet.</summary>
         public Point2d PIPoint => Intersect(Start, End);
 
         internal override Pose Layout(Pose? before, double station)
         {
             var s = StartFrom(before);
-            Start = new Pose(s.X, s.Y, 0);
-            var c = CenterPoint;
-            double a0 = Angle(c, s), a1 = Angle(c, _end);
-            double sweep = Clockwise ? a0 - a1 : a1 - a0;
-            while (sweep < 0) sweep += 2 * Math.PI;
-            if (sweep == 0 && GreaterThan180) sweep = 2 * Math.PI;
-            Start = new Pose(s.X, s.Y, a0 + (Clockwise ? -Math.PI / 2 : Math.PI / 2));
             K0 = K1 = Curvature(Radius, !Clockwise);
-            Len = Radius * sweep;
             StationAtStart = station;
+            if (_end is Point2d e)
+            {
+                // The centre lies off the chord's midpoint, on the side the arc turns to (the far
+                // side for an arc over 180 degrees).
+                double c = s.GetDistanceTo(e), h = Math.Sqrt(Math.Max(Radius * Radius - c * c / 4, 0));
+                double ux = (e.X - s.X) / c, uy = (e.Y - s.Y) / c;
+                double side = (Clockwise ? -1 : 1) * (GreaterThan180 ? -1 : 1);
+                double cx = (s.X + e.X) / 2 - uy * h * side, cy = (s.Y + e.Y) / 2 + ux * h * side;
+                double a0 = Math.Atan2(s.Y - cy, s.X - cx), a1 = Math.Atan2(e.Y - cy, e.X - cx);
+                double sweep = Clockwise ? a0 - a1 : a1 - a0;
+                while (sweep < 0) sweep += 2 * Math.PI;
+                Start = new Pose(s.X, s.Y, a0 + (Clockwise ? -Math.PI / 2 : Math.PI / 2));
+                Len = Radius * sweep;
+            }
+            else
+            {
+                Start = new Pose(s.X, s.Y, before?.Dir ?? 0);
+                Len = Radius * _delta;
+            }
             return End;
         }
 
