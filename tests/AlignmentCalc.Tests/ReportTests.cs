@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using AcadHost;
+using ClosedXML.Excel;
 using AlignmentCalc;
 using AlignmentCalc._Commands;
 using AlignmentCalc._Utils;
@@ -145,6 +146,24 @@ namespace AlignmentCalc.Tests
             var rows = Call<List<MidPoint>>(typeof(Intermediate), "GetMidPointColFromRawData", civDoc, ts, Align("IP"));
             Assert.Equal((0.0, 10.0), (rows[0].accumStation, rows[0].elevation.Value));
             Assert.Equal((20.0, 10.4, 20.0), (rows[1].accumStation, rows[1].elevation.Value, rows[1].chordLength.Value));
+        }
+
+        /// <summary>
+        /// The workbook lays each row's fields out as columns from A4, and the CSV copy writes each
+        /// used row up to its last used cell (SaveToCsvSuccess's line builder; the method itself ends
+        /// in a WPF message box).
+        /// </summary>
+        [Fact]
+        public void SavedRowsBecomeWorkbookColumnsAndShortCsvLines()
+        {
+            using var wb = new XLWorkbook();
+            var ws = wb.AddWorksheet("Sheet1");
+            ws.Cell("A4").InsertData(new List<AlignmentCalc.Widening> { new("Right", 20, 0.75) });
+            var csvLine = typeof(IO).GetNestedTypes(BindingFlags.NonPublic)
+                .SelectMany(t => t.GetMethods(BindingFlags.NonPublic | BindingFlags.Instance).Select(m => (t, m)))
+                .Single(x => x.m.Name.Contains("SaveToCsvSuccess") && x.m.GetParameters()[0].ParameterType == typeof(IXLRow));
+            var closure = csvLine.t.GetField("<>9", BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
+            Assert.Equal("Right,20,0.75,0", csvLine.m.Invoke(closure, new object[] { ws.Row(4) }));
         }
 
         [Fact]
