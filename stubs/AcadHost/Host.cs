@@ -40,6 +40,8 @@ namespace AcadHost
             loaded.Add(assembly);
             Type[] types;
             try { types = assembly.GetTypes(); } catch (ReflectionTypeLoadException e) { types = e.Types.Where(t => t != null).ToArray(); }
+            // Types whose base class cannot load here (WPF windows under Mono) are left out.
+            types = types.Where(t => { try { t.GetMethods(); return true; } catch (TypeLoadException) { return false; } }).ToArray();
             foreach (var m in types.SelectMany(t => t.GetMethods(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static)))
                 foreach (var a in m.GetCustomAttributes<CommandMethodAttribute>())
                 {
