@@ -216,6 +216,7 @@ namespace Autodesk.Civil.DatabaseServices
         internal override Pose Layout(Pose? before, double station)
         {
             StationAtStart = station;
+            if (SubEntities.Count == 0) { Len = 0; return before ?? default; }
             Pose? p = before;
             if (HasStartPoint) p = new Pose(StartPoint.X, StartPoint.Y, before?.Dir ?? 0);
             double st = station;
@@ -229,7 +230,7 @@ namespace Autodesk.Civil.DatabaseServices
             Len = st - station;
             return p.Value;
         }
-        internal override Pose End => SubEntities.Last().End;
+        internal override Pose End => SubEntities.Count == 0 ? Start : SubEntities.Last().End;
 
         protected T Part<T>(int nth) where T : AlignmentEntity =>
             SubEntities.OfType<T>().ElementAtOrDefault(nth) ?? throw new InvalidOperationException("No such sub-entity.");
