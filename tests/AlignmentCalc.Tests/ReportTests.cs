@@ -131,6 +131,7 @@ namespace AlignmentCalc.Tests
         {
             var rows = Call<List<MidPoint>>(typeof(Intermediate), "GetMidPointColFromRawData", civDoc, ts, Align("Equation"));
             var text = rows.ToDictionary(r => r.accumStation, r => r.station);
+            Assert.Equal(new double[] { 0, 20, 40, 60, 80, 100, 120, 140, 150, 157, 177, 197, 217, 237, 250, 270, 290, 300 }, text.Keys);
             Assert.Equal("1+40.000000", text[140]);
             Assert.Equal("10+13.000000", text[150]);
             Assert.Equal("10+20.000000", text[157]);

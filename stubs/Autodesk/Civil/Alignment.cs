@@ -214,9 +214,17 @@ namespace Autodesk.Civil.DatabaseServices
                 foreach (var (interval, type, geo) in new[] { (majorInterval, StationTypes.Major, GeometryStationType.MajorStation), (minorInterval, StationTypes.Minor, GeometryStationType.MinorStation) })
                 {
                     if (!stationTypes.HasFlag(type) || interval <= 0) continue;
-                    for (double s = Math.Ceiling(StartingStation / interval - 1e-9) * interval; s <= EndingStation + 1e-9; s += interval)
-                        if (type == StationTypes.Major || Math.Abs(Math.IEEERemainder(s, majorInterval)) > 1e-9)
-                            list.Add(At(s, type, geo));
+                    // Ticks fall on round stations as shown, so past an equation they follow the ahead stations.
+                    var eqs = StationEquations.Where(q => q.RawStationBack > StartingStation && q.RawStationBack <= EndingStation).ToList();
+                    for (int r = 0; r <= eqs.Count; r++)
+                    {
+                        double rawFrom = r == 0 ? StartingStation : eqs[r - 1].RawStationBack;
+                        double rawTo = r == eqs.Count ? EndingStation + 1e-9 : eqs[r].RawStationBack - 1e-9;
+                        double shift = r == 0 ? 0 : eqs[r - 1].StationAhead - eqs[r - 1].RawStationBack;
+                        for (double s = Math.Ceiling((rawFrom + shift) / interval - 1e-9) * interval; s - shift <= rawTo; s += interval)
+                            if (type == StationTypes.Major || Math.Abs(Math.IEEERemainder(s, majorInterval)) > 1e-9)
+                                list.Add(At(s - shift, type, geo));
+                    }
                 }
             }
             if (stationTypes.HasFlag(StationTypes.Entity))
