@@ -29,7 +29,7 @@ namespace Autodesk.Civil.DatabaseServices
     public enum AlignmentCreationType { Standard = 0, CopyPrimaryBaseline = 1 }
     public enum AlignmentType { Centerline = 0, Offset = 1, CurbReturn = 2, Rail = 3, Miscellaneous = 4 }
 
-    public class Station
+    public partial class Station
     {
         public double RawStation { get; internal set; }
         public Point3d Location { get; internal set; }
@@ -38,7 +38,7 @@ namespace Autodesk.Civil.DatabaseServices
         public override string ToString() => $"{RawStation} {StationType} {GeometryStationType}";
     }
 
-    public class StationEquation
+    public partial class StationEquation
     {
         public double RawStationBack { get; set; }
         public double StationAhead { get; set; }
@@ -47,7 +47,7 @@ namespace Autodesk.Civil.DatabaseServices
         public double StationBack { get; internal set; }
     }
 
-    public class StationEquationCollection : List<StationEquation>
+    public partial class StationEquationCollection : List<StationEquation>
     {
         /// <summary>Sorts by raw back station and works out each back station from the one before.</summary>
         internal StationEquationCollection Update()

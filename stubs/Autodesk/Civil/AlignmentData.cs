@@ -24,14 +24,14 @@ namespace Autodesk.Civil.DatabaseServices
         LevelCrown = 5, ReverseCrown = 6, BeginFullSuper = 7, EndFullSuper = 8
     }
 
-    public class SuperelevationCrossSlope
+    public partial class SuperelevationCrossSlope
     {
         public Autodesk.Civil.SuperelevationCrossSegmentType SegmentType { get; set; }
         /// <summary>As a ratio: -0.02 is 2 % falling away from the centreline.</summary>
         public double Slope { get; set; }
     }
 
-    public class SuperelevationCriticalStation
+    public partial class SuperelevationCriticalStation
     {
         public double Station { get; set; }
         public SuperelevationCriticalStationType StationType { get; set; }
@@ -48,7 +48,7 @@ namespace Autodesk.Civil.DatabaseServices
         }
     }
 
-    public class SuperelevationCurve
+    public partial class SuperelevationCurve
     {
         public string Name { get; set; } = "";
         public double StartStation => CriticalStations.Count == 0 ? 0 : CriticalStations.Min(s => s.Station);
@@ -57,17 +57,17 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     /// <summary>A stretch of an offset alignment with its own offset from the parent.</summary>
-    public class AlignmentRegion
+    public partial class AlignmentRegion
     {
         public double StartStation { get; set; }
         public double EndStation { get; set; }
         public double Offset { get; set; }
     }
 
-    public class AlignmentRegionCollection : List<AlignmentRegion> { }
+    public partial class AlignmentRegionCollection : List<AlignmentRegion> { }
 
     /// <summary>A view of an offset alignment's data, which the alignment itself keeps.</summary>
-    public class OffsetAlignmentInfo
+    public partial class OffsetAlignmentInfo
     {
         private readonly Alignment _align;
         internal OffsetAlignmentInfo(Alignment align) { _align = align; }

@@ -27,7 +27,7 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     /// <summary>Any piece of an alignment: a start pose, a length and a curvature that changes linearly.</summary>
-    public abstract class AlignmentEntity
+    public abstract partial class AlignmentEntity
     {
         internal Pose Start;
         internal double K0, K1, Len;
@@ -86,9 +86,9 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     /// <summary>A whole entity of the alignment (as opposed to a piece of a compound group).</summary>
-    public abstract class AlignmentCurve : AlignmentEntity { }
+    public abstract partial class AlignmentCurve : AlignmentEntity { }
 
-    public class AlignmentLine : AlignmentCurve
+    public partial class AlignmentLine : AlignmentCurve
     {
         private Point2d _end;
         public override AlignmentEntityType EntityType => AlignmentEntityType.Line;
@@ -108,7 +108,7 @@ namespace Autodesk.Civil.DatabaseServices
 
     /// <summary>An arc from StartPoint to EndPoint; with no EndPoint it follows on tangentially from the
     /// entity before and turns through Delta (radians).</summary>
-    public class AlignmentArc : AlignmentCurve
+    public partial class AlignmentArc : AlignmentCurve
     {
         private Point2d? _end;
         private double _delta;
@@ -172,7 +172,7 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     /// <summary>A clothoid: curvature changes linearly from 1/RadiusIn to 1/RadiusOut (Infinity = straight), A² = R·L.</summary>
-    public class AlignmentSpiral : AlignmentCurve
+    public partial class AlignmentSpiral : AlignmentCurve
     {
         public override AlignmentEntityType EntityType => AlignmentEntityType.Spiral;
         public double A { get; set; }
@@ -202,12 +202,12 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     // The pieces of compound groups carry the names the host gives them.
-    public class AlignmentSubEntityLine : AlignmentLine { }
-    public class AlignmentSubEntityArc : AlignmentArc { }
-    public class AlignmentSubEntitySpiral : AlignmentSpiral { }
+    public partial class AlignmentSubEntityLine : AlignmentLine { }
+    public partial class AlignmentSubEntityArc : AlignmentArc { }
+    public partial class AlignmentSubEntitySpiral : AlignmentSpiral { }
 
     /// <summary>A compound group (spiral-curve-spiral and the like) made of the pieces in SubEntities.</summary>
-    public abstract class AlignmentGroup : AlignmentCurve
+    public abstract partial class AlignmentGroup : AlignmentCurve
     {
         public List<AlignmentEntity> SubEntities { get; set; } = new List<AlignmentEntity>();
         internal override IEnumerable<AlignmentEntity> Pieces => SubEntities;
@@ -241,7 +241,7 @@ namespace Autodesk.Civil.DatabaseServices
             ?? throw new InvalidOperationException("No such sub-entity.");
     }
 
-    public class AlignmentSCS : AlignmentGroup
+    public partial class AlignmentSCS : AlignmentGroup
     {
         public override AlignmentEntityType EntityType =>
             SubEntities.First() is AlignmentArc ? AlignmentEntityType.CurveSpiral
@@ -252,7 +252,7 @@ namespace Autodesk.Civil.DatabaseServices
         public AlignmentSubEntitySpiral SpiralOut => SpiralBefore(false);
     }
 
-    public class AlignmentSSCSS : AlignmentGroup
+    public partial class AlignmentSSCSS : AlignmentGroup
     {
         public override AlignmentEntityType EntityType =>
             SubEntities.First() is AlignmentArc ? AlignmentEntityType.CurveSpiralSpiral
@@ -269,7 +269,7 @@ namespace Autodesk.Civil.DatabaseServices
             side.OfType<AlignmentSubEntitySpiral>().ElementAtOrDefault(nth) ?? throw new InvalidOperationException("No such sub-entity.");
     }
 
-    public class AlignmentSTS : AlignmentGroup
+    public partial class AlignmentSTS : AlignmentGroup
     {
         public override AlignmentEntityType EntityType =>
             !SubEntities.Any(e => e is AlignmentLine) ? AlignmentEntityType.SpiralSpiral

@@ -40,7 +40,7 @@ namespace Autodesk.Civil.Settings
     public enum AngleFormatType { Decimal = 0, DegreesMinutesSeconds = 1, Dms = 1, Radians = 2, Grads = 3 }
     public enum LandXMLAngularUnits { Radians = 0, Grads = 1, DecimalDegrees = 2, DegreesMinutesSeconds = 3, DecimalDms = 4 }
 
-    public class PropertyEnum<T> where T : struct
+    public partial class PropertyEnum<T> where T : struct
     {
         private readonly Func<T> get;
         private readonly Action<T> set;

@@ -19,7 +19,7 @@ namespace Autodesk.Civil.DatabaseServices
     public partial class UDPString : UDP { public string DefaultValue { get; set; } = ""; }
     public partial class UDPDouble : UDP { public double DefaultValue { get; set; } = double.NaN; }
 
-    public class UDPValue
+    public partial class UDPValue
     {
         public string Name { get; set; } = "";
         public string Value { get; set; } = "";

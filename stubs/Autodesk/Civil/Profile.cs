@@ -10,7 +10,7 @@ namespace Autodesk.Civil.DatabaseServices
     public enum ProfileType { EG = 0, FG = 1, File = 2, CorridorFeature = 3, OffsetProfile = 4, QuickProfile = 5 }
     public enum VerticalCurveType { Crest = 0, Sag = 1 }
 
-    public class ProfileVerticalCurve
+    public partial class ProfileVerticalCurve
     {
         public double Length { get; internal set; }
         public double StartStation { get; internal set; }
@@ -22,7 +22,7 @@ namespace Autodesk.Civil.DatabaseServices
         public double K => Length / Math.Abs((GradeOut - GradeIn) * 100);
     }
 
-    public class ProfilePVI
+    public partial class ProfilePVI
     {
         internal Profile Owner;
         public double Station { get; set; }
@@ -48,7 +48,7 @@ namespace Autodesk.Civil.DatabaseServices
                 : null;
     }
 
-    public class ProfilePVICollection : List<ProfilePVI> { }
+    public partial class ProfilePVICollection : List<ProfilePVI> { }
 
     public partial class Profile : Entity
     {
