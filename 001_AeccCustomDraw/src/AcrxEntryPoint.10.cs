@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using Autodesk.AutoCAD.Runtime;
 using System.Runtime.InteropServices;
 using AeccCustomDraw.Common;
@@ -239,9 +240,9 @@ namespace AeccCustomDraw
         enum BANNERTYPE
         {
             btUnknown,
-            Jh,
+            btJH,
             btMLIT,
-            Hrdb
+            btHRDB
         }
 
         private struct BANNERDRAWINFO
@@ -272,7 +273,7 @@ namespace AeccCustomDraw
             // Exact, case-sensitive match. This method only sets the flag and never clears it.
             if (bandName == "HRDB_2024AD")
             {
-                this.IsHRDB2024 = true;
+                this.isHrdb2024 = true;
             }
         }
 
@@ -903,10 +904,18 @@ namespace AeccCustomDraw
         public static object getActiveObject(string progId)
         {
             Guid clsid;
-
-            CLSIDFromProgID(progId, out clsid);
             object obj;
-            GetActiveObject(ref clsid, IntPtr.Zero, out obj);
+            try
+            {
+                CLSIDFromProgID(progId, out clsid);
+                GetActiveObject(ref clsid, IntPtr.Zero, out obj);
+            }
+            catch (System.Exception e) when (e is DllNotFoundException || e is EntryPointNotFoundException)
+            {
+                // Without the Windows COM DLLs the running application is found by its ProgId, as CreateObject does.
+                obj = Activator.CreateInstance(AppDomain.CurrentDomain.GetAssemblies().Where(a => !a.IsDynamic).SelectMany(a => a.GetExportedTypes())
+                    .First(t => t.GetCustomAttributes(typeof(ProgIdAttribute), false).Cast<ProgIdAttribute>().Any(p => p.Value == progId)));
+            }
 
             return obj;
         }

@@ -471,7 +471,7 @@ namespace AeccCustomDraw
                                             dscale / 2 + varOriginBand1.Y, 0.0);
 
                                         // Each marker is given a new, unsaved BlockTableRecord
-                                        // before Create. The spiral branch does not set one.
+                                        // before Create.
                                         acGPCirLineHM.BlockTableRecord = new BlockTableRecord();
                                         acGPCirLineHM.Create(wd);
                                     }
@@ -683,18 +683,18 @@ namespace AeccCustomDraw
                         // below only set the diagram height.
                         clothoidParam = pCurveSpiral.A;
                         radiusStart = pCurveSpiral.RadiusIn;
-                        // A radius whose "0.000" formatted text contains '#' is treated as zero,
-                        // and that end is taken as the straight end. nSpiralflag 0 means the
-                        // curved end is the end radius, and 1 means it is the start radius. If
-                        // neither radius contains '#', the flag stays 0.
-                        if (string.Format("{0:0.000}", radiusStart).IndexOf("#") >= 0)
+                        // An infinite radius is treated as zero, and that end is taken as the
+                        // straight end. nSpiralflag 0 means the curved end is the end radius, and
+                        // 1 means it is the start radius. If neither radius is infinite, the flag
+                        // stays 0.
+                        if (double.IsInfinity(radiusStart))
                         {
                             radiusStart = 0.0;
                             nSpiralflag = 0;
                         }
 
                         radiusEnd = pCurveSpiral.RadiusOut;
-                        if (string.Format("{0:0.000}", radiusEnd).IndexOf("#") >= 0)
+                        if (double.IsInfinity(radiusEnd))
                         {
                             radiusEnd = 0.0;
                             nSpiralflag = 1;
@@ -758,14 +758,13 @@ namespace AeccCustomDraw
                                     // When the spiral is clipped, the cut end's height is set in
                                     // proportion to how far the window reaches into the spiral.
                                     // For example, a cut at 40% of the spiral's length takes 0.4
-                                    // of the full expression. This expression includes dscale / 2
-                                    // and leaves out the origin Y.
-                                    ep = new Point3d(ep.X, (dscale / 2 + 1000 * maxRadius / R) * (dEnd - dCurveStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, ep.Z);
+                                    // of the curvature offset above the middle line.
+                                    ep = new Point3d(ep.X, dscale / 2 + 1000 * maxRadius / R * (dEnd - dCurveStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, ep.Z);
                                 }
                                 else
                                 {
                                     ep = new Point3d(ep.X, dscale / 2 + varOriginBand1.Y, ep.Z);
-                                    dp = new Point3d(dp.X, (dscale / 2 + 1000 * maxRadius / R) * (dCurveEnd - dEnd) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, dp.Z);
+                                    dp = new Point3d(dp.X, dscale / 2 + 1000 * maxRadius / R * (dCurveEnd - dEnd) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, dp.Z);
                                 }
                             }
                             bSet = true;
@@ -813,6 +812,7 @@ namespace AeccCustomDraw
                                         acGPCirLineHM.Outpos = new Point3d(dCurveStart - dStart + varOriginBand1.X,
                                             dscale / 2 + varOriginBand1.Y, 0.0);
 
+                                        acGPCirLineHM.BlockTableRecord = new BlockTableRecord();
                                         acGPCirLineHM.Create(wd);
 
                                     }
@@ -826,13 +826,13 @@ namespace AeccCustomDraw
                             ep = new Point3d(dp.X + dCurveEnd - dStart, ep.Y, ep.Z);
                             if (nSpiralflag == 0)
                             {
-                                dp = new Point3d(dp.X, (dscale / 2 + 1000 * maxRadius / R) * (dStart - dCurveStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, dp.Z);
+                                dp = new Point3d(dp.X, dscale / 2 + 1000 * maxRadius / R * (dStart - dCurveStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, dp.Z);
                                 ep = new Point3d(ep.X, dscale / 2 + 1000 * maxRadius / R + varOriginBand1.Y, ep.Z);
                             }
                             else
                             {
                                 ep = new Point3d(ep.X, dscale / 2 + varOriginBand1.Y, ep.Z);
-                                dp = new Point3d(dp.X, (dscale / 2 + 1000 * maxRadius / R) * (dCurveEnd - dStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, dp.Z);
+                                dp = new Point3d(dp.X, dscale / 2 + 1000 * maxRadius / R * (dCurveEnd - dStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, dp.Z);
                             }
                         }
                         else if (dStart > dCurveStart && dStart < dCurveEnd)
@@ -842,13 +842,13 @@ namespace AeccCustomDraw
                             ep = new Point3d(dp.X + dEnd - dStart, ep.Y, ep.Z);
                             if (nSpiralflag == 0)
                             {
-                                dp = new Point3d(dp.X, (dscale / 2 + 1000 * maxRadius / R) * (dStart - dCurveStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, dp.Z);
-                                ep = new Point3d(ep.X, (dscale / 2 + 1000 * maxRadius / R) * (dEnd - dCurveStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, ep.Z);
+                                dp = new Point3d(dp.X, dscale / 2 + 1000 * maxRadius / R * (dStart - dCurveStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, dp.Z);
+                                ep = new Point3d(ep.X, dscale / 2 + 1000 * maxRadius / R * (dEnd - dCurveStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, ep.Z);
                             }
                             else
                             {
-                                ep = new Point3d(ep.X, (dscale / 2 + 1000 * maxRadius / R) * (dCurveEnd - dEnd) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, ep.Z);
-                                dp = new Point3d(dp.X, (dscale / 2 + 1000 * maxRadius / R) * (dCurveEnd - dStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, dp.Z);
+                                ep = new Point3d(ep.X, dscale / 2 + 1000 * maxRadius / R * (dCurveEnd - dEnd) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, ep.Z);
+                                dp = new Point3d(dp.X, dscale / 2 + 1000 * maxRadius / R * (dCurveEnd - dStart) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, dp.Z);
                             }
                         }
                         else
@@ -894,6 +894,7 @@ namespace AeccCustomDraw
                                     acGPCirLineHM.Outpos = new Point3d(dCurveEnd - dStart + varOriginBand1.X,
                                         dscale / 2 + varOriginBand1.Y, 0);
 
+                                    acGPCirLineHM.BlockTableRecord = new BlockTableRecord();
                                     acGPCirLineHM.Create(wd);
 
                                 }
@@ -918,6 +919,7 @@ namespace AeccCustomDraw
                                     acGPCirLineHM.Outpos = new Point3d(dCurveEnd - dStart + varOriginBand1.X,
                                         dscale / 2 + varOriginBand1.Y, 0);
 
+                                    acGPCirLineHM.BlockTableRecord = new BlockTableRecord();
                                     acGPCirLineHM.Create(wd);
                                 }
                             }

@@ -64,13 +64,12 @@ namespace AeccCustomDraw
             int titlecolor;
             double titletextheight;
             string titletextform;
-            // In the Is2009 branch, X comes from the view's position at dStaMin. The new point is
-            // built from (sx, origin.X, origin.Y), so the old X becomes the new Y.
+            // In the Is2009 branch, X comes from the view's position at dStaMin; Y and Z stay.
             if (Is2009)
             {
                 object GP = null;
                 profileView.FindXYAtStationAndElevation(dStaMin, 0, out double sx, out double bhhb, out GP);
-                origin = new Autodesk.AutoCAD.Geometry.Point3d(sx, origin.X, origin.Y);
+                origin = new Autodesk.AutoCAD.Geometry.Point3d(sx, origin.Y, origin.Z);
             }
             else
                 acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref origin, wd, 7);
@@ -427,20 +426,20 @@ namespace AeccCustomDraw
                         dLength = pValidSpiral.Length;
                         dA = pValidSpiral.A;
                         dRadusIn = pValidSpiral.RadiusIn;
-                        // A radius that formats with a '#' is treated as infinite, which is the
+                        // An infinite radius marks the
                         // tangent end of the spiral. spadradius records which end: 0 means
                         // RadiusIn is infinite, so the spiral rises from the baseline, and 1 means
                         // RadiusOut is infinite, so it falls back to the baseline.
-                        if (string.Format("{0:0.000}", dRadusIn).IndexOf("#") >= 0)
+                        if (double.IsInfinity(dRadusIn))
                         {
                             dRadusIn = 0;
                             // This assignment keeps spadradius at its default of 0. When neither
-                            // end formats with '#', the spiral is still treated as starting on the
+                            // end is infinite, the spiral is still treated as starting on the
                             // baseline.
                             spadradius = 0;
                         }
                         dRadusOut = pValidSpiral.RadiusOut;
-                        if (string.Format("{0:0.000}", dRadusOut).IndexOf("#") >= 0)
+                        if (double.IsInfinity(dRadusOut))
                         {
                             dRadusOut = 0;
                             spadradius = 1;
@@ -490,19 +489,17 @@ namespace AeccCustomDraw
                                 {
                                     linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, bandheight / 2 + origin.Y, linestart.Z);
                                     // For a spiral cut at dStaMax, the end height is scaled by the
-                                    // visible fraction (dStaMax - start) / (end - start). The
-                                    // factor multiplies (bandheight / 2 + offset) as a whole,
-                                    // including the half-height base. Example: bandheight 20,
-                                    // offset 8, half visible gives 0.5 * 18 = 9 above origin.Y,
-                                    // not 10 + 4.
-                                    lineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, (bandheight / 2 + 1000 * iratio / dRadus) * (dStaMax - dCurStaStart) / (dCurStaEnd - dCurStaStart) + origin.Y, lineend.Z);
+                                    // visible fraction (dStaMax - start) / (end - start), which
+                                    // scales the offset above the baseline. Example: bandheight 20,
+                                    // offset 8, half visible gives 10 + 4 above origin.Y.
+                                    lineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, bandheight / 2 + 1000 * iratio / dRadus * (dStaMax - dCurStaStart) / (dCurStaEnd - dCurStaStart) + origin.Y, lineend.Z);
                                 }
                                 else
                                 {
                                     lineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, bandheight / 2 + origin.Y, lineend.Z);
                                     // In the falling case, the remaining fraction (end - dStaMax)
                                     // / length scales the start height.
-                                    linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, (bandheight / 2 + 1000 * iratio / dRadus) * (dCurStaEnd - dStaMax) / (dCurStaEnd - dCurStaStart) + origin.Y, linestart.Z);
+                                    linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, bandheight / 2 + 1000 * iratio / dRadus * (dCurStaEnd - dStaMax) / (dCurStaEnd - dCurStaStart) + origin.Y, linestart.Z);
                                 }
                             }
                             bdraw = true;
@@ -516,13 +513,13 @@ namespace AeccCustomDraw
                             {
                                 // When only the spiral's end is in view, the start height uses the
                                 // fraction already travelled at dStaMin.
-                                linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, (bandheight / 2 + 1000 * iratio / dRadus) * (dStaMin - dCurStaStart) / (dCurStaEnd - dCurStaStart) + origin.Y, linestart.Z);
+                                linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, bandheight / 2 + 1000 * iratio / dRadus * (dStaMin - dCurStaStart) / (dCurStaEnd - dCurStaStart) + origin.Y, linestart.Z);
                                 lineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, (bandheight / 2 + 1000 * iratio / dRadus) + origin.Y, lineend.Z);
                             }
                             else
                             {
                                 lineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, bandheight / 2 + origin.Y, lineend.Z);
-                                linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, (bandheight / 2 + 1000 * iratio / dRadus) * (dCurStaEnd - dStaMin) / (dCurStaEnd - dCurStaStart) + origin.Y, linestart.Z);
+                                linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, bandheight / 2 + 1000 * iratio / dRadus * (dCurStaEnd - dStaMin) / (dCurStaEnd - dCurStaStart) + origin.Y, linestart.Z);
                             }
                         }
                         else if (dStaMin > dCurStaStart && dStaMin < dCurStaEnd)
@@ -532,13 +529,13 @@ namespace AeccCustomDraw
                             lineend = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X + dStaMax - dStaMin, lineend.Y, lineend.Z);
                             if (spadradius == 0)
                             {
-                                linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, (bandheight / 2 + 1000 * iratio / dRadus) * (dStaMin - dCurStaStart) / (dCurStaEnd - dCurStaStart) + origin.Y, linestart.Z);
-                                lineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, (bandheight / 2 + 1000 * iratio / dRadus) * (dStaMax - dCurStaStart) / (dCurStaEnd - dCurStaStart) + origin.Y, lineend.Z);
+                                linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, bandheight / 2 + 1000 * iratio / dRadus * (dStaMin - dCurStaStart) / (dCurStaEnd - dCurStaStart) + origin.Y, linestart.Z);
+                                lineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, bandheight / 2 + 1000 * iratio / dRadus * (dStaMax - dCurStaStart) / (dCurStaEnd - dCurStaStart) + origin.Y, lineend.Z);
                             }
                             else
                             {
-                                lineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, (bandheight / 2 + 1000 * iratio / dRadus) * (dCurStaEnd - dStaMax) / (dCurStaEnd - dCurStaStart) + origin.Y, lineend.Z);
-                                linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, (bandheight / 2 + 1000 * iratio / dRadus) * (dCurStaEnd - dStaMin) / (dCurStaEnd - dCurStaStart) + origin.Y, linestart.Z);
+                                lineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, bandheight / 2 + 1000 * iratio / dRadus * (dCurStaEnd - dStaMax) / (dCurStaEnd - dCurStaStart) + origin.Y, lineend.Z);
+                                linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, bandheight / 2 + 1000 * iratio / dRadus * (dCurStaEnd - dStaMin) / (dCurStaEnd - dCurStaStart) + origin.Y, linestart.Z);
                             }
                         }
                         else

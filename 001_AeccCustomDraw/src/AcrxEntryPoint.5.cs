@@ -518,13 +518,12 @@ namespace AeccCustomDraw
 
                         ldbA = hsa.A;
                         ldbRI = hsa.RadiusIn;
-                        // This is a "#" check on the three-decimal text of the radius. When it
-                        // matches, that end is treated as having zero radius (the tangent side),
+                        // An infinite radius marks the tangent side; that end is treated as having zero radius,
                         // and iType records which end. iType 0 means RadiusIn is the tangent side,
                         // so the spiral rises from the baseline to R at its end. iType 1 means the
                         // curve is at the start and it falls back to the baseline.
                         string num = $"{ldbRI:0.000}";
-                        if (num.IndexOf("#") >= 0)
+                        if (double.IsInfinity(ldbRI))
                         {
                             ldbRI = 0;
                             iType = 0;
@@ -532,7 +531,7 @@ namespace AeccCustomDraw
 
                         ldbRO = hsa.RadiusOut;
                         num = $"{ldbRO:0.000}";
-                        if (num.IndexOf("#") >= 0)
+                        if (double.IsInfinity(ldbRO))
                         {
                             ldbRO = 0;
                             iType = 1;
@@ -585,14 +584,13 @@ namespace AeccCustomDraw
                                     // The spiral is cut at k, and Y is scaled by the fraction of
                                     // its length inside the view. For example, if a 100-long
                                     // spiral has 40 units past k, then (k - start) / length = 0.6.
-                                    // This product scales l / 2 together with the offset, not just
-                                    // the offset, and it adds m.Y afterwards.
-                                    pEnd1 = new Point3d(pEnd1.X, (l / 2 + 1000 * dmScale / ldbR) * (k - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
+                                    // This product scales the offset above the baseline l / 2.
+                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR * (k - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
                                 }
                                 else
                                 {
                                     pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
-                                    pStart1 = new Point3d(pStart1.X, (l / 2 + 1000 * dmScale / ldbR) * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
                                 }
 
                             }
@@ -606,13 +604,13 @@ namespace AeccCustomDraw
                             pEnd1 = new Point3d(pStart1.X + dmStationEnd - j, pEnd1.Y, pEnd1.Z);
                             if (iType == 0)
                             {
-                                pStart1 = new Point3d(pStart1.X, (l / 2 + 1000 * dmScale / ldbR) * (j - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR * (j - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
                                 pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pEnd1.Z);
                             }
                             else
                             {
                                 pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
-                                pStart1 = new Point3d(pStart1.X, (l / 2 + 1000 * dmScale / ldbR) * (dmStationEnd - j) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - j) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
                             }
                         }
                         else if (j > dmStationStart && j < dmStationEnd)
@@ -624,13 +622,13 @@ namespace AeccCustomDraw
                             {
                                 // The spiral spans the view, so both ends are interpolated
                                 // linearly along its length at j and k.
-                                pStart1 = new Point3d(pStart1.X, (l / 2 + 1000 * dmScale / ldbR) * (j - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
-                                pEnd1 = new Point3d(pEnd1.X, (l / 2 + 1000 * dmScale / ldbR) * (k - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
+                                pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR * (j - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR * (k - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
                             }
                             else
                             {
-                                pEnd1 = new Point3d(pEnd1.X, (l / 2 + 1000 * dmScale / ldbR) * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
-                                pStart1 = new Point3d(pStart1.X, (l / 2 + 1000 * dmScale / ldbR) * (dmStationEnd - j) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
+                                pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - j) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
                             }
 
                         }

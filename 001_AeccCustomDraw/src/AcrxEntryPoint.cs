@@ -540,6 +540,7 @@ namespace AeccCustomDraw
                 if (i == 0)
                 {
                     dbstr = string.Format(acrxEntryPoint.dbstrForm, 0.0);
+                    oldsta = sta;
                 }
                 else
                 {

@@ -6,7 +6,7 @@ using Autodesk.AutoCAD.Runtime;
 
 namespace AeccCustomDraw.Common
 {
-    public class CADCommon
+    public partial class CADCommon
     {
         const string StyleNameStandard = "Standard";
 
