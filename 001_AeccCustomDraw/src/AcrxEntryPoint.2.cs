@@ -13,12 +13,9 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Colors;
 using Autodesk.AutoCAD.Interop;    // For AutoCAD COM Interop calls
 using Autodesk.AutoCAD.Interop.Common;
-using Autodesk.AutoCAD.Windows;
 using Autodesk.AutoCAD.GraphicsInterface;
 using Autodesk.AECC.Interop.Land;
 using Autodesk.AECC.Interop.UiLand;
-using Autodesk.AutoCAD.PlottingServices;
-using Autodesk.Aec.Geometry;
 
 namespace AeccCustomDraw
 {

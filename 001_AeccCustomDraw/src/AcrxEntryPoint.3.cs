@@ -359,21 +359,21 @@ namespace AeccCustomDraw
                                 {
                                     aftEnt = entities.EntityAtId(endEntType);
                                 }
-                                var bstartType = AeccAlignmentEntityType.aeccArc;
-                                var bendType = AeccAlignmentEntityType.aeccArc;
+                                var bstartType1 = AeccAlignmentEntityType.aeccArc;
+                                var bendType1 = AeccAlignmentEntityType.aeccArc;
                                 if (preEnt is not null)
                                 {
-                                    bstartType = preEnt.Type;
+                                    bstartType1 = preEnt.Type;
                                 }
                                 if (aftEnt is not null)
                                 {
-                                    bendType = aftEnt.Type;
+                                    bendType1 = aftEnt.Type;
                                 }
                                 // The vertical tick is left out when either neighbor is a free
                                 // spiral, because the spiral's sloped line already joins the
                                 // middle line to the curvature offset.
-                                if (bstartType != AeccAlignmentEntityType.aeccSpiral &&
-                                    bendType != AeccAlignmentEntityType.aeccSpiral)
+                                if (bstartType1 != AeccAlignmentEntityType.aeccSpiral &&
+                                    bendType1 != AeccAlignmentEntityType.aeccSpiral)
                                 {
 
                                     Line curveLine = new Line(tsp, tep);
