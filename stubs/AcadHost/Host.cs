@@ -56,6 +56,7 @@ namespace AcadHost
         public static void Execute(string name)
         {
             var doc = Document;
+            if (name.Equals("REGEN", StringComparison.OrdinalIgnoreCase)) { Overrule.Regen(doc.Database).ForEach(d => Console.WriteLine(DrawingXml.Element(d))); return; }
             if (!commands.TryGetValue(name, out var methods))
             {
                 Console.WriteLine("Unknown command \"" + name.ToUpperInvariant() + "\".");

@@ -265,6 +265,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsLayout => Name.StartsWith("*");
         public ObjectId AppendEntity(Entity entity)
         {
+            if (Database == null) return ObjectId.Null; // a record outside any drawing gives its entities no id
             var id = Database.Register(entity);
             entity.OwnerId = ObjectId;
             if (string.IsNullOrEmpty(entity.Layer)) entity.Layer = "0";

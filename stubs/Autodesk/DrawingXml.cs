@@ -145,7 +145,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return new XDocument(root);
         }
 
-        private static XElement Element(object o)
+        public static XElement Element(object o)
         {
             var e = new XElement(o.GetType().Name);
             if (o is DBObject d && d.Database != null) e.SetAttributeValue("Handle", d.Handle.ToString());
