@@ -127,7 +127,7 @@ namespace AeccCustomDraw
         /// </summary>
         private void DrawCorrectionBand(IAeccProfileView pv, int nBandIndex, Point3d origin, bool Is2009, WorldDraw wd, int kind)
         {
-            BeginBand(pv, nBandIndex, "profiledata", Is2009, wd, ref origin, out double height, out double sta1, out double sta2,
+            BeginBand(pv, nBandIndex, kind == 2 ? "verticalgeometry" : "profiledata", Is2009, wd, ref origin, out double height, out double sta1, out double sta2,
                 out string layer, out int color, out IAeccProfile prof1, out IAeccProfile prof2);
             if (prof1 == null || prof2 == null)
             {

@@ -295,11 +295,9 @@ namespace AeccCustomDraw
                             {
                                 pEnd1 = new Point3d(pStart1.X + k - dmStationStart, pEnd1.Y, pEnd1.Z);
                             }
-                            // isdogline stays false in this branch. The horizontal offset line is
-                            // drawn only in the two partial-view branches below, and here the
-                            // arc's start and end ticks and the BC and EC labels are drawn
-                            // instead.
-                            isdogline = false;
+                            // Besides the offset line and the IP data below, this branch draws
+                            // the arc's start and end ticks and the BC and EC labels.
+                            isdogline = true;
                             en_Before = 0;
                             en_After = 0;
                             en_Before = hqa.EntityBefore;
