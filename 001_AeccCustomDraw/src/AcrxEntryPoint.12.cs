@@ -18,7 +18,7 @@ namespace AeccCustomDraw
             acrxEntryPoint.DrawVerticalGeometryBand(profileView, nBandIndex, varOriginBand, Is2009, wd, 0);
         }
 
-        /// <summary>JH vertical geometry band: as MLIT, plus a leader with the length and radius of each vertical curve.</summary>
+        /// <summary>JH vertical geometry band: as MLIT, plus the length and radius of each vertical curve.</summary>
         private static void drawjudansenkei1(AeccDisplayOrientation viewMode, IAeccProfileView profileView, int nBandIndex, Point3d varOriginBand, string titletxt, bool Is2009, WorldDraw wd, AcrxEntryPoint acrxEntryPoint)
         {
             acrxEntryPoint.DrawVerticalGeometryBand(profileView, nBandIndex, varOriginBand, Is2009, wd, 1);
@@ -181,8 +181,8 @@ namespace AeccCustomDraw
         /// then the second): each grade between PVIs is a line rising or falling across the middle of
         /// the band (level: on the middle line), with its grade in percent above and its length below;
         /// each PVI in view gets a line across the band and its station and elevation (kind 2: as a
-        /// station marker). Kind 1 adds, at each PVI with a vertical curve, a leader with the curve
-        /// length and the radius L / |g2 - g1|, lifted up over a crest.
+        /// station marker). Kind 1 adds, at each PVI with a vertical curve, its length and radius
+        /// L / |g2 - g1|, above the middle line over a crest and below it in a sag.
         /// </summary>
         private void DrawVerticalGeometryBand(IAeccProfileView pv, int nBandIndex, Point3d origin, bool Is2009, WorldDraw wd, int kind)
         {
@@ -245,11 +245,9 @@ namespace AeccCustomDraw
                     IAeccProfilePVI prev = pvis.Item(i - 1), next = pvis.Item(i + 1);
                     double g1 = (pvi.Elevation - prev.Elevation) / (pvi.Station - prev.Station);
                     double g2 = (next.Elevation - pvi.Elevation) / (next.Station - pvi.Station);
-                    CGPObjXChild leader = new CGPObjXChild { LayerName = layer, IneColor = (ushort)color, Position = new Point3d(x, 2 * q + origin.Y, 0),
-                        Length = 2 * q, TextHeight = bandtxtheight, IsLiftUp = g2 < g1 };
-                    leader.ShowString[0] = "VCL=" + string.Format(dbstrForm, pvi.CurveLength);
-                    leader.ShowString[1] = "R=" + string.Format(dbstrForm, pvi.CurveLength / Math.Abs(g2 - g1));
-                    leader.Create(wd);
+                    Point3d at = new Point3d(x + bandtxtheight * 0.5, 2 * q + origin.Y, 0);
+                    new CMText { LayerName = layer, Color = (ushort)color, Align = (byte)(g2 < g1 ? 7 : 1), TextHeight = bandtxtheight, Location = at,
+                        TextString = "VCL=" + string.Format(dbstrForm, pvi.CurveLength) + " R=" + string.Format(dbstrForm, pvi.CurveLength / Math.Abs(g2 - g1)) }.Create(wd);
                 }
             }
         }

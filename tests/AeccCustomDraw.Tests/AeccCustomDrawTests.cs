@@ -80,7 +80,7 @@ namespace AeccCustomDraw.Tests
             Assert.True(HasText(texts, "R=300.000", 175) && HasText(texts, "No.5+0.000", 100 + 9.75 * Math.Sqrt(3) / 2));
             // Vertical geometry: grades, vertical curve.
             Assert.True(HasText(texts, "3.000%", 100) && HasText(texts, "-2.000%", 300));
-            Assert.Contains(texts, t => t.Text == "VCL=80.000");
+            Assert.Contains(texts, t => t.Text == "VCL=80.000 R=1600.000");
             // Band frames and titles; the banner's scale triangle goes into the drawing.
             Assert.True(HasText(texts, "測点", -10));
             Assert.Equal(new[] { @"{\fStandard;1:1000}", @"{\fStandard;1:100}" }, Banner());
