@@ -146,6 +146,17 @@ namespace AeccCustomDraw.Tests
         }
 
         [Fact]
+        public void StationEquation_RenumbersTheStationsAfterIt()
+        {
+            var texts = Texts(Regen(Data("profileview.xml"), "<StationLabelSet ",
+                "<StationEquation RawStationBack=\"100\" StationAhead=\"200\" EquationType=\"Increasing\" /><StationLabelSet ",
+                "StationEnd=\"400\"", "StationEnd=\"500\""));
+            // Raw 100 shows as 200 (No.10), raw 120 as 220; the view end 500 is raw 400.
+            Assert.True(HasText(texts, "No.4", 80) && HasText(texts, "No.10", 100) && HasText(texts, "No.11", 120) && HasText(texts, "No.25", 400));
+            Assert.DoesNotContain(texts, t => t.Text == "No.5");
+        }
+
+        [Fact]
         public void FreeSpirals_RiseFallAndClipOnTheCurvature()
         {
             var drawn = Regen(Data("spirals.xml"));
