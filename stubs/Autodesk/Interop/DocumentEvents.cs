@@ -13,7 +13,5 @@ namespace Autodesk.AutoCAD.ApplicationServices
     {
         public event DocumentCollectionEventHandler DocumentCreated;
         public event DocumentCollectionEventHandler DocumentToBeDestroyed;
-        public void RaiseDocumentCreated(Document document) => DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(document));
-        public void RaiseDocumentToBeDestroyed(Document document) => DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(document));
     }
 }

@@ -41,7 +41,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public double PatternAngle { get; set; }
         public bool Associative { get; set; }
         public List<HatchLoop> Loops { get; set; } = new List<HatchLoop>();
-        public int NumberOfLoops => Loops.Count;
         public void SetHatchPattern(HatchPatternType patternType, string patternName)
         {
             PatternType = patternType;
