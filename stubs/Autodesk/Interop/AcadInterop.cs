@@ -32,6 +32,8 @@ namespace Autodesk.AutoCAD.Interop
         internal Document Document { get; }
         public string Name => Document.Name;
         public Common.AcadDatabase Database => new Common.AcadDatabase(Document.Database);
+        /// <summary>A command string sent to the host; the runner prints it after the command ends.</summary>
+        public void SendCommand(string command) => Document.SentCommands.Enqueue(command);
     }
 }
 
