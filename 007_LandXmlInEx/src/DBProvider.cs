@@ -4,8 +4,8 @@ using System;
 namespace LandXmlInEx
 {
     /// <summary>
-    /// Gives the working database's block table and model space, opened for read inside a
-    /// transaction the caller owns.
+    /// Gives the working database's block table, opened for read, and model space, opened for
+    /// write, inside a transaction the caller owns.
     /// </summary>
     public class DBProvider : IDisposable
     {
@@ -26,8 +26,8 @@ namespace LandXmlInEx
             Transaction = tr;
 
             bt = tr.GetObject(db.BlockTableId, OpenMode.ForRead) as BlockTable;
-            // Model space is opened ForRead, so callers must upgrade it before appending entities.
-            btr = tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForRead) as BlockTableRecord;
+            // Model space is opened ForWrite, as the cross-section builders append entities to it.
+            btr = tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForWrite) as BlockTableRecord;
         }
 
         /// <summary>

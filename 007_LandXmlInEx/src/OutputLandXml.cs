@@ -90,13 +90,12 @@ public class OutputLandXml
                         XNamespace xsi = "http://www.w3.org/2001/XMLSchema-instance";
                         XNamespace prefix = "http://www.landxml.org/schema/LandXML-1.2";
 
-                        // The date and time come from the local clock and culture, so their format
-                        // depends on the machine.
+                        // The date and time come from the local clock, written as xs:date and xs:time.
                         var xlm = new XElement(prefix + "LandXML",
                                 new XAttribute(XNamespace.Xmlns + "xsi", "http://www.w3.org/2001/XMLSchema-instance"),
                                 new XAttribute(xsi + "schemaLocation", "http://www.landxml.org/schema/LandXML-1.2 http://www.landxml.org/schema/LandXML-1.2/LandXML-1.2.xsd"),
-                                new XAttribute("date", DateTime.Now.ToString("d")),
-                                new XAttribute("time", DateTime.Now.ToString("T")),
+                                new XAttribute("date", DateTime.Now.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)),
+                                new XAttribute("time", DateTime.Now.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)),
                                 new XAttribute("version", "1.2"),
                                 new XAttribute("language", "Japanese"),
                                 new XAttribute("readOnly", "false"));

@@ -66,6 +66,7 @@ namespace LandXmlInEx.Builder
         /// </summary>
         public void Build(DBProvider provider, object alignmentName, object crossSectsName)
         {
+            var stas = this.stas.ToList(); this.stas.Clear();
             if (alignmentName is null)
             {
                 return;
@@ -142,10 +143,9 @@ namespace LandXmlInEx.Builder
                                         // placed position comes from the 2D alignment.
                                         p.Elevation = double.NaN;
                                         string ptGroupName = kv.Value.ToString("F6");
-                                        ptGroupName = SingletonBase<Stack>.Instance.GetUniquePointGroupName(ptGroupName);
                                         if (!SingletonBase<Stack>.Instance.CreatedPointGroups.ContainsKey(ptGroupName))
                                         {
-                                            SingletonBase<Stack>.Instance.CreatedPointGroups.Add(ptGroupName, pointGroups.Add(ptGroupName));
+                                            SingletonBase<Stack>.Instance.CreatedPointGroups.Add(ptGroupName, pointGroups.Add(SingletonBase<Stack>.Instance.GetUniquePointGroupName(ptGroupName)));
                                         }
 
                                         ObjectId pgId = SingletonBase<Stack>.Instance.CreatedPointGroups[ptGroupName];

@@ -85,6 +85,7 @@ namespace LandXmlInEx.Builder
             , Autodesk.AutoCAD.DatabaseServices.ObjectId profileId
             , Autodesk.AutoCAD.DatabaseServices.ObjectId sampleLineGroupId)
         {
+            var Items = this.Items.ToList(); this.Items.Clear();
             _ = Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument.CogoPoints;
 
             // A single point cannot form a line, so it is reported with its LandXML line number

@@ -48,8 +48,8 @@ namespace LandXmlInEx.Builder
             , Autodesk.AutoCAD.DatabaseServices.ObjectId sampleLineGroupId
             , string crossSectName)
         {
-            // The check uses sta as given, but the lookup below uses its absolute value. A
-            // negative station therefore needs both keys present.
+            var pnts = this.pnts.ToList(); this.pnts.Clear();
+            // The check and the lookup below use the same key, the station as given.
             if (!SingletonBase<Stack>.Instance.VectorsInSTA.ContainsKey(sta.ToString("F6")))
             {
                 return;
@@ -59,7 +59,7 @@ namespace LandXmlInEx.Builder
             // 左側の方向が逆のようだが、ここではそういう設定。
             var abssta = (sta < 0) ? Math.Abs(sta) : sta;
 
-            Models.VectorOfPoint vop = SingletonBase<Stack>.Instance.VectorsInSTA[abssta.ToString("F6")];
+            Models.VectorOfPoint vop = SingletonBase<Stack>.Instance.VectorsInSTA[sta.ToString("F6")];
             if (string.IsNullOrEmpty(crossSectsName))
             {
                 crossSectsName = "CrossSect";

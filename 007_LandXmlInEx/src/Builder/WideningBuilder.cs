@@ -106,7 +106,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
                         // 0, 3.5 and yields -3.5. Tokens that fail to parse become 0.0. With no
                         // 0.0, or with 0.0 as the smallest value, the index before it is out of
                         // range and this throws.
-                        var heightList = (crossSect as XElement).XPathEvaluate("./prefix:PntList2D", namespaceManager).ToString().Split(' ');
+                        var heightList = (crossSect as XElement).XPathEvaluate("string(./prefix:PntList2D)", namespaceManager).ToString().Split(' ');
 
                         var heightDoubleList = new List<Double>();
                         foreach (var height in heightList)
