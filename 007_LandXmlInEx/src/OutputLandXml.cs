@@ -1,4 +1,3 @@
-using Autodesk.AutoCAD.ColorSystem;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Runtime;
 using System;

@@ -18,7 +18,6 @@ using ObjectId = Autodesk.AutoCAD.DatabaseServices.ObjectId;
 using Legacy.WPF;
 using LandXmlInEx.Models;
 using Autodesk.AutoCAD.Colors;
-using Autodesk.AutoCAD.DatabaseServices.Filters;
 
 #pragma warning disable 1591, 618
 

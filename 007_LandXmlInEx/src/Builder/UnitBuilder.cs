@@ -2,7 +2,6 @@ using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.Civil;
 using Autodesk.Civil.ApplicationServices;
 using Autodesk.Civil.Settings;
-using Autodesk.Civil.Settings.ConstantNames;
 using System;
 using TypedValue = Autodesk.AutoCAD.DatabaseServices.TypedValue;
 

@@ -1,0 +1,39 @@
+using Autodesk.AutoCAD.ApplicationServices;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.EditorInput;
+using Autodesk.AutoCAD.Runtime;
+using LandXmlInEx.GeneralImport;
+using System.IO;
+
+namespace LandXmlInEx.Import
+{
+    /// <summary>
+    /// The command: picks the file (and one alignment of several), has the host import the
+    /// geometry, then runs the builders on the file.
+    /// </summary>
+    public class LandXmlImporter
+    {
+        [CommandMethod("AeccJpLandXMLIn")]
+        public void LandXmlIn()
+        {
+            var doc = Application.DocumentManager.MdiActiveDocument;
+            var res = doc.Editor.GetString(new PromptStringOptions("\nLandXMLファイル: ") { AllowSpaces = true });
+            if (res.Status != PromptStatus.OK || !File.Exists(res.StringResult))
+            {
+                return;
+            }
+            string file = res.StringResult;
+            var output = new OutputLandXml();
+            if (output.IsMultiLine(file))
+            {
+                if (!output.Execute(file))
+                {
+                    return;
+                }
+                file = Path.Combine(Path.GetTempPath(), "newlandxml.xml");
+            }
+            doc.SendStringToExecute($"_.LandXMLIn \"{file}\"\n", true, false, false);
+            Importer.Import(file);
+        }
+    }
+}
