@@ -57,7 +57,7 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     /// <summary>A stretch of an offset alignment with its own offset from the parent.</summary>
-    public class AlignmentRegion
+    public partial class AlignmentRegion
     {
         public double StartStation { get; set; }
         public double EndStation { get; set; }
@@ -67,7 +67,7 @@ namespace Autodesk.Civil.DatabaseServices
     public class AlignmentRegionCollection : List<AlignmentRegion> { }
 
     /// <summary>A view of an offset alignment's data, which the alignment itself keeps.</summary>
-    public class OffsetAlignmentInfo
+    public partial class OffsetAlignmentInfo
     {
         private readonly Alignment _align;
         internal OffsetAlignmentInfo(Alignment align) { _align = align; }
