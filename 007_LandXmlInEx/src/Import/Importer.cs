@@ -67,14 +67,17 @@ namespace LandXmlInEx.GeneralImport
 
                     var superElevations = all(ali, "./prefix:Superelevation");
                     var slopeList = all(ali, "./prefix:Feature[@name='SlopeList']");
-                    SuperElevationBuilder.Instance.SetAlignInfo(new List<object> { ali }, ns);
-                    if (superElevations.Count > 0)
+                    if (superElevations.Count > 0 || slopeList.Count > 0)
                     {
-                        SuperElevationBuilder.Instance.Build(provider, id, superElevations, ns);
-                    }
-                    else if (slopeList.Count > 0)
-                    {
-                        SuperElevationBuilder.Instance.Build(provider, id, slopeList, all(ali, "./prefix:CoordGeom"), ns);
+                        SuperElevationBuilder.Instance.SetAlignInfo(new List<object> { ali }, ns);
+                        if (superElevations.Count > 0)
+                        {
+                            SuperElevationBuilder.Instance.Build(provider, id, superElevations, ns);
+                        }
+                        else
+                        {
+                            SuperElevationBuilder.Instance.Build(provider, id, slopeList, all(ali, "./prefix:CoordGeom"), ns);
+                        }
                     }
 
                     var offsetAlignmentIds = new List<ObjectId>();

@@ -1,0 +1,185 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
+using System.Windows.Forms;
+using System.Xml.Linq;
+using AcadHost;
+using Autodesk.Aec.PropertyData.DatabaseServices;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.Geometry;
+using Autodesk.Civil;
+using Autodesk.Civil.ApplicationServices;
+using Autodesk.Civil.DatabaseServices;
+using Autodesk.Civil.Settings;
+using Autodesk.Gis.Map.ObjectData;
+using LandXmlInEx;
+using LandXmlInEx.Builder;
+using LandXmlInEx.Import;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace LandXmlInEx.Tests
+{
+    public class LandXmlInExTests
+    {
+        private static readonly string Data = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data");
+
+        /// <summary>Opens the drawing holding L1 and L2 and runs the command on the file; returns the printed output.</summary>
+        private static string Import(string file, Action<DataSelectForm> pick = null)
+        {
+            Host.Open(Path.Combine(Data, "road-drawing.xml"));
+            Host.Load(typeof(LandXmlImporter).Assembly);
+            var timer = new Timer { Interval = 50 };
+            timer.Tick += (s, e) =>
+            {
+                var form = Application.OpenForms.OfType<DataSelectForm>().FirstOrDefault();
+                if (form == null) return;
+                timer.Stop();
+                pick(form);
+            };
+            if (pick != null) timer.Start();
+            var old = Console.Out;
+            var sw = new StringWriter();
+            Console.SetOut(sw);
+            try { Host.Run(new[] { "AeccJpLandXMLIn", Path.Combine(Data, file) }); } finally { Console.SetOut(old); timer.Dispose(); }
+            return sw.ToString();
+        }
+
+        private static Database Db => Host.Document.Database;
+        private static T[] All<T>() => Db.Objects.OfType<T>().ToArray();
+        private static Alignment Align(string name) => All<Alignment>().Single(a => a.Name == name);
+
+        [Fact]
+        public void Import_SetsDrawingSettingsAlignmentDataAndSuperelevation()
+        {
+            var output = Import("road.xml");
+            Assert.DoesNotContain("Exception", output);
+            Assert.Contains("Command: _.LandXMLIn \"" + Path.Combine(Data, "road.xml") + "\"", output);
+
+            var s = CivilApplication.ActiveDocument.Settings.DrawingSettings;
+            Assert.Equal((AreaUnitType.SquareMeter, LinearUnitType.Meter, VolumeUnitType.CubicMeter, PressureUnitType.HPA, AngleFormatType.Decimal),
+                (s.AreaUnit, s.DistanceUnit, s.VolumeUnit, s.PressureUnit, s.DirectionFormat));
+            Assert.Equal("JGD2011-09", s.UnitZoneSettings.CoordinateSystemCode);
+            Assert.Equal(("山田", "試験建設", true), (s.LandXMLCreator, s.LandXMLCompany, s.LandXMLWriteIdentificationElements));
+            Assert.Equal("TestCAD", new DatabaseSummaryInfoBuilder(Db.SummaryInfo).CustomPropertyTable["Application.name"]);
+
+            var l1 = Align("L1");
+            Assert.Contains("プロジェクト名 = 試験道路\r\n事業段階 = 詳細設計\r\n適用基準 = 道路構造令\r\n鉛直原子 = T.P.", l1.Description);
+            Assert.Contains("規格・等級 = 第3種第2級\r\n設計交通量 = 4000", l1.Description);
+            Assert.Equal((0.0, 60.0), (l1.DesignSpeeds[0].Station, l1.DesignSpeeds[0].Value));
+            Assert.Equal("", Align("L2").Description);
+
+            // Begin/end alignment, end normal crown, level crown, full super, level crown, begin normal crown;
+            // the reverse crowns on the straight runoff are filtered out.
+            var stations = l1.SuperelevationCurves.SelectMany(c => c.CriticalStations).ToList();
+            Assert.Equal(new double[] { 0, 25, 30, 40, 80, 90, 95, 120 }, stations.Select(c => c.Station));
+            var full = stations.Single(c => c.Station == 40);
+            Assert.Equal(SuperelevationCriticalStationType.BeginFullSuper, full.StationType);
+            Assert.Equal((0.06, -0.06), (full.GetSlope(SuperelevationCrossSegmentType.LeftOutLane), full.GetSlope(SuperelevationCrossSegmentType.RightOutLane)));
+        }
+
+        [Fact]
+        public void Import_MakesWideningOffsetAlignment()
+        {
+            Import("road.xml");
+            var offset = Align("Offset_Alignment-中央");
+            Assert.Equal(Align("L1").ObjectId, offset.OffsetAlignmentInfo.ParentAlignmentId);
+            Assert.Equal("拡幅タイプ=1", offset.Description);
+            var regions = offset.OffsetAlignmentInfo.Regions;
+            Assert.Equal(new[] { (0.0, 20.0), (20.0, 60.0), (60.0, 120.0) }, regions.Select(r => (r.StartStation, Math.Round(r.EndStation, 6))));
+            var widened = regions[1];
+            Assert.Equal(0.5, widened.Offset, 6);
+            Assert.Equal((10.0, 10.0, TransitionType.Linear, TransitionType.Linear),
+                (widened.EntryTransition.TransitionDescription.Length, widened.ExitTransition.TransitionDescription.Length, widened.EntryTransition.TransitionType, widened.ExitTransition.TransitionType));
+            Assert.Equal(10.0, regions[0].ExitTransition.TransitionDescription.EndStation);
+
+            var set = All<PropertySet>().Single(p => p.Owner == offset.ObjectId);
+            Assert.Equal("LandXMLの属性 [Widening]", set.PropertySetDefinitionName);
+            Assert.Equal("1", set.Values.Single(v => v.Name == "[Alignment::WideningType]").Value);
+        }
+
+        [Fact]
+        public void Import_BuildsSiteStationPointsAndCrossSections()
+        {
+            Import("road.xml");
+            var site = All<Site>().Single();
+            Assert.Equal(("CS1", "事業段階 = 詳細設計\r\n参照縦断線形 = "), (site.Name, site.Description));
+
+            // One point and one group per station; the group takes that point by number.
+            var points = All<CogoPoint>();
+            foreach (var sta in new[] { 20, 60 })
+            {
+                var point = points.Single(p => p.PointName == $"sta{sta}_cl");
+                var group = All<PointGroup>().Single(g => g.Name == $"{sta}.000000");
+                Assert.Equal(point.PointNumber.ToString(), group.IncludeNumbers);
+            }
+            Assert.Equal(2, All<PointGroup>().Length);
+            var l = points.Single(p => p.PointName == "CS1_60.000000_道路面_計画_L");
+            Assert.Equal((10.88, -4.0), (l.Elevation, Math.Round(l.Location.DistanceTo(Align("L1").GetPointAtDist(60)), 9) * -1));
+            Assert.Equal(8, points.Length);
+
+            // Each section's 3D polyline holds that section's points only, with its object data.
+            var tables = HostMapApplicationServices.Application.ActiveProject.ODTables;
+            var table = tables[tables.GetTableNames()[0]];
+            foreach (var layer in new[] { "CS1_地盤_現況", "CS1_道路面_計画" })
+            {
+                var lines = All<Polyline3d>().Where(p => p.Layer == layer).ToArray();
+                Assert.Equal(2, lines.Length);
+                Assert.All(lines, p => Assert.Equal(3, p.Vertices.Count));
+                var stas = lines.Select(p => table.GetObjectTableRecords(0, p.ObjectId, Autodesk.Gis.Map.Constants.OpenMode.OpenForRead, true)[0])
+                    .Select(r => (r[0].StrValue, r[1].DoubleValue));
+                Assert.Equal(new[] { ("CS1", 20.0), ("CS1", 60.0) }, stas);
+            }
+            Assert.Equal(10.88, All<Polyline3d>().Single(p => p.Layer == "CS1_道路面_計画" && p.Vertices[0].Position.Z > 10).Vertices[0].Position.Z);
+
+            var samples = All<SampleLine>();
+            Assert.Equal(new[] { ("No.1", 20.0), ("No.2", 60.0) }, samples.Select(x => (x.Name, Math.Round(x.Station, 6))));
+        }
+
+        [Fact]
+        public void Extract_KeepsOnlyTheChosenAlignment()
+        {
+            Import("two.xml", form =>
+            {
+                ((ListBox)form.Controls.Find("lineListBox", true)[0]).SelectedItem = "L2";
+                ((Button)form.Controls.Find("okButton", true)[0]).PerformClick();
+            });
+            var extract = XDocument.Load(Path.Combine(Path.GetTempPath(), "newlandxml.xml"));
+            XNamespace ns = "http://www.landxml.org/schema/LandXML-1.2";
+            Assert.Equal(new[] { "L2" }, extract.Descendants(ns + "Alignment").Select(a => (string)a.Attribute("name")));
+            Assert.Matches(new Regex(@"^\d{4}-\d{2}-\d{2}$"), (string)extract.Root.Attribute("date"));
+            Assert.Matches(new Regex(@"^\d{2}:\d{2}:\d{2}$"), (string)extract.Root.Attribute("time"));
+            Assert.Equal(40.0, Align("L2").DesignSpeeds[0].Value);
+            Assert.Equal(0, Align("L1").DesignSpeeds.Count);
+        }
+
+        [Fact]
+        public void Extract_CancelEndsTheCommand()
+        {
+            var output = Import("two.xml", form => ((Button)form.Controls.Find("cancelButton", true)[0]).PerformClick());
+            Assert.DoesNotContain("LandXMLIn", output);
+            Assert.Equal("", Align("L1").Description + Align("L2").Description);
+        }
+
+        [Fact]
+        public void CgPoint_RepeatedStationSharesOneGroup()
+        {
+            Host.Open(Path.Combine(Data, "road-drawing.xml"));
+            Stack.Instance.Initialize();
+            var sta = new XAttribute("sta", "20");
+            CgPointBuilder.Instance.AddSta(sta);
+            CgPointBuilder.Instance.AddSta(sta);
+            using (var tr = Db.TransactionManager.StartTransaction())
+            using (var provider = new DBProvider(tr))
+            {
+                CgPointBuilder.Instance.Build(provider, new XAttribute("name", "L1"), null);
+                tr.Commit();
+            }
+            var group = Assert.Single(Stack.Instance.PointNumbersInPointGroup);
+            Assert.Equal(2, group.Value.Count);
+            Assert.Equal(new[] { "sta20_cl", "sta20_cl(2)" }, All<CogoPoint>().Select(p => p.PointName));
+        }
+    }
+}
