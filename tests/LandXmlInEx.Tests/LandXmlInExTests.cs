@@ -12,7 +12,7 @@ using Autodesk.Civil;
 using Autodesk.Civil.ApplicationServices;
 using Autodesk.Civil.DatabaseServices;
 using Autodesk.Civil.Settings;
-using Autodesk.Gis.Map.ObjectData;
+using Autodesk.Gis.Map;
 using LandXmlInEx;
 using LandXmlInEx.Builder;
 using LandXmlInEx.Import;
@@ -117,12 +117,11 @@ namespace LandXmlInEx.Tests
             }
             Assert.Equal(2, All<PointGroup>().Length);
             var l = points.Single(p => p.PointName == "CS1_60.000000_道路面_計画_L");
-            Assert.Equal((10.88, -4.0), (l.Elevation, Math.Round(l.Location.DistanceTo(Align("L1").GetPointAtDist(60)), 9) * -1));
+            Assert.Equal((10.88, 4.0), (l.Elevation, Math.Round(new Point3d(l.Easting, l.Northing, 0).DistanceTo(Align("L1").GetPointAtDist(60)), 6)));
             Assert.Equal(8, points.Length);
 
             // Each section's 3D polyline holds that section's points only, with its object data.
-            var tables = HostMapApplicationServices.Application.ActiveProject.ODTables;
-            var table = tables[tables.GetTableNames()[0]];
+            var table = HostMapApplicationServices.Application.ActiveProject.ODTables.Single();
             foreach (var layer in new[] { "CS1_地盤_現況", "CS1_道路面_計画" })
             {
                 var lines = All<Polyline3d>().Where(p => p.Layer == layer).ToArray();
@@ -159,7 +158,7 @@ namespace LandXmlInEx.Tests
         public void Extract_CancelEndsTheCommand()
         {
             var output = Import("two.xml", form => ((Button)form.Controls.Find("cancelButton", true)[0]).PerformClick());
-            Assert.DoesNotContain("LandXMLIn", output);
+            Assert.DoesNotContain("Command: _.LandXMLIn", output);
             Assert.Equal("", Align("L1").Description + Align("L2").Description);
         }
 

@@ -3,7 +3,6 @@ using Autodesk.Civil;
 using Autodesk.Civil.ApplicationServices;
 using Autodesk.Civil.Settings;
 using System;
-using TypedValue = Autodesk.AutoCAD.DatabaseServices.TypedValue;
 
 namespace LandXmlInEx.Builder;
 

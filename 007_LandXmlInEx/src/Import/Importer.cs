@@ -1,7 +1,9 @@
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.Civil.ApplicationServices;
 using Autodesk.Civil.DatabaseServices;
+using Autodesk.Gis.Map;
 using Autodesk.Gis.Map.ObjectData;
+using DataType = Autodesk.Gis.Map.Constants.DataType;
 using LandXmlInEx.Builder;
 using System;
 using System.Collections.Generic;
@@ -97,7 +99,7 @@ namespace LandXmlInEx.GeneralImport
                         CgPointBuilder.Instance.Build(provider, aliName, crossSectsName);
 
                         string groupName = (string)crossSectsName ?? Contant.GetCrossSectsName();
-                        Table odTable = CrossSectTable(groupName);
+                        Table odTable = CrossSectTable();
                         ObjectId sampleLineGroupId = SampleLineGroup.Create(groupName, id);
                         foreach (var crossSect in crossSectList)
                         {
@@ -144,10 +146,23 @@ namespace LandXmlInEx.GeneralImport
         /// The object-data table the cross-section builders fill: section name, station, side,
         /// material, thickness and point codes.
         /// </summary>
-        private static Table CrossSectTable(string name)
+        private static Table CrossSectTable()
         {
-            // to be written against the map object data of the stand-in
-            throw new NotImplementedException();
+            const string name = "LandXML_CrossSect";
+            var project = HostMapApplicationServices.Application.ActiveProject;
+            var tables = project.ODTables;
+            if (!tables.IsTableDefined(name))
+            {
+                var fields = project.MapUtility.NewODFieldDefinitions();
+                fields.AddColumn(FieldDefinition.Create("CrossSects", "横断名", DataType.Character), 0);
+                fields.AddColumn(FieldDefinition.Create("Station", "測点", DataType.Real), 1);
+                fields.AddColumn(FieldDefinition.Create("Side", "左右", DataType.Character), 2);
+                fields.AddColumn(FieldDefinition.Create("Material", "材料", DataType.Character), 3);
+                fields.AddColumn(FieldDefinition.Create("TypicalThickness", "厚さ", DataType.Real), 4);
+                fields.AddColumn(FieldDefinition.Create("Codes", "点コード", DataType.Character), 5);
+                tables.Add(name, fields, "LandXML 横断", true);
+            }
+            return tables[name];
         }
     }
 }

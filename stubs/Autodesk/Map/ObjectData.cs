@@ -141,7 +141,7 @@ namespace Autodesk.Gis.Map.ObjectData
             AttachedRecords.Add(record);
         }
 
-        public Records GetObjectTableRecords(uint filter, ObjectId id, OpenMode mode, bool openErasedRecords)
+        public Records GetObjectTableRecords(uint filter, ObjectId id, Constants.OpenMode mode, bool openErasedRecords)
         {
             return new Records(this, AttachedRecords.FindAll(r => r.ObjectId == id));
         }
