@@ -138,6 +138,14 @@ namespace LandXmlInEx.Tests
         }
 
         [Fact]
+        public void Import_SectionAtNegativeStation()
+        {
+            Assert.DoesNotContain("Exception", Import("negative.xml"));
+            var line = All<Polyline3d>().Single(p => p.Layer == "CS3_地盤_現況");
+            Assert.Equal(new[] { new Point3d(195, 5, 1), new Point3d(205, 5, 1) }, line.Vertices.Select(v => new Point3d(Math.Round(v.Position.X, 9), Math.Round(v.Position.Y, 9), v.Position.Z)));
+        }
+
+        [Fact]
         public void Extract_KeepsOnlyTheChosenAlignment()
         {
             Import("two.xml", form =>
