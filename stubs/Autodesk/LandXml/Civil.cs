@@ -389,6 +389,7 @@ namespace Autodesk.Civil.DatabaseServices
         private Alignment Parent => (Alignment)((SampleLineGroup)GroupId.GetObject(OpenMode.ForRead)).ParentAlignmentId.GetObject(OpenMode.ForRead);
 
         /// <summary>Setting it moves and turns the line with the alignment to the new station.</summary>
+        [System.Xml.Serialization.XmlIgnore]
         public double Station
         {
             get
