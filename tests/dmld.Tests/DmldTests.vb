@@ -207,7 +207,6 @@ Public Class DmldTests
 
     <Fact>
     Public Sub LayerOptionsNeedAFileThenTheirChoicesReachTheLoad()
-        Ui.EnsureWindowManager()
         Dim db = NewDrawing()
         AddLayer(db, "道路線")
         Using f = OpenFile(New COptionDm, Sample)
@@ -221,10 +220,11 @@ Public Class DmldTests
                          Sub(d)
                              Dim lv = CType(d, frmListView)
                              Ui.WaitFor(Function() lv.ListView1.Items.Count > 0)
+                             If lv.ListView1.Items.Count = 0 Then Ui.Activate(lv) ' another window kept the focus
                              rows = lv.ListView1.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text & "=" & i.SubItems(2).Text).ToArray()
                              pstd = lv.rgpPSTD.Checked
                              ' Activated again, as when the window gets the focus back: the layer list is not doubled.
-                             GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lv, {EventArgs.Empty})
+                             Ui.Activate(lv)
                              layers = lv.cmbLayList.Items.Count
                              Dim road = lv.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.SubItems(1).Text = "道路")
                              road.Selected = True

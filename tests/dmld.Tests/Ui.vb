@@ -9,33 +9,56 @@ Friend Module Ui
 
     ''' <summary>
     ''' Runs the action; each form that opens meanwhile goes to the next answer in order (none left: it is closed).
-    ''' Message boxes are noted in Messages and closed.
+    ''' Message boxes are noted in Messages and closed. An answer that fails, or a dialog still open after
+    ''' 30 s, closes the dialogs and fails the call instead of leaving it waiting.
     ''' </summary>
     Public Sub Answering(action As Action, ParamArray answers() As Action(Of Form))
         Messages.Clear()
         Dim seen As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
+        Dim opened As New List(Of Form)
         Dim queue As New Queue(Of Action(Of Form))(answers)
+        Dim failure As Exception = Nothing
+        Dim clock = Diagnostics.Stopwatch.StartNew()
         Dim h As EventHandler =
             Sub(s, e)
+                If clock.ElapsedMilliseconds > 30000 Then
+                    failure = If(failure, New TimeoutException("A dialog stayed open."))
+                    For Each f In opened.Where(Function(x) x.Visible).ToList()
+                        f.Close()
+                    Next
+                    Return
+                End If
                 For Each f In Application.OpenForms.Cast(Of Form).ToList()
                     If seen.Contains(f) OrElse Not f.Visible Then Continue For
                     seen.Add(f)
+                    opened.Add(f)
                     If f.GetType().Name = "MessageBoxForm" Then
                         Messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
                         f.Close()
                     ElseIf queue.Count > 0 Then
-                        queue.Dequeue()(f)
+                        Try
+                            queue.Dequeue()(f)
+                        Catch ex As Exception
+                            failure = If(failure, ex)
+                            f.Close()
+                        End Try
                     Else
                         f.Close()
                     End If
                 Next
             End Sub
-        AddHandler Application.Idle, h
-        Try
-            action()
-        Finally
-            RemoveHandler Application.Idle, h
-        End Try
+        Using tick As New Timer With {.Interval = 200}
+            AddHandler Application.Idle, h
+            AddHandler tick.Tick, h
+            tick.Start()
+            Try
+                action()
+            Finally
+                RemoveHandler Application.Idle, h
+                tick.Stop()
+            End Try
+        End Using
+        If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
     End Sub
 
     ''' <summary>Types the path into the file dialog's name box and presses Open.</summary>
@@ -46,14 +69,9 @@ Friend Module Ui
                End Sub
     End Function
 
-    Private wm As Process
-
-    ''' <summary>Form.Activated needs a window manager on the X display: starts one (it quits where one runs).</summary>
-    Public Sub EnsureWindowManager()
-        If wm IsNot Nothing Then Return
-        wm = Process.Start(New ProcessStartInfo("matchbox-window-manager", "-use_titlebar no") With {.UseShellExecute = False})
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not wm.HasExited Then wm.Kill()
-        Threading.Thread.Sleep(300)
+    ''' <summary>Raises Form.Activated, as the window system does when the form gets the focus.</summary>
+    Public Sub Activate(f As Form)
+        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
     End Sub
 
     ''' <summary>Lets the form handle its events until the condition holds (at most 5 s).</summary>
