@@ -229,8 +229,8 @@ Public Class frmDmTree
 
     Private Sub MenuItem6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MnuOptLay.Click
         Dim fLV As New frmListView
-        ' The file's info object is required here. Its LayerMode is what LoadSingleFile copies
-        ' into the full read.
+        ' The file's info object is required here. Its LayerMode and layer list are what
+        ' LoadSingleFile copies into the full read.
         If oDmInfo Is Nothing Then
             MsgBox("ファイルがロードされていません", MsgBoxStyle.Information, "DM読み込み")
             Return
