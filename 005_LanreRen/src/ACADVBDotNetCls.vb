@@ -68,7 +68,7 @@ Public Class ACADVBDotNetCls
         Dim acDoc As Document
         acDoc = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
         'Send to execute the ConvertPlines command in AutoCAD
-        acDoc.SendStringToExecute("._AeccConvertPlines", True, False, False)
+        acDoc.SendStringToExecute("._AeccConvertPlines ", True, False, False)
         ' Both strings join one queue and run in order once control returns to AutoCAD.
         acDoc.SendStringToExecute("._zoom _all ", True, False, False)
     End Sub
@@ -461,7 +461,7 @@ Public Class ACADVBDotNetCls
             'if valid
             If acPSRes.Status = PromptStatus.OK Then
                 Dim acSSet As SelectionSet = acPSRes.Value
-                Dim acEnt As Autodesk.Aec.DatabaseServices.Entity
+                Dim acEnt As Entity
                 Dim acID As SelectedObject
 
                 For Each acID In acSSet
