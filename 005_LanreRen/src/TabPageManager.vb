@@ -27,5 +27,9 @@ Public Class TabPageManager
         Else
             _tabControl.TabPages.Remove(_pages(index))
         End If
+        '選択中のページを選び直して表示する
+        Dim selected As TabPage = _tabControl.SelectedTab
+        _tabControl.SelectedIndex = -1
+        _tabControl.SelectedTab = selected
     End Sub
 End Class
