@@ -61,12 +61,27 @@ namespace Autodesk.AutoCAD.ApplicationServices
         internal ViewTableRecord View = new ViewTableRecord { Height = 100, Width = 100 * 800 / 600.0 };
         public Windows.Window Window => window ?? (window = new Windows.Window());
         /// <summary>The drawing as the window shows it; the renderer is not rebuilt, so a blank image of the size asked.</summary>
-        public System.Drawing.Bitmap CapturePreviewImage(uint width, uint height)
+        public PreviewImage CapturePreviewImage(uint width, uint height) => new PreviewImage((int)width, (int)height);
+    }
+}
+
+namespace Autodesk.AutoCAD.ApplicationServices
+{
+    /// <summary>A captured image. Save takes the path as the managed file functions do here (backslashes as
+    /// separators, which the native image encoder under Mono does not map).</summary>
+    public partial class PreviewImage : IDisposable
+    {
+        private readonly System.Drawing.Bitmap bitmap;
+        internal PreviewImage(int width, int height)
         {
-            var bmp = new System.Drawing.Bitmap((int)width, (int)height);
-            using (var g = System.Drawing.Graphics.FromImage(bmp)) g.Clear(System.Drawing.Color.White);
-            return bmp;
+            bitmap = new System.Drawing.Bitmap(width, height);
+            using (var g = System.Drawing.Graphics.FromImage(bitmap)) g.Clear(System.Drawing.Color.White);
         }
+        public int Width => bitmap.Width;
+        public int Height => bitmap.Height;
+        public void Save(string filename, System.Drawing.Imaging.ImageFormat format) =>
+            bitmap.Save(System.IO.Path.DirectorySeparatorChar == '/' ? filename.Replace('\\', '/') : filename, format);
+        public void Dispose() => bitmap.Dispose();
     }
 }
 
