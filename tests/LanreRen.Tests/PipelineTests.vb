@@ -125,4 +125,60 @@ Public Class PipelineTests
             Assert.Empty(Directory.GetFiles(INITIALFILENAME.ExportFolder))
         End Using
     End Sub
+    <Fact>
+    Public Sub TheMakeButtonsQueueTheirHostCommandsAndReadTheSurfacesAndAreasBack()
+        Dim db = Drawing(measured:=False)
+        Dim sent = Host.Document.SentCommands
+        Using f = OpenForm()
+            f.TabControl1.SelectedTab = f.TabPage2
+            f.txtLandXMLFileName.Text = "C:\設計.xml"
+            Assert.Contains("設計TINサーフェスを作成しました。", Output(Sub() f.bnt_CreateTinSurface.PerformClick()))
+            Assert.Equal(".-AeccLandXMLIn C:\設計.xml" & vbCr, sent.Dequeue())
+            Assert.Equal("設計", f.txtDesignSurface.Text)
+
+            Dim survey As New TinSurface With {.Name = "計測"}
+            survey.Vertices.AddRange({New Point3d(0, 0, 1), New Point3d(9, 0, 1), New Point3d(0, 9, 1)}.Select(Function(p) New TinSurfaceVertex With {.Location = p}))
+            db.AddToDrawing(survey)
+            f.txtCloudFile.Text = "C:\点群.rcs"
+            Output(Sub() f.btn_CreateChikei.PerformClick())
+            Assert.Equal({".-POINTCLOUDATTACH C:\点群.rcs", " " & vbCr, " " & vbCr, vbCr, "._AeccSurfaceFromPointCloud "}, sent.ToArray())
+            Assert.Equal("計測", f.txtPointXloudSurface.Text)
+            sent.Clear()
+
+            f.btn_Make3D.PerformClick()
+            f.btn_2DTrans.PerformClick()
+            Assert.Equal({"._3dpoly ", "._AeccConvert3dPolys "}, sent.ToArray())
+            Assert.True(f.Panel1.Visible)
+
+            Dim area = ModelSpace(Of FeatureLine)(db).Single()
+            Autodesk.AutoCAD.EditorInput.Editor.Input = Function(prompt) area.Handle.ToString()
+            OnDialogs(Sub(d)
+                          Dim make = CType(d, frmMakeFLine1)
+                          make.txtFlineName.Text = "法面A"
+                          Output(Sub() make.btnSelect.PerformClick())
+                          make.btnClose.PerformClick()
+                      End Sub)
+            f.btn_DesignArea.PerformClick()
+            Assert.Equal("法面A", area.Name)
+            Assert.Equal("法面A", f.dgvDesignArea.Rows(0).Cells(1).Value)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheViewMenusIsolateZoomToTheDesignSurfaceAndSaveTheImage()
+        Drawing()
+        Dim image As String = Path.Combine(INITIALFILENAME.ExportFolder, "view.png")
+        Using f = OpenForm()
+            f.選択表示ToolStripMenuItem.PerformClick()
+            Assert.Equal("ISOLATEOBJECTS" & vbCr, Host.Document.SentCommands.Dequeue())
+
+            f.設計サーフェスzoomToolStripMenuItem.PerformClick()
+            Dim view = Host.Document.Editor.GetCurrentView()
+            Assert.Equal({5.0, 5, 10}, {view.CenterPoint.X, view.CenterPoint.Y, view.Height})
+
+            Autodesk.AutoCAD.EditorInput.Editor.Input = Function(prompt) image
+            Output(Sub() f.イメージ出力ToolStripMenuItem.PerformClick())
+            Assert.Equal(New Size(800, 600), System.Drawing.Image.FromFile(image).Size)
+        End Using
+    End Sub
 End Class
