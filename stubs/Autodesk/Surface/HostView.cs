@@ -126,11 +126,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public partial class Database
     {
-        public bool TileMode { get; set; } = true;
-        public Point3d Pextmin { get; set; }
-        public Point3d Pextmax { get; set; }
-        public Point2d Limmin { get; set; }
-        public Point2d Limmax { get; set; } = new Point2d(420, 297);
+        public bool TileMode { get; internal set; } = true;
+        public Point3d Pextmin { get; internal set; }
+        public Point3d Pextmax { get; internal set; }
+        public Point2d Limmin { get; internal set; }
+        public Point2d Limmax { get; internal set; } = new Point2d(420, 297);
         /// <summary>Extents of the model space entities.</summary>
         public Point3d Extmin => ModelExtents()?.MinPoint ?? Point3d.Origin;
         public Point3d Extmax => ModelExtents()?.MaxPoint ?? Point3d.Origin;
