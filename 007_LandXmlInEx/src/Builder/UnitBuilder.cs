@@ -2,9 +2,7 @@ using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.Civil;
 using Autodesk.Civil.ApplicationServices;
 using Autodesk.Civil.Settings;
-using Autodesk.Civil.Settings.ConstantNames;
 using System;
-using TypedValue = Autodesk.AutoCAD.DatabaseServices.TypedValue;
 
 namespace LandXmlInEx.Builder;
 

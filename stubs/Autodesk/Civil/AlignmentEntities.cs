@@ -27,7 +27,7 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     /// <summary>Any piece of an alignment: a start pose, a length and a curvature that changes linearly.</summary>
-    public abstract class AlignmentEntity
+    public abstract partial class AlignmentEntity
     {
         internal Pose Start;
         internal double K0, K1, Len;
@@ -86,9 +86,9 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     /// <summary>A whole entity of the alignment (as opposed to a piece of a compound group).</summary>
-    public abstract class AlignmentCurve : AlignmentEntity { }
+    public abstract partial class AlignmentCurve : AlignmentEntity { }
 
-    public class AlignmentLine : AlignmentCurve
+    public partial class AlignmentLine : AlignmentCurve
     {
         private Point2d _end;
         public override AlignmentEntityType EntityType => AlignmentEntityType.Line;
@@ -106,47 +106,58 @@ namespace Autodesk.Civil.DatabaseServices
         }
     }
 
-    public class AlignmentArc : AlignmentCurve
+    /// <summary>An arc from StartPoint to EndPoint; with no EndPoint it follows on tangentially from the
+    /// entity before and turns through Delta (radians).</summary>
+    public partial class AlignmentArc : AlignmentCurve
     {
-        private Point2d _end;
+        private Point2d? _end;
+        private double _delta;
         public override AlignmentEntityType EntityType => AlignmentEntityType.Arc;
-        public override Point2d EndPoint { get => _end; set => _end = value; }
+        public override Point2d EndPoint { get => _end ?? End.Point; set => _end = value; }
         public double Radius { get; set; }
         public bool Clockwise { get; set; }
         /// <summary>Set when the arc spans more than 180 degrees.</summary>
         public bool GreaterThan180 { get; set; }
+        public double Delta { get => Len / Radius; set => _delta = value; }
 
         public Point2d CenterPoint
         {
             get
             {
-                var s = StartPoint;
-                double c = s.GetDistanceTo(_end), h = Math.Sqrt(Math.Max(Radius * Radius - c * c / 4, 0));
-                double ux = (_end.X - s.X) / c, uy = (_end.Y - s.Y) / c;
-                double side = (Clockwise ? -1 : 1) * (GreaterThan180 ? -1 : 1);
-                return new Point2d((s.X + _end.X) / 2 - uy * h * side, (s.Y + _end.Y) / 2 + ux * h * side);
+                double side = Clockwise ? -1 : 1;
+                return new Point2d(Start.X - side * Radius * Math.Sin(Start.Dir), Start.Y + side * Radius * Math.Cos(Start.Dir));
             }
         }
-        public double Delta => Len / Radius;
         public double StartDirection => Start.Dir;
         public double EndDirection => End.Dir;
-        public double ChordLength => StartPoint.GetDistanceTo(_end);
+        public double ChordLength => StartPoint.GetDistanceTo(EndPoint);
         /// <summary>Where the tangents at both ends meet.</summary>
         public Point2d PIPoint => Intersect(Start, End);
 
         internal override Pose Layout(Pose? before, double station)
         {
             var s = StartFrom(before);
-            Start = new Pose(s.X, s.Y, 0);
-            var c = CenterPoint;
-            double a0 = Angle(c, s), a1 = Angle(c, _end);
-            double sweep = Clockwise ? a0 - a1 : a1 - a0;
-            while (sweep < 0) sweep += 2 * Math.PI;
-            if (sweep == 0 && GreaterThan180) sweep = 2 * Math.PI;
-            Start = new Pose(s.X, s.Y, a0 + (Clockwise ? -Math.PI / 2 : Math.PI / 2));
             K0 = K1 = Curvature(Radius, !Clockwise);
-            Len = Radius * sweep;
             StationAtStart = station;
+            if (_end is Point2d e)
+            {
+                // The centre lies off the chord's midpoint, on the side the arc turns to (the far
+                // side for an arc over 180 degrees).
+                double c = s.GetDistanceTo(e), h = Math.Sqrt(Math.Max(Radius * Radius - c * c / 4, 0));
+                double ux = (e.X - s.X) / c, uy = (e.Y - s.Y) / c;
+                double side = (Clockwise ? -1 : 1) * (GreaterThan180 ? -1 : 1);
+                double cx = (s.X + e.X) / 2 - uy * h * side, cy = (s.Y + e.Y) / 2 + ux * h * side;
+                double a0 = Math.Atan2(s.Y - cy, s.X - cx), a1 = Math.Atan2(e.Y - cy, e.X - cx);
+                double sweep = Clockwise ? a0 - a1 : a1 - a0;
+                while (sweep < 0) sweep += 2 * Math.PI;
+                Start = new Pose(s.X, s.Y, a0 + (Clockwise ? -Math.PI / 2 : Math.PI / 2));
+                Len = Radius * sweep;
+            }
+            else
+            {
+                Start = new Pose(s.X, s.Y, before?.Dir ?? 0);
+                Len = Radius * _delta;
+            }
             return End;
         }
 
@@ -161,7 +172,7 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     /// <summary>A clothoid: curvature changes linearly from 1/RadiusIn to 1/RadiusOut (Infinity = straight), A² = R·L.</summary>
-    public class AlignmentSpiral : AlignmentCurve
+    public partial class AlignmentSpiral : AlignmentCurve
     {
         public override AlignmentEntityType EntityType => AlignmentEntityType.Spiral;
         public double A { get; set; }
@@ -191,12 +202,12 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     // The pieces of compound groups carry the names the host gives them.
-    public class AlignmentSubEntityLine : AlignmentLine { }
-    public class AlignmentSubEntityArc : AlignmentArc { }
-    public class AlignmentSubEntitySpiral : AlignmentSpiral { }
+    public partial class AlignmentSubEntityLine : AlignmentLine { }
+    public partial class AlignmentSubEntityArc : AlignmentArc { }
+    public partial class AlignmentSubEntitySpiral : AlignmentSpiral { }
 
     /// <summary>A compound group (spiral-curve-spiral and the like) made of the pieces in SubEntities.</summary>
-    public abstract class AlignmentGroup : AlignmentCurve
+    public abstract partial class AlignmentGroup : AlignmentCurve
     {
         public List<AlignmentEntity> SubEntities { get; set; } = new List<AlignmentEntity>();
         internal override IEnumerable<AlignmentEntity> Pieces => SubEntities;
@@ -205,6 +216,7 @@ namespace Autodesk.Civil.DatabaseServices
         internal override Pose Layout(Pose? before, double station)
         {
             StationAtStart = station;
+            if (SubEntities.Count == 0) { Len = 0; return before ?? default; }
             Pose? p = before;
             if (HasStartPoint) p = new Pose(StartPoint.X, StartPoint.Y, before?.Dir ?? 0);
             double st = station;
@@ -218,7 +230,7 @@ namespace Autodesk.Civil.DatabaseServices
             Len = st - station;
             return p.Value;
         }
-        internal override Pose End => SubEntities.Last().End;
+        internal override Pose End => SubEntities.Count == 0 ? Start : SubEntities.Last().End;
 
         protected T Part<T>(int nth) where T : AlignmentEntity =>
             SubEntities.OfType<T>().ElementAtOrDefault(nth) ?? throw new InvalidOperationException("No such sub-entity.");
@@ -229,7 +241,7 @@ namespace Autodesk.Civil.DatabaseServices
             ?? throw new InvalidOperationException("No such sub-entity.");
     }
 
-    public class AlignmentSCS : AlignmentGroup
+    public partial class AlignmentSCS : AlignmentGroup
     {
         public override AlignmentEntityType EntityType =>
             SubEntities.First() is AlignmentArc ? AlignmentEntityType.CurveSpiral
@@ -240,7 +252,7 @@ namespace Autodesk.Civil.DatabaseServices
         public AlignmentSubEntitySpiral SpiralOut => SpiralBefore(false);
     }
 
-    public class AlignmentSSCSS : AlignmentGroup
+    public partial class AlignmentSSCSS : AlignmentGroup
     {
         public override AlignmentEntityType EntityType =>
             SubEntities.First() is AlignmentArc ? AlignmentEntityType.CurveSpiralSpiral
@@ -257,7 +269,7 @@ namespace Autodesk.Civil.DatabaseServices
             side.OfType<AlignmentSubEntitySpiral>().ElementAtOrDefault(nth) ?? throw new InvalidOperationException("No such sub-entity.");
     }
 
-    public class AlignmentSTS : AlignmentGroup
+    public partial class AlignmentSTS : AlignmentGroup
     {
         public override AlignmentEntityType EntityType =>
             !SubEntities.Any(e => e is AlignmentLine) ? AlignmentEntityType.SpiralSpiral
