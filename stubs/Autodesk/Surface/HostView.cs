@@ -1,6 +1,6 @@
 // Plain stand-in of the CAD host's API: what the as-built check calls besides surfaces: the document
 // window and its preview image, the current view and zoom, file prompts, extents, curve geometry,
-// and the host's COM document that takes command strings.
+// and the COM application object the files reach through Application.AcadApplication.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -19,40 +19,16 @@ namespace Autodesk.AutoCAD.Windows
     }
 }
 
-namespace Autodesk.AutoCAD.Interop
-{
-    public interface IAcadApplication { AcadDocument ActiveDocument { get; } }
-    public interface AcadDocument { void SendCommand(string command); }
-
-    /// <summary>The COM view of the application and of its active document.</summary>
-    internal class AcadApplicationView : IAcadApplication
-    {
-        public AcadDocument ActiveDocument => new AcadDocumentView(ApplicationServices.Application.DocumentManager.MdiActiveDocument);
-    }
-    internal class AcadDocumentView : AcadDocument
-    {
-        private readonly ApplicationServices.Document doc;
-        internal AcadDocumentView(ApplicationServices.Document doc) { this.doc = doc; }
-        public void SendCommand(string command) => doc.SentCommands.Enqueue(command);
-    }
-}
-
 namespace Autodesk.AECC.Interop.Land
 {
     public enum AeccSurfaceType { aeccTinSurface = 1, aeccGridSurface = 2, aeccTinVolumeSurface = 3, aeccGridVolumeSurface = 4 }
-}
-
-namespace Autodesk.AECC.Interop.UiLand
-{
-    public interface IAeccDatabase { }
-    public interface IAeccApplication { }
 }
 
 namespace Autodesk.AutoCAD.ApplicationServices
 {
     public static partial class Application
     {
-        public static object AcadApplication { get; } = new Interop.AcadApplicationView();
+        public static object AcadApplication { get; } = new Interop.AcadApplication();
     }
 
     public partial class Document
@@ -282,9 +258,8 @@ namespace Autodesk.AutoCAD.Geometry
 {
     public partial class Plane
     {
-        public Plane(Point3d origin, Vector3d normal) { PointOnPlane = origin; Normal = normal; }
-        public Point3d PointOnPlane { get; }
-        public Vector3d Normal { get; }
+        public Point3d PointOnPlane => planeOrigin;
+        public Vector3d Normal => planeNormal;
     }
 
     public partial struct Point3d

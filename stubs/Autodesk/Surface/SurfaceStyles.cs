@@ -29,9 +29,8 @@ namespace Autodesk.Civil.DatabaseServices.Styles
         public bool DisplayInteriorBoundaries { get => style.DisplayInteriorBoundaries; set => style.DisplayInteriorBoundaries = value; }
     }
 
-    public partial class SurfaceStyle : DBObject
+    public partial class SurfaceStyle : StyleBase
     {
-        public string Name { get; set; } = "";
         public bool DisplayExteriorBoundaries { get; set; } = true;
         public bool DisplayInteriorBoundaries { get; set; } = true;
         public List<DisplayStyle> DisplayStyles { get; set; } = new List<DisplayStyle>();
@@ -60,8 +59,6 @@ namespace Autodesk.Civil.DatabaseServices.Styles
 
     public partial class StylesRoot
     {
-        private readonly CivilDocument doc;
-        internal StylesRoot(CivilDocument doc) { this.doc = doc; }
-        public SurfaceStyleCollection SurfaceStyles => new SurfaceStyleCollection(doc);
+        public SurfaceStyleCollection SurfaceStyles => new SurfaceStyleCollection(CivilDocument.GetCivilDocument(db));
     }
 }
