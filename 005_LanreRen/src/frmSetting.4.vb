@@ -1,9 +1,5 @@
 Imports System.IO
 Imports Autodesk.AutoCAD.ApplicationServices
-Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.AutoCAD.Geometry
-Imports Autodesk.Civil.DatabaseServices
-Imports LanreRen.Dekigatakanri
 
 Partial Public Class frmSetting
     Inherits System.Windows.Forms.Form
