@@ -53,8 +53,6 @@ namespace Autodesk.AutoCAD.ApplicationServices
             bitmap = new System.Drawing.Bitmap(width, height);
             using (var g = System.Drawing.Graphics.FromImage(bitmap)) g.Clear(System.Drawing.Color.White);
         }
-        public int Width => bitmap.Width;
-        public int Height => bitmap.Height;
         public void Save(string filename, System.Drawing.Imaging.ImageFormat format) =>
             bitmap.Save(System.IO.Path.DirectorySeparatorChar == '/' ? filename.Replace('\\', '/') : filename, format);
         public void Dispose() => bitmap.Dispose();

@@ -51,7 +51,6 @@ namespace Autodesk.Civil.DatabaseServices.Styles
     {
         private readonly CivilDocument doc;
         internal SurfaceStyleCollection(CivilDocument doc) { this.doc = doc; }
-        public int Count => doc.All<SurfaceStyle>().Count();
         public ObjectId Add(string name) => doc.Database.AddToDrawing(new SurfaceStyle { Name = name });
         public IEnumerator<ObjectId> GetEnumerator() => doc.Ids<SurfaceStyle>().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
