@@ -81,6 +81,12 @@ namespace AcadHost
                 Console.WriteLine("\n" + e.InnerException.GetType().Name + ": " + e.InnerException.Message);
             }
             doc.RaiseCommandEnded(name.ToUpperInvariant());
+            RunSent(doc);
+        }
+
+        /// <summary>Prints the command strings sent to the host; runs those that name a loaded command.</summary>
+        private static void RunSent(Document doc)
+        {
             while (doc.SentCommands.Count > 0)
             {
                 var sent = doc.SentCommands.Dequeue();
@@ -109,10 +115,22 @@ namespace AcadHost
 
         public static void Print(TextWriter writer) => DrawingXml.Write(Document.Database).Save(writer);
 
+        /// <summary>Lines of standard input; while it waits for one, open forms keep working.</summary>
         private static IEnumerable<string> ReadLines(TextReader reader)
         {
-            string line;
-            while ((line = reader.ReadLine()) != null) yield return line;
+            var lines = new System.Collections.Concurrent.BlockingCollection<string>();
+            new System.Threading.Thread(() =>
+            {
+                string l;
+                while ((l = reader.ReadLine()) != null) lines.Add(l);
+                lines.CompleteAdding();
+            }) { IsBackground = true }.Start();
+            while (!lines.IsCompleted)
+            {
+                if (lines.TryTake(out var line, 20)) yield return line;
+                if (WinForms.Application.OpenForms.Count > 0) WinForms.Application.DoEvents();
+                RunSent(Document);
+            }
         }
 
         [STAThread]

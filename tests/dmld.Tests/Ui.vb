@@ -14,6 +14,10 @@ Friend Module Ui
     ''' </summary>
     Public Sub Answering(action As Action, ParamArray answers() As Action(Of Form))
         Messages.Clear()
+        ' Mono's file dialog hangs on Open when the folder it remembers (LastFolder) is gone: start it in one that exists.
+        Dim config = GetType(Form).Assembly.GetType("System.Windows.Forms.MWFConfig")
+        Dim last = TryCast(config.GetMethod("GetValue").Invoke(Nothing, {"FileDialog", "LastFolder"}), String)
+        If last Is Nothing OrElse Not IO.Directory.Exists(last) Then config.GetMethod("SetValue").Invoke(Nothing, {"FileDialog", "LastFolder", IO.Path.GetTempPath()})
         Dim seen As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim opened As New List(Of Form)
         Dim queue As New Queue(Of Action(Of Form))(answers)
