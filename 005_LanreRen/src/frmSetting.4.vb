@@ -41,62 +41,47 @@ Partial Public Class frmSetting
 
     Private Sub btnImportDataFolder_Click(sender As Object, e As EventArgs) Handles btnImportDataFolder.Click
         txtImportFolder.Text = FolderSelectDialog("読み込むフォルダを指定してください", txtImportFolder.Text)
-        If txtImportFolder.Text <> "" Then
-            If INITIALFILENAME.ImportFolder <> txtImportFolder.Text Then
-                If INITIALFILENAME.ImportFolder = "" Then
-                    DataSetFlag += 1
-                End If
-                INITIALFILENAME.ImportFolder = txtImportFolder.Text
-            End If
-            If DataSetFlag > 4 Then
-                _tabPageManager.ChangeTabPageVisible(2, True)
-                _tabPageManager.ChangeTabPageVisible(3, True)
-            End If
-        Else
-            txtImportFolder.Text = INITIALFILENAME.ImportFolder
-        End If
+        TakeSetting(txtImportFolder, INITIALFILENAME.ImportFolder)
     End Sub
 
     Private Sub btnKanriKijunFile_Click(sender As Object, e As EventArgs) Handles btnKanriKijunFile.Click
         Dim filetextname As String = "管理基準値設定ファイル|*.csv|すべてのファイル|*.*"
         Dim filedpname As String = "管理基準値設定ファイルを指定してください"
         txtKanriKijunFile.Text = FileDIalog(0, txtKanriKijunFile.Text, filetextname, filedpname)
-
-        If txtKanriKijunFile.Text <> "" Then
-            If INITIALFILENAME.KanrichiINIFileName <> txtKanriKijunFile.Text Then
-                If INITIALFILENAME.KanrichiINIFileName = "" Then
-                    DataSetFlag += 1
-                End If
-                INITIALFILENAME.KanrichiINIFileName = txtKanriKijunFile.Text
-                KanrichiINIFileName = txtKanriKijunFile.Text
-                ReadKanriKijun()
-            End If
-            If DataSetFlag > 4 Then
-                _tabPageManager.ChangeTabPageVisible(2, True)
-                _tabPageManager.ChangeTabPageVisible(3, True)
-            End If
-        Else
-            txtKanriKijunFile.Text = INITIALFILENAME.KanrichiINIFileName
+        If TakeSetting(txtKanriKijunFile, INITIALFILENAME.KanrichiINIFileName) Then
+            KanrichiINIFileName = txtKanriKijunFile.Text
+            ReadKanriKijun()
         End If
     End Sub
 
     Private Sub btnXLSXTemplate_Click(sender As Object, e As EventArgs) Handles btnXLSXTemplate.Click
         txtTemplateFolder.Text = FolderSelectDialog("テンプレートファイルのフォルダを指定してください", txtTemplateFolder.Text)
-        If txtTemplateFolder.Text <> "" Then
-            If INITIALFILENAME.TemplateFolder <> txtTemplateFolder.Text Then
-                If INITIALFILENAME.TemplateFolder = "" Then
-                    DataSetFlag += 1
-                End If
-                INITIALFILENAME.TemplateFolder = txtTemplateFolder.Text
-            End If
-            If DataSetFlag > 4 Then
-                _tabPageManager.ChangeTabPageVisible(2, True)
-                _tabPageManager.ChangeTabPageVisible(3, True)
-            End If
-        Else
-            txtTemplateFolder.Text = INITIALFILENAME.TemplateFolder
-        End If
+        TakeSetting(txtTemplateFolder, INITIALFILENAME.TemplateFolder)
     End Sub
+
+    ''' <summary>
+    ''' Takes the chosen text into the setting, as btnExportDataFolder_Click does: a first setting
+    ''' counts in DataSetFlag, and once all five are set 作成/結果 show; an empty choice (cancel)
+    ''' restores the stored value. Returns whether the setting changed.
+    ''' </summary>
+    Private Function TakeSetting(box As TextBox, ByRef setting As String) As Boolean
+        If box.Text = "" Then
+            box.Text = setting
+            Return False
+        End If
+        Dim changed = setting <> box.Text
+        If changed Then
+            If setting = "" Then
+                DataSetFlag += 1
+            End If
+            setting = box.Text
+        End If
+        If DataSetFlag > 4 Then
+            _tabPageManager.ChangeTabPageVisible(2, True)
+            _tabPageManager.ChangeTabPageVisible(3, True)
+        End If
+        Return changed
+    End Function
 
     Private Sub btnSetLegendTableIni_Click(sender As Object, e As EventArgs) Handles btnSetLegendTableIni.Click
         ReadLegendTables()
