@@ -150,7 +150,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (obj is Entity ent)
             {
                 var ms = (BlockTableRecord)CurrentSpaceId.Target;
-                var id = Register(ent, handle);
+                Register(ent, handle);
                 return ms.AppendEntity(ent);
             }
             if (obj is SymbolTableRecord rec)
