@@ -76,9 +76,10 @@ namespace AcadHost
                 }
                 m.Invoke(target, null);
             }
-            catch (TargetInvocationException e)
+            catch (System.Exception e) when (e is TargetInvocationException || e is TargetParameterCountException)
             {
-                Console.WriteLine("\n" + e.InnerException.GetType().Name + ": " + e.InnerException.Message);
+                var error = e.InnerException ?? e;
+                Console.WriteLine("\n" + error.GetType().Name + ": " + error.Message);
             }
             doc.RaiseCommandEnded(name.ToUpperInvariant());
             RunSent(doc);
@@ -100,23 +101,29 @@ namespace AcadHost
         public static void Run(IEnumerable<string> lines)
         {
             using (var e = lines.GetEnumerator())
+                Run(() => e.MoveNext() ? e.Current : null);
+        }
+
+        /// <summary>Runs the lines that next gives (null: input ended); a prompt, also one asked from an open form, takes the next line.</summary>
+        public static void Run(Func<string> next)
+        {
+            Editor.Input = prompt => next();
+            string line;
+            while ((line = next()) != null)
             {
-                Editor.Input = prompt => e.MoveNext() ? e.Current : null;
-                while (e.MoveNext())
-                {
-                    var line = e.Current.Trim();
-                    if (line.Length == 0) continue;
-                    Console.WriteLine("Command: " + line);
-                    Execute(line);
-                    Console.WriteLine();
-                }
+                line = line.Trim();
+                if (line.Length == 0) continue;
+                Console.WriteLine("Command: " + line);
+                Execute(line);
+                Console.WriteLine();
             }
         }
 
         public static void Print(TextWriter writer) => DrawingXml.Write(Document.Database).Save(writer);
 
-        /// <summary>Lines of standard input; while it waits for one, open forms keep working.</summary>
-        private static IEnumerable<string> ReadLines(TextReader reader)
+        /// <summary>Gives the lines of standard input one a call (null at its end); while it waits for one, open forms
+        /// keep working, and a prompt they ask takes the next line through the same call.</summary>
+        private static Func<string> ReadLines(TextReader reader)
         {
             var lines = new System.Collections.Concurrent.BlockingCollection<string>();
             new System.Threading.Thread(() =>
@@ -125,12 +132,17 @@ namespace AcadHost
                 while ((l = reader.ReadLine()) != null) lines.Add(l);
                 lines.CompleteAdding();
             }) { IsBackground = true }.Start();
-            while (!lines.IsCompleted)
+            return () =>
             {
-                if (lines.TryTake(out var line, 20)) yield return line;
-                if (WinForms.Application.OpenForms.Count > 0) WinForms.Application.DoEvents();
-                RunSent(Document);
-            }
+                string line;
+                while (!lines.TryTake(out line, 20))
+                {
+                    if (lines.IsCompleted) return null;
+                    if (WinForms.Application.OpenForms.Count > 0) WinForms.Application.DoEvents();
+                    RunSent(Document);
+                }
+                return line;
+            };
         }
 
         [STAThread]
@@ -146,8 +158,9 @@ namespace AcadHost
             }
             Open(open);
             foreach (var a in addins) Load(Assembly.LoadFrom(a));
-            var lines = script == null ? Enumerable.Empty<string>() : File.ReadAllLines(script);
-            Run(lines.Concat(ReadLines(Console.In)));
+            var lines = new Queue<string>(script == null ? new string[0] : File.ReadAllLines(script));
+            var input = ReadLines(Console.In);
+            Run(() => lines.Count > 0 ? lines.Dequeue() : input());
             while (WinForms.Application.OpenForms.Cast<WinForms.Form>().Any(f => f.Visible))
             {
                 WinForms.Application.DoEvents();
