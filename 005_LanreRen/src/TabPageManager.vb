@@ -18,6 +18,7 @@ Public Class TabPageManager
     Public Sub ChangeTabPageVisible(ByVal index As Integer, ByVal visible As Boolean)
         If _visible(index) = visible Then Return
         _visible(index) = visible
+        Dim selected As TabPage = _tabControl.SelectedTab
         If visible Then
             Dim pos As Integer = 0
             For i As Integer = 0 To index - 1
@@ -27,8 +28,8 @@ Public Class TabPageManager
         Else
             _tabControl.TabPages.Remove(_pages(index))
         End If
-        '選択中のページを選び直して表示する
-        Dim selected As TabPage = _tabControl.SelectedTab
+        '変更前に選択していたページ（なくなったときは今選択中のページ）を選び直して表示する
+        If selected Is Nothing OrElse Not _tabControl.TabPages.Contains(selected) Then selected = _tabControl.SelectedTab
         _tabControl.SelectedIndex = -1
         _tabControl.SelectedTab = selected
     End Sub

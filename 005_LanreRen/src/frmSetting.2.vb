@@ -382,6 +382,7 @@ Partial Public Class frmSetting
 
         If TinCount = 2 Then
             Panel1.Visible = True
+            GrpGridInterval.Visible = True
         ElseIf TinCount = 1 Then
             btn_Make3D.Visible = True
             btn_2DTrans.Visible = True

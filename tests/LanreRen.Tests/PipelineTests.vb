@@ -38,12 +38,13 @@ Public Class PipelineTests
         Return db
     End Function
 
-    ''' <summary>作成 tab: the crest box ticked, a 1 m grid volume surface made, 標高較差の算出 pressed.</summary>
-    Private Shared Function Export(f As frmSetting) As String
+    ''' <summary>作成 tab: the crest box ticked, a grid volume surface made (1 m unless another interval is given), 標高較差の算出 pressed.</summary>
+    Private Shared Function Export(f As frmSetting, Optional interval As RadioButton = Nothing) As String
         f.TabControl1.SelectedTab = f.TabPage2
         f.btn_ConfirmationDesignArea.PerformClick()
         f.dgvDesignArea.Rows(0).Cells(0).Value = True
-        f.RbtnGrid100cm.Checked = True
+        If interval Is Nothing Then interval = f.RbtnGrid100cm
+        interval.Checked = True
         Return Output(Sub()
                           f.btn_GridSurface.PerformClick()
                           f.btn_Export.PerformClick()
@@ -70,6 +71,17 @@ Public Class PipelineTests
             Dim csv = File.ReadAllLines(Path.Combine(INITIALFILENAME.ExportFolder, "エリア1.csv"))
             Assert.Equal(49, csv.Length)
             Assert.Contains(csv, Function(l) l.StartsWith("5,5,0.2"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheGridIntervalShownWithBothSurfacesSetsTheNodeCount()
+        Drawing()
+        Using f = OpenForm()
+            f.TabControl1.SelectedTab = f.TabPage2
+            Assert.True(f.GrpGridInterval.Visible)
+            Export(f, f.RbtnGrid50cm)
+            Assert.Equal(169.0, CDbl(f.dgvGridVolSurface.Rows(0).Cells(5).Value))
         End Using
     End Sub
 

@@ -104,6 +104,7 @@ Public Class SettingsTests
         Dim f = OpenForm()
         f.ToolStripMenuItem3.PerformClick()
         Assert.Same(f.TabPage5, f.TabControl1.SelectedTab)
+        Assert.Equal({True, False}, {f.TabPage5.Visible, f.TabPage1.Visible})
         f.CheckBox1.Checked = True
         Assert.True(INITIALFILENAME.CsvOutput)
 
