@@ -1,10 +1,12 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using AeccCustomDraw.Logic;
 using Autodesk.AECC.Interop.Land;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.GraphicsInterface;
+using Autodesk.Civil.DatabaseServices;
 
 namespace AeccCustomDraw
 {
@@ -240,15 +242,30 @@ namespace AeccCustomDraw
                     new CMText { LayerName = layer, Color = (ushort)color, Align = 2, Angle = 90, TextHeight = bandtxtheight,
                         TextString = elevation, Location = new Point3d(x + bandtxtheight * 0.1, 2 * q + origin.Y, 0) }.Create(wd);
                 }
-                if (kind == 1 && i > 0 && i + 1 < pvis.Count && pvi.CurveLength > 0)
+                double vcl = kind == 1 && i > 0 && i + 1 < pvis.Count ? VerticalCurveLength(design, pvi.Station) : 0;
+                if (vcl > 0)
                 {
                     IAeccProfilePVI prev = pvis.Item(i - 1), next = pvis.Item(i + 1);
                     double g1 = (pvi.Elevation - prev.Elevation) / (pvi.Station - prev.Station);
                     double g2 = (next.Elevation - pvi.Elevation) / (next.Station - pvi.Station);
                     Point3d at = new Point3d(x + bandtxtheight * 0.5, 2 * q + origin.Y, 0);
                     new CMText { LayerName = layer, Color = (ushort)color, Align = (byte)(g2 < g1 ? 7 : 1), TextHeight = bandtxtheight, Location = at,
-                        TextString = "VCL=" + string.Format(dbstrForm, pvi.CurveLength) + " R=" + string.Format(dbstrForm, pvi.CurveLength / Math.Abs(g2 - g1)) }.Create(wd);
+                        TextString = "VCL=" + string.Format(dbstrForm, vcl) + " R=" + string.Format(dbstrForm, vcl / Math.Abs(g2 - g1)) }.Create(wd);
                 }
+            }
+        }
+
+        /// <summary>
+        /// Length of the vertical curve at the PVI at the station (0: none). The COM PVI does not tell it:
+        /// it is read from the .NET profile paired with the COM one by handle, as GetInterface pairs alignments.
+        /// </summary>
+        private static double VerticalCurveLength(IAeccProfile profile, double station)
+        {
+            Database db = HostApplicationServices.WorkingDatabase;
+            using (Transaction tr = db.TransactionManager.StartTransaction())
+            {
+                Profile net = tr.GetObject(db.GetObjectId(false, new Handle(Convert.ToInt64(profile.Handle, 16)), 0), OpenMode.ForRead) as Profile;
+                return net?.PVIs.Cast<ProfilePVI>().FirstOrDefault(p => Math.Abs(p.Station - station) < 0.00001)?.VerticalCurve?.Length ?? 0;
             }
         }
 

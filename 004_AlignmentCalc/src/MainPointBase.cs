@@ -90,7 +90,7 @@ namespace AlignmentCalc
             {
                 // For 30.1530, d=30, m=0.15 and s=0.0030, giving 30 + 0.25 + 0.008333 = 30.258333
                 // decimal degrees.
-                double d = Math.Floor(angle);
+                double d = Math.Floor(Math.Round(angle, 6));
                 double m = Math.Floor(Math.Round(angle * 100, 6)) * 0.01 - d;
                 double s = Math.Floor(Math.Round(angle * 10000, 6)) * 0.0001 - d - m;
                 return d + m / 0.6 + s / 0.36;

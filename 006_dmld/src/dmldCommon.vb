@@ -56,7 +56,7 @@ Public Module dmldCommon
 
     ''' <summary>DM要素のオブジェクトデータテーブルが無ければ定義し、作図中はそれを使う</summary>
     Public Sub InitODTable()
-        Dim prj As ProjectModel = HostMapApplicationServices.Application.ActiveProject
+        Dim prj = HostMapApplicationServices.Application.ActiveProject
         Dim tbls As Tables = prj.ODTables
         If Not tbls.IsTableDefined(DmODTableName) Then
             Dim defs As FieldDefinitions = prj.MapUtility.NewODFieldDefinitions()

@@ -172,7 +172,7 @@ namespace AlignmentCalc.Tests
         {
             var rows = Call<List<MidPoint>>(typeof(Intermediate), "GetMidPointColFromImportedData", civDoc, ts, Align("IP"));
             Assert.Equal(new[] { "BP", "" }, rows.Select(r => r.mainPointName));
-            Assert.Equal(1.25, rows[0].direction, 9);
+            Assert.Equal((1.25, 60.0), (Math.Round(rows[0].direction, 9), Math.Round(rows[1].direction, 9)));
             Assert.Equal((20.0, 20.0, 90.0), (rows[1].length.Value, rows[1].chordLength.Value, rows[1].chordDirection.Value));
         }
     }

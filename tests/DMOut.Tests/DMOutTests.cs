@@ -87,10 +87,11 @@ namespace DMOut.Tests
         }
 
         [Fact]
-        public void ExportWritesTheLineAndCircleRelativeToTheBasePoint()
+        public void ExportWritesTheLineCircleAnd3dPolylineRelativeToTheBasePoint()
         {
             var db = NewDrawing();
             Add(db, new Line(new Point3d(110, 220, 0), new Point3d(130, 250, 0)) { Layer = "2101" });
+            Add(db, new Polyline3d(Poly3dType.SimplePoly, new Point3dCollection(new[] { new Point3d(101, 202, 3), new Point3d(104, 206, 5) }), false) { Layer = "2102" });
             Add(db, new Circle(new Point3d(105, 205, 0), Vector3d.ZAxis, 2.5));
             var file = Path.Combine(Path.GetTempPath(), "dmout_" + Guid.NewGuid().ToString("N") + ".dm");
             try
@@ -104,6 +105,9 @@ namespace DMOut.Tests
                 var line = Array.FindIndex(records, r => r.StartsWith("E2"));
                 Assert.Equal("2101", records[line].Substring(2, 4));
                 Assert.Equal("     20000     10000     50000     30000", records[line + 1].Substring(0, 40));
+                // The 3D polyline's vertices, read through the transaction: X Y Z of two points a record.
+                var poly = Array.FindIndex(records, r => r.StartsWith("E22102"));
+                Assert.Equal("      2000      1000      3000      6000      4000      5000", records[poly + 1].Substring(0, 60));
                 var circle = Array.FindIndex(records, r => r.StartsWith("E3"));
                 Assert.Equal("0000", records[circle].Substring(2, 4));
                 Assert.Equal("2500", records[circle].Substring(35, 10).Trim());

@@ -41,7 +41,7 @@ namespace DMOut.Common
                 foreach (ObjectId id in ms)
                 {
                     var ent = tr.GetObject(id, OpenMode.ForRead) as Entity;
-                    var el = Element(ent);
+                    var el = Element(ent, tr);
                     if (el == null) continue;
                     var pts = el.Points.Select(p => new Point3d(p.Y - baseY, p.X - baseX, p.Z)).ToList();
                     foreach (var p in pts)
@@ -80,7 +80,7 @@ namespace DMOut.Common
             public string Text = "";
         }
 
-        private static Elem Element(Entity ent)
+        private static Elem Element(Entity ent, Transaction tr)
         {
             switch (ent)
             {
@@ -93,7 +93,7 @@ namespace DMOut.Common
                     return e2.Points.Count > 1 ? e2 : null;
                 case Polyline3d p3:
                     var e3 = new Elem { Type = p3.Closed ? "E1" : "E2", Is3D = true };
-                    e3.Points.AddRange(p3.Vertices.Select(v => v.Position));
+                    foreach (ObjectId vid in p3) e3.Points.Add(((PolylineVertex3d)tr.GetObject(vid, OpenMode.ForRead)).Position);
                     if (p3.Closed && e3.Points.Count > 0) e3.Points.Add(e3.Points[0]);
                     return e3.Points.Count > 1 ? e3 : null;
                 case Circle c:

@@ -4,6 +4,7 @@ using Autodesk.Civil.DatabaseServices;
 using Autodesk.Gis.Map;
 using Autodesk.Gis.Map.ObjectData;
 using DataType = Autodesk.Gis.Map.Constants.DataType;
+using Table = Autodesk.Gis.Map.ObjectData.Table;
 using LandXmlInEx.Builder;
 using System;
 using System.Collections.Generic;

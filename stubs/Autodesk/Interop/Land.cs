@@ -333,6 +333,7 @@ namespace Autodesk.AECC.Interop.Land
 
     public interface IAeccProfile
     {
+        string Handle { get; }
         string Name { get; }
         AeccProfileType Type { get; }
         double StartingStation { get; }
@@ -345,6 +346,7 @@ namespace Autodesk.AECC.Interop.Land
     {
         internal AeccProfile(Profile profile) { Profile = profile; }
         internal Profile Profile { get; }
+        public string Handle => Profile.Handle.ToString();
         public string Name => Profile.Name;
         public AeccProfileType Type => (AeccProfileType)(int)Profile.ProfileType;
         public double StartingStation => Profile.StartingStation;
@@ -368,8 +370,6 @@ namespace Autodesk.AECC.Interop.Land
     {
         double Station { get; }
         double Elevation { get; }
-        /// <summary>Length of the vertical curve at the PVI (0: none).</summary>
-        double CurveLength { get; }
     }
 
     public partial class AeccProfilePVI : IAeccProfilePVI
@@ -378,7 +378,6 @@ namespace Autodesk.AECC.Interop.Land
         internal AeccProfilePVI(ProfilePVI pvi) { this.pvi = pvi; }
         public double Station => pvi.Station;
         public double Elevation => pvi.Elevation;
-        public double CurveLength => pvi.CurveLength;
     }
 
     public interface IAeccProfilePVIs

@@ -1,5 +1,7 @@
 // Plain stand-in of the CAD host's map extension API (the project of the active drawing), only what the add-ins call.
 using Autodesk.Gis.Map.ObjectData;
+using Autodesk.Gis.Map.Project;
+using Autodesk.Gis.Map.Utilities;
 using AcApp = Autodesk.AutoCAD.ApplicationServices.Application;
 
 namespace Autodesk.AutoCAD.DatabaseServices
@@ -23,7 +25,10 @@ namespace Autodesk.Gis.Map
         /// <summary>The project of the active drawing.</summary>
         public ProjectModel ActiveProject => new ProjectModel(AcApp.DocumentManager.MdiActiveDocument.Database);
     }
+}
 
+namespace Autodesk.Gis.Map.Project
+{
     public class ProjectModel
     {
         private readonly Autodesk.AutoCAD.DatabaseServices.Database db;
@@ -40,7 +45,10 @@ namespace Autodesk.Gis.Map
 
         public MapUtility MapUtility { get; } = new MapUtility();
     }
+}
 
+namespace Autodesk.Gis.Map.Utilities
+{
     public class MapUtility
     {
         public FieldDefinitions NewODFieldDefinitions() => new FieldDefinitions();
