@@ -85,15 +85,23 @@ namespace AcadHost
             RunSent(doc);
         }
 
-        /// <summary>Prints the command strings sent to the host; runs those that name a loaded command.</summary>
+        /// <summary>Prints the command strings sent to the host; runs those that name a loaded command. For any other (a host
+        /// command, not rebuilt here) it raises CommandWillStart and CommandEnded, so that add-in code waiting on it goes on.</summary>
         private static void RunSent(Document doc)
         {
             while (doc.SentCommands.Count > 0)
             {
                 var sent = doc.SentCommands.Dequeue();
                 Console.WriteLine("Command: " + sent.TrimEnd());
-                var first = sent.Trim().Split(' ', '\n', '\r').FirstOrDefault()?.TrimStart('.', '_', '-', '\'') ?? "";
+                var word = sent.Trim().Split(' ', '\n', '\r')[0];
+                var first = word.TrimStart('.', '_', '-', '\'');
                 if (IsCommand(first)) Execute(first);
+                else if (first.Length > 0)
+                {
+                    var name = word.TrimStart('.', '_', '\'').ToUpperInvariant();
+                    doc.RaiseCommandWillStart(name);
+                    doc.RaiseCommandEnded(name);
+                }
             }
         }
 

@@ -26,10 +26,14 @@ namespace LandXmlInEx.Tests
     {
         private static readonly string Data = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data");
 
-        /// <summary>Opens the drawing holding L1 and L2 and runs the command on the file; returns the printed output.</summary>
+        /// <summary>Opens an empty drawing that gets L1, L2 and L3 when the host's import starts, and runs the command
+        /// on the file; returns the printed output.</summary>
         private static string Import(string file, Action<DataSelectForm> pick = null)
         {
-            Host.Open(Path.Combine(Data, "road-drawing.xml"));
+            Host.Open().CommandWillStart += (s, e) =>
+            {
+                if (e.GlobalCommandName == "-AECCLANDXMLIN") DrawingXml.Read(Db, XDocument.Load(Path.Combine(Data, "road-drawing.xml")));
+            };
             Host.Load(typeof(LandXmlImporter).Assembly);
             var timer = new Timer { Interval = 50 };
             timer.Tick += (s, e) =>
@@ -56,7 +60,7 @@ namespace LandXmlInEx.Tests
         {
             var output = Import("road.xml");
             Assert.DoesNotContain("Exception", output);
-            Assert.Contains("Command: _.LandXMLIn \"" + Path.Combine(Data, "road.xml") + "\"", output);
+            Assert.Contains("Command: .-AeccLandXMLIn \"" + Path.Combine(Data, "road.xml") + "\"", output);
 
             var s = CivilApplication.ActiveDocument.Settings.DrawingSettings;
             Assert.Equal((AreaUnitType.SquareMeter, LinearUnitType.Meter, VolumeUnitType.CubicMeter, PressureUnitType.HPA, AngleFormatType.Decimal),
@@ -166,8 +170,8 @@ namespace LandXmlInEx.Tests
         public void Extract_CancelEndsTheCommand()
         {
             var output = Import("two.xml", form => ((Button)form.Controls.Find("cancelButton", true)[0]).PerformClick());
-            Assert.DoesNotContain("Command: _.LandXMLIn", output);
-            Assert.Equal("", Align("L1").Description + Align("L2").Description);
+            Assert.DoesNotContain("AeccLandXMLIn", output);
+            Assert.Empty(All<Alignment>());
         }
 
         [Fact]

@@ -9,7 +9,7 @@ namespace LandXmlInEx.Import
 {
     /// <summary>
     /// The command: picks the file (and one alignment of several), has the host import the
-    /// geometry, then runs the builders on the file.
+    /// geometry, then runs the builders on the file once that import has ended.
     /// </summary>
     public class LandXmlImporter
     {
@@ -32,8 +32,15 @@ namespace LandXmlInEx.Import
                 }
                 file = Path.Combine(Path.GetTempPath(), "newlandxml.xml");
             }
-            doc.SendStringToExecute($"_.LandXMLIn \"{file}\"\n", true, false, false);
-            Importer.Import(file);
+            CommandEventHandler ended = null;
+            ended = (sender, e) =>
+            {
+                if (e.GlobalCommandName.TrimStart('-') != "AECCLANDXMLIN") return;
+                doc.CommandEnded -= ended;
+                Importer.Import(file);
+            };
+            doc.CommandEnded += ended;
+            doc.SendStringToExecute($".-AeccLandXMLIn \"{file}\"\r", true, false, false);
         }
     }
 }
