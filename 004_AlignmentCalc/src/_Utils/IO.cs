@@ -108,9 +108,8 @@ namespace AlignmentCalc._Utils
                 Windows.MessageBox.Show($"{title} を Excel に保存しました。", "正常", Windows.MessageBoxButton.OK);
 
                 // The CSV path swaps the extension, e.g. C:\out\a.xlsm becomes C:\out\a.csv; a
-                // name with neither extension keeps its own name and the CSV write would target
-                // the workbook path itself.
-                SaveToCsv(excelName.Replace(".xlsx", ".csv").Replace(".xlsm", ".csv"), title, worksheet);
+                // name in upper case or with no extension gets .csv just the same.
+                SaveToCsv(Path.ChangeExtension(excelName, ".csv"), title, worksheet);
             }
         }
 
