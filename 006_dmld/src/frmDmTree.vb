@@ -60,6 +60,7 @@ Public Class frmDmTree
             ' The maximum comes from the preview read's element count, since the full read happens
             ' later inside the Try.
             .Maximum = oDmInfo.Elmnts.Count
+            .Value = 0
         End With
         ' During loading, the bar is moved to x = 0, over the file-name label.
         Me.ProgressBar.Location = Pos

@@ -9,7 +9,7 @@ Imports AcadApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
 Public Class frmListView
 
     ''' <summary>
-    ''' This must be set before the form is shown, because Activated and Closing read it.
+    ''' This must be set before the form is shown, because Load and Closing read it.
     ''' </summary>
     Public objInfo As CdmInfo
 #Region "プレビューコード"
@@ -62,10 +62,10 @@ Public Class frmListView
     End Sub
 
     ''' <summary>
-    ''' Activated runs each time the form regains focus, so the list is rebuilt from objInfo and any
-    ''' row edits not yet saved on closing are replaced.
+    ''' Load runs once, before the form is first shown, so the row edits the user makes are kept when
+    ''' the form regains focus, until Closing saves them.
     ''' </summary>
-    Private Sub frmListView_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+    Private Sub frmListView_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim lstls As CdmInfo.StElmCodeName
         Dim itmView As ListViewItem
 
@@ -94,7 +94,7 @@ Public Class frmListView
                 rgpPSTD.Checked = True
             End If
         Catch ex As Exception
-            AcadEditor.WriteMessage("frmListView frmListView_Activated1:error!" & ex.Message & vbCrLf)
+            AcadEditor.WriteMessage("frmListView frmListView_Load1:error!" & ex.Message & vbCrLf)
         End Try
 
         Try
@@ -102,12 +102,12 @@ Public Class frmListView
             Call initLayerListCombo(cmbLayList)
             ' With no ElmCode entries TopItem is Nothing, so this throws and the two settings
             ' below are skipped.
-            cmbLayList.Text = CType(ListView1.TopItem.SubItems.Item(1).Text, String)
+            cmbLayList.Text = CType(ListView1.TopItem.SubItems.Item(2).Text, String)
             cmbLayList.MaxDropDownItems = 30
             cmbLayList.Visible = False
 
         Catch ex As Exception
-            AcadEditor.WriteMessage("frmListView frmListView_Activated2:error!" & ex.Message & vbCrLf)
+            AcadEditor.WriteMessage("frmListView frmListView_Load2:error!" & ex.Message & vbCrLf)
         End Try
     End Sub
 
@@ -161,7 +161,7 @@ Public Class frmListView
                 vLayNames.Add(lstls, lstls.Name)
             Next itmview
             objInfo.ElmCode = vLayNames
-            ' This mirrors the mapping in Activated: 0 for major class, 1 for the layer list, 2
+            ' This mirrors the mapping in Load: 0 for major class, 1 for the layer list, 2
             ' for PSTD.
             If rgpKind.Checked Then
                 objInfo.LayerMode = 0

@@ -219,17 +219,15 @@ Public Class DmldTests
             Ui.Answering(Sub() f.MnuOptLay.PerformClick(),
                          Sub(d)
                              Dim lv = CType(d, frmListView)
-                             Ui.WaitFor(Function() lv.ListView1.Items.Count > 0)
-                             If lv.ListView1.Items.Count = 0 Then Ui.Activate(lv) ' another window kept the focus
                              rows = lv.ListView1.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text & "=" & i.SubItems(2).Text).ToArray()
                              pstd = lv.rgpPSTD.Checked
-                             ' Activated again, as when the window gets the focus back: the layer list is not doubled.
-                             Ui.Activate(lv)
-                             layers = lv.cmbLayList.Items.Count
                              Dim road = lv.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.SubItems(1).Text = "道路")
                              road.Selected = True
                              lv.cmbLayList.SelectedIndex = lv.cmbLayList.Items.IndexOf("道路線")
                              lv.rgpLayerList.Checked = True
+                             ' The focus leaves the form and comes back: the edits stay and the layer list is not doubled.
+                             Ui.Activate(lv)
+                             layers = lv.cmbLayList.Items.Count
                              lv.Close()
                          End Sub)
             Assert.True(pstd)

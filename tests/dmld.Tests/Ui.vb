@@ -78,15 +78,6 @@ Friend Module Ui
         GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
     End Sub
 
-    ''' <summary>Lets the form handle its events until the condition holds (at most 5 s).</summary>
-    Public Sub WaitFor(condition As Func(Of Boolean))
-        Dim sw = Diagnostics.Stopwatch.StartNew()
-        While Not condition() AndAlso sw.ElapsedMilliseconds < 5000
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        End While
-    End Sub
-
     ''' <summary>Runs the action and returns what it wrote on the command line.</summary>
     Public Function CommandLine(action As Action) As String
         Dim old = Console.Out
