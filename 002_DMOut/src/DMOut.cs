@@ -30,9 +30,10 @@ namespace DMOut
 
             try
             {
-                FrmPara opts = new FrmPara();
+                using FrmPara opts = new FrmPara();
 
-                // The dialog is modal, so the command waits here until the user closes it.
+                // The dialog is modal, so the command waits here until the user closes it; the form
+                // is disposed when the command ends.
                 Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(null, opts, false);
 
             }
