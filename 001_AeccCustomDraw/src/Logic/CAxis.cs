@@ -101,6 +101,7 @@ namespace AeccCustomDraw.Logic
             // MiddleRight makes the text end at its location, so labels stay left of the ticks
             // whatever their width.
             acMText.Attachment = AttachmentPoint.MiddleRight;
+            p1 = new Point3d(x1, y1, z);
             acMText.Location = p1;
             acMText.Contents = "0";
             if (!String.IsNullOrEmpty(LayerName))
@@ -119,6 +120,9 @@ namespace AeccCustomDraw.Logic
                 // Marks step down by Space from Outpos, e.g. Y = 100 and Space = 2 give 98, 96, 94
                 // and 92.
                 y1 = Outpos.Y - i * Space;
+                // Each label is an entity of its own in the block.
+                acMText = new MText();
+                p1 = new Point3d(x1, y1, z);
                 acMText.ColorIndex = Color;
                 acMText.TextHeight = TextHeight;
                 acMText.Width = 0;
@@ -136,21 +140,26 @@ namespace AeccCustomDraw.Logic
                 x1 = Outpos.X - aLength / 2;
                 x2 = Outpos.X + aLength / 2;
                 y2 = y1;
+                p1 = new Point3d(x1, y1, z);
+                p2 = new Point3d(x2, y2, z);
                 acLine = new Line(p1, p2);
                 acLine.ColorIndex = Color;
                 if (!String.IsNullOrEmpty(LayerName))
                 {
                     acLine.Layer = LayerName;
-                    BlockTableRecord.AppendEntity(acLine);
-                    acTrans.AddNewlyCreatedDBObject(acLine, true);
                 }
+                BlockTableRecord.AppendEntity(acLine);
+                acTrans.AddNewlyCreatedDBObject(acLine, true);
             }
 
             for (i = 1; i <= idiv; i++)
             {
                 shtxt = (i * 10).ToString();
                 x1 = Outpos.X - aLength / 2 - 0.5;
-                y1 = Outpos.Y - i * Space;
+                // The upper half mirrors the lower: marks step up by Space from Outpos.
+                y1 = Outpos.Y + i * Space;
+                acMText = new MText();
+                p1 = new Point3d(x1, y1, z);
                 acMText.ColorIndex = Color;
                 acMText.TextHeight = TextHeight;
                 acMText.Width = 0;
@@ -167,14 +176,16 @@ namespace AeccCustomDraw.Logic
                 x1 = Outpos.X - aLength / 2;
                 x2 = Outpos.X + aLength / 2;
                 y2 = y1;
+                p1 = new Point3d(x1, y1, z);
+                p2 = new Point3d(x2, y2, z);
                 acLine = new Line(p1, p2);
                 acLine.ColorIndex = Color;
                 if (!String.IsNullOrEmpty(LayerName))
                 {
                     acLine.Layer = LayerName;
-                    BlockTableRecord.AppendEntity(acLine);
-                    acTrans.AddNewlyCreatedDBObject(acLine, true);
                 }
+                BlockTableRecord.AppendEntity(acLine);
+                acTrans.AddNewlyCreatedDBObject(acLine, true);
             }
         }
 
@@ -214,6 +225,7 @@ namespace AeccCustomDraw.Logic
             acMText.TextHeight = TextHeight;
             acMText.Width = 0;
             acMText.Attachment = AttachmentPoint.MiddleRight;
+            p1 = new Point3d(x1, y1, z);
             acMText.Location = p1;
             acMText.Contents = "0";
             if (!String.IsNullOrEmpty(LayerName))
@@ -227,6 +239,7 @@ namespace AeccCustomDraw.Logic
                 shtxt = (i * 10).ToString();
                 x1 = Outpos.X - aLength / 2 - 0.5;
                 y1 = Outpos.Y - i * Space;
+                p1 = new Point3d(x1, y1, z);
                 acMText.ColorIndex = Color;
                 acMText.TextHeight = TextHeight;
                 acMText.Width = 0;
@@ -242,20 +255,24 @@ namespace AeccCustomDraw.Logic
                 x1 = Outpos.X - aLength / 2;
                 x2 = Outpos.X + aLength / 2;
                 y2 = y1;
+                p1 = new Point3d(x1, y1, z);
+                p2 = new Point3d(x2, y2, z);
                 acLine = new Line(p1, p2);
                 acLine.ColorIndex = Color;
                 if (!String.IsNullOrEmpty(LayerName))
                 {
                     acLine.Layer = LayerName;
-                    wd.Geometry.Draw(acLine);
                 }
+                wd.Geometry.Draw(acLine);
             }
 
             for (i = 1; i <= idiv; i++)
             {
                 shtxt = (i * 10).ToString();
                 x1 = Outpos.X - aLength / 2 - 0.5;
-                y1 = Outpos.Y - i * Space;
+                // The upper half mirrors the lower: marks step up by Space from Outpos.
+                y1 = Outpos.Y + i * Space;
+                p1 = new Point3d(x1, y1, z);
                 acMText.ColorIndex = Color;
                 acMText.TextHeight = TextHeight;
                 acMText.Width = 0;
@@ -271,13 +288,15 @@ namespace AeccCustomDraw.Logic
                 x1 = Outpos.X - aLength / 2;
                 x2 = Outpos.X + aLength / 2;
                 y2 = y1;
+                p1 = new Point3d(x1, y1, z);
+                p2 = new Point3d(x2, y2, z);
                 acLine = new Line(p1, p2);
                 acLine.ColorIndex = Color;
                 if (!String.IsNullOrEmpty(LayerName))
                 {
                     acLine.Layer = LayerName;
-                    wd.Geometry.Draw(acLine);
                 }
+                wd.Geometry.Draw(acLine);
             }
         }
     }
