@@ -49,7 +49,7 @@ namespace AeccCustomDraw.Logic
         /// </summary>
         public void Create(Transaction acTrans)
         {
-            Line[] lines = new Line[5];
+            Line[] lines = new Line[6];
             MText text1 = null, text2 = null;
             double LenlineBase = this.Length;
             Vector3d normal = new Vector3d(0, 0, 1);
@@ -84,34 +84,40 @@ namespace AeccCustomDraw.Logic
 
             if (!isOneLine)
             {
-                x1 = this.Position.X; y1 = this.Position.Y; z1 = normal.Z;
-                x2 = x1 + step; y2 = this.Position.Y; z2 = normal.Z;
+                // Each segment starts where the one before ends (lastPnt), at the elevation of Position.
+                x1 = this.Position.X; y1 = this.Position.Y; z1 = Position.Z;
+                x2 = x1 + step; y2 = this.Position.Y; z2 = Position.Z;
                 lines[0] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                lastPnt = lines[0].EndPoint;
 
                 currentPnt = new Point3d(lastPnt.X, lastPnt.Y, lastPnt.Z);
                 x2 = currentPnt.X;
-                if (IsLiftUp) y2 = Position.Y - hight; else y2 = Position.Y + hight; z2 = normal.Z;
-                lines[0] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                if (IsLiftUp) y2 = Position.Y - hight; else y2 = Position.Y + hight; z2 = Position.Z;
+                lines[1] = new Line(currentPnt, new Point3d(x2, y2, z2));
+                lastPnt = lines[1].EndPoint;
 
                 currentPnt = new Point3d(lastPnt.X, lastPnt.Y, lastPnt.Z);
                 x2 = currentPnt.X;
-                if (IsLiftUp) y2 = Position.Y + hight; else y2 = Position.Y - hight; z2 = normal.Z;
-                lines[1] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                if (IsLiftUp) y2 = Position.Y + hight; else y2 = Position.Y - hight; z2 = Position.Z;
+                lines[2] = new Line(currentPnt, new Point3d(x2, y2, z2));
+                lastPnt = lines[2].EndPoint;
 
                 currentPnt = new Point3d(lastPnt.X, lastPnt.Y, lastPnt.Z);
                 x2 = currentPnt.X + exLenX;
-                y2 = Position.Y + hight; z2 = normal.Z;
-                lines[2] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                y2 = Position.Y + hight; z2 = Position.Z;
+                lines[3] = new Line(currentPnt, new Point3d(x2, y2, z2));
+                lastPnt = lines[3].EndPoint;
 
                 currentPnt = new Point3d(lastPnt.X, lastPnt.Y, lastPnt.Z);
                 x2 = currentPnt.X;
-                y2 = Position.Y; z2 = normal.Z;
-                lines[3] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                y2 = Position.Y; z2 = Position.Z;
+                lines[4] = new Line(currentPnt, new Point3d(x2, y2, z2));
+                lastPnt = lines[4].EndPoint;
 
                 currentPnt = new Point3d(lastPnt.X, lastPnt.Y, lastPnt.Z);
                 x2 = currentPnt.X + step;
-                y2 = Position.Y; z2 = normal.Z;
-                lines[4] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                y2 = Position.Y; z2 = Position.Z;
+                lines[5] = new Line(currentPnt, new Point3d(x2, y2, z2));
 
                 text1 = new MText();
                 text1.TextHeight = this.TextHeight;
@@ -154,6 +160,7 @@ namespace AeccCustomDraw.Logic
                 lines[1] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
 
+                // From the top of the riser each segment starts where the one before ends.
                 if (IsLiftUp)
                 {
                     y1 = y2;
@@ -163,18 +170,21 @@ namespace AeccCustomDraw.Logic
                     x2 = x2 + 1;
                     lines[2] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    x1 = x2;
                     y2 = y2 - hight;
                     lines[3] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    y1 = y2;
                     x2 = x2 + exLenX;
                     // The far end is raised by a second rise, giving the sloped segment the same
                     // 15° pitch as the labels across the text width.
                     y2 = Position.Y + hight + Radius / 2 + hight;
                     lines[4] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    x1 = x2; y1 = y2;
                     y2 = y2 - hight;
-                    // This sixth segment is added here because the lines array holds only five. It
-                    // gets the same layer and colour handling as the loop below.
+                    // This sixth segment is added here, as the branch fills only five slots of the
+                    // lines array. It gets the same layer and colour handling as the loop below.
                     Line lineLast = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
                     // An empty LayerName leaves the entity on whatever layer it gets by default,
                     // rather than assigning an empty name.
@@ -191,13 +201,16 @@ namespace AeccCustomDraw.Logic
                     x2 = x2 - 1;
                     lines[2] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    x1 = x2;
                     y2 = y2 - hight;
                     lines[3] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    y1 = y2;
                     x2 = x2 - exLenX;
                     y2 = Position.Y + hight + Radius / 2 + hight;
                     lines[4] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    x1 = x2; y1 = y2;
                     y2 = y2 - hight;
                     Line lineLast = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
                     if (!string.IsNullOrEmpty(this.LayerName)) lineLast.Layer = this.LayerName;
@@ -220,9 +233,9 @@ namespace AeccCustomDraw.Logic
                 if (IsLiftUp) text2.Rotation = Math.PI / 12; else text2.Rotation = Math.PI / 12 * 23;
                 text2.Attachment = AttachmentPoint.TopCenter;
             }
-            // Every slot of lines must be non-null by this point. Both branches fill indices 0 to
-            // 4 before reaching the loop.
-            for (i = 0; i < 5; i++)
+            // The split layout fills all six slots; the one-line layout fills the first five and
+            // adds its sixth segment in its branch.
+            for (i = 0; i < lines.Length && lines[i] != null; i++)
             {
                 if (!string.IsNullOrEmpty(this.LayerName)) lines[i].Layer = this.LayerName;
                 lines[i].ColorIndex = this.IneColor;
@@ -251,7 +264,7 @@ namespace AeccCustomDraw.Logic
         /// </summary>
         public void Create(WorldDraw wd)
         {
-            Line[] lines = new Line[5];
+            Line[] lines = new Line[6];
             MText text1 = null, text2 = null;
             double LenlineBase = this.Length;
             Vector3d normal = new Vector3d(0, 0, 1);
@@ -277,34 +290,40 @@ namespace AeccCustomDraw.Logic
 
             if (!isOneLine)
             {
-                x1 = this.Position.X; y1 = this.Position.Y; z1 = normal.Z;
-                x2 = x1 + step; y2 = this.Position.Y; z2 = normal.Z;
+                // Each segment starts where the one before ends (lastPnt), at the elevation of Position.
+                x1 = this.Position.X; y1 = this.Position.Y; z1 = Position.Z;
+                x2 = x1 + step; y2 = this.Position.Y; z2 = Position.Z;
                 lines[0] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                lastPnt = lines[0].EndPoint;
 
                 currentPnt = new Point3d(lastPnt.X, lastPnt.Y, lastPnt.Z);
                 x2 = currentPnt.X;
-                if (IsLiftUp) y2 = Position.Y - hight; else y2 = Position.Y + hight; z2 = normal.Z;
-                lines[0] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                if (IsLiftUp) y2 = Position.Y - hight; else y2 = Position.Y + hight; z2 = Position.Z;
+                lines[1] = new Line(currentPnt, new Point3d(x2, y2, z2));
+                lastPnt = lines[1].EndPoint;
 
                 currentPnt = new Point3d(lastPnt.X, lastPnt.Y, lastPnt.Z);
                 x2 = currentPnt.X;
-                if (IsLiftUp) y2 = Position.Y + hight; else y2 = Position.Y - hight; z2 = normal.Z;
-                lines[1] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                if (IsLiftUp) y2 = Position.Y + hight; else y2 = Position.Y - hight; z2 = Position.Z;
+                lines[2] = new Line(currentPnt, new Point3d(x2, y2, z2));
+                lastPnt = lines[2].EndPoint;
 
                 currentPnt = new Point3d(lastPnt.X, lastPnt.Y, lastPnt.Z);
                 x2 = currentPnt.X + exLenX;
-                y2 = Position.Y + hight; z2 = normal.Z;
-                lines[2] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                y2 = Position.Y + hight; z2 = Position.Z;
+                lines[3] = new Line(currentPnt, new Point3d(x2, y2, z2));
+                lastPnt = lines[3].EndPoint;
 
                 currentPnt = new Point3d(lastPnt.X, lastPnt.Y, lastPnt.Z);
                 x2 = currentPnt.X;
-                y2 = Position.Y; z2 = normal.Z;
-                lines[3] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                y2 = Position.Y; z2 = Position.Z;
+                lines[4] = new Line(currentPnt, new Point3d(x2, y2, z2));
+                lastPnt = lines[4].EndPoint;
 
                 currentPnt = new Point3d(lastPnt.X, lastPnt.Y, lastPnt.Z);
                 x2 = currentPnt.X + step;
-                y2 = Position.Y; z2 = normal.Z;
-                lines[4] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
+                y2 = Position.Y; z2 = Position.Z;
+                lines[5] = new Line(currentPnt, new Point3d(x2, y2, z2));
 
                 text1 = new MText();
                 text1.TextHeight = this.TextHeight;
@@ -339,19 +358,23 @@ namespace AeccCustomDraw.Logic
                 lines[1] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
 
+                // From the top of the riser each segment starts where the one before ends.
                 if (IsLiftUp)
                 {
                     y1 = y2;
                     x2 = x2 + 1;
                     lines[2] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    x1 = x2;
                     y2 = y2 - hight;
                     lines[3] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    y1 = y2;
                     x2 = x2 + exLenX;
                     y2 = Position.Y + hight + Radius / 2 + hight;
                     lines[4] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    x1 = x2; y1 = y2;
                     y2 = y2 - hight;
                     Line lineLast = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
                     if (!string.IsNullOrEmpty(this.LayerName)) lineLast.Layer = this.LayerName;
@@ -366,13 +389,16 @@ namespace AeccCustomDraw.Logic
                     x2 = x2 - 1;
                     lines[2] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    x1 = x2;
                     y2 = y2 - hight;
                     lines[3] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    y1 = y2;
                     x2 = x2 - exLenX;
                     y2 = Position.Y + hight + Radius / 2 + hight;
                     lines[4] = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
 
+                    x1 = x2; y1 = y2;
                     y2 = y2 - hight;
                     Line lineLast = new Line(new Point3d(x1, y1, z1), new Point3d(x2, y2, z2));
                     if (!string.IsNullOrEmpty(this.LayerName)) lineLast.Layer = this.LayerName;
@@ -396,7 +422,7 @@ namespace AeccCustomDraw.Logic
             }
             // Layer and colour are set before Draw, so the display matches what the database
             // overload would create.
-            for (i = 0; i < 5; i++)
+            for (i = 0; i < lines.Length && lines[i] != null; i++)
             {
                 if (!string.IsNullOrEmpty(this.LayerName)) lines[i].Layer = this.LayerName;
                 lines[i].ColorIndex = this.IneColor;
