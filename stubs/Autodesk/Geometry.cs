@@ -102,4 +102,10 @@ namespace Autodesk.AutoCAD.Geometry
         public Point2dCollection() { }
         public Point2dCollection(Point2d[] points) : base(points) { }
     }
+
+    public partial class DoubleCollection : List<double>
+    {
+        public DoubleCollection() { }
+        public DoubleCollection(double[] values) : base(values) { }
+    }
 }

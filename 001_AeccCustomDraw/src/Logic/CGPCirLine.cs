@@ -76,8 +76,8 @@ namespace AeccCustomDraw.Logic
             MText[] acMText = new MText[3];
             for (int i = 0; i < 3; i++)
                 acMText[i] = new MText();
-            Line acLine1 = new Line();
-            Line acLine2 = new Line();
+            Line acLine1 = null;
+            Line acLine2 = null;
             Circle acCir = new Circle(Outpos, vector, Radius);
             double x1, y1, z1, x2, y2, z2;
             double x, y, z;
@@ -164,42 +164,23 @@ namespace AeccCustomDraw.Logic
             wd.Geometry.Draw(acLine2);
             wd.Geometry.Draw(arc);
 
-            using (Transaction acTrans = acCurDb.TransactionManager.StartTransaction())
             {
-                BlockTable acBlkTbl;
-                acBlkTbl = acTrans.GetObject(acCurDb.BlockTableId,
-                    OpenMode.ForRead) as BlockTable;
-
-                BlockTableRecord acBlkTblRec;
-                acBlkTblRec = acTrans.GetObject(acBlkTbl[BlockTableRecord.ModelSpace],
-                    OpenMode.ForWrite) as BlockTableRecord;
-
-                ObjectIdCollection acObjIdColl = new ObjectIdCollection();
-
-                // The boundary entities need object ids for AppendLoop and for the associative
-                // hatch, so they are added to model space first.
-                ObjectId acObjId1 = acBlkTblRec.AppendEntity(acLine2);
-                ObjectId acObjId2 = acBlkTblRec.AppendEntity(arc);
-
-                acTrans.AddNewlyCreatedDBObject(acLine2, true);
-                acTrans.AddNewlyCreatedDBObject(arc, true);
-
-                acObjIdColl.Add(acObjId1);
-                acObjIdColl.Add(acObjId2);
+                // The hatch is drawn only, so its loop is the half circle itself: from the first end
+                // of the diameter a half turn counter-clockwise (bulge 1) to the other, then back
+                // along the diameter. Nothing is added to a database while drawing.
+                Point2dCollection acVertices = new Point2dCollection(new Point2d[] {
+                    new Point2d(arc.StartPoint.X, arc.StartPoint.Y), new Point2d(arc.EndPoint.X, arc.EndPoint.Y) });
+                DoubleCollection acBulges = new DoubleCollection(new double[] { 1, 0 });
 
                 Hatch acHatch = new Hatch();
-                // The hatch is added to the database before its pattern and loop are set.
-                acBlkTblRec.AppendEntity(acHatch);
-                acTrans.AddNewlyCreatedDBObject(acHatch, true);
 
                 acHatch.SetHatchPattern(HatchPatternType.PreDefined,
                     "SOLID");
 
                 acHatch.SetDatabaseDefaults();
-                acHatch.Associative = true;
 
                 acHatch.AppendLoop(
-                            HatchLoopTypes.SelfIntersecting, acObjIdColl);
+                            HatchLoopTypes.Polyline, acVertices, acBulges);
 
                 acHatch.PatternScale = 1;
                 acHatch.PatternAngle = 0;
@@ -214,6 +195,7 @@ namespace AeccCustomDraw.Logic
                 }
                 acHatch.ColorIndex = Color;
                 wd.Geometry.Draw(acHatch);
+                acHatch.Dispose();
             }
 
             for (int i = 0; i < 3; i++)
@@ -234,6 +216,9 @@ namespace AeccCustomDraw.Logic
             acCir.ColorIndex = Color;
             wd.Geometry.Draw(acLine1);
             wd.Geometry.Draw(acCir);
+            // The entities were drawn only; none of them belongs to a database.
+            foreach (Entity drawn in new Entity[] { acLine1, acLine2, arc, acCir, acMText[0], acMText[1], acMText[2] })
+                drawn.Dispose();
         }
     }
 }

@@ -89,30 +89,17 @@ public void Create(WorldDraw wd)
 		}
 		_line2.ColorIndex = (int)Color;
 		arc.ColorIndex = (int)Color;
-		BlockTableRecord.AppendEntity(_line2);
-		BlockTableRecord.AppendEntity(arc);
 		wd.Geometry.Draw(_line2);
 		wd.Geometry.Draw(arc);
-		Database workingDatabase = HostApplicationServices.WorkingDatabase;
-		using (Transaction _transaction = workingDatabase.TransactionManager.StartTransaction())
 		{
-			BlockTable _blocktable = _transaction.GetObject(workingDatabase.BlockTableId, OpenMode.ForRead, false, false) as BlockTable;
-			BlockTableRecord = (_transaction.GetObject(_blocktable[BlockTableRecord.ModelSpace], OpenMode.ForWrite, false, false) as BlockTableRecord);
-			BlockTableRecord.AppendEntity(_line2);
-			_transaction.AddNewlyCreatedDBObject(_line2, true);
-			BlockTableRecord.AppendEntity(arc);
-			_transaction.AddNewlyCreatedDBObject(arc, true);
-			// The boundary loop refers to ObjectIds, so the edges are added to the database first.
-			ObjectIdCollection edgeArray = new ObjectIdCollection();
-			edgeArray.Add(_line2.ObjectId);
-			edgeArray.Add(arc.ObjectId);
+			// The marker is drawn only, so nothing is added to a database: the loop is the half
+			// circle itself, a half turn counter-clockwise (bulge 1) from the arc's start to its end,
+			// then back along the diameter.
+			Point2dCollection vertices = new Point2dCollection(new Point2d[] { new Point2d(arc.StartPoint.X, arc.StartPoint.Y), new Point2d(arc.EndPoint.X, arc.EndPoint.Y) });
 			Hatch _hatch = new Hatch();
-			BlockTableRecord.AppendEntity(_hatch);
-			_transaction.AddNewlyCreatedDBObject(_hatch, true);
 			_hatch.SetHatchPattern(HatchPatternType.PreDefined, "SOLID");
 			_hatch.SetDatabaseDefaults();
-			_hatch.Associative = true;
-			_hatch.AppendLoop(HatchLoopTypes.SelfIntersecting, edgeArray);
+			_hatch.AppendLoop(HatchLoopTypes.Polyline, vertices, new DoubleCollection(new double[] { 1.0, 0.0 }));
 			_hatch.PatternScale = 1.0;
 			_hatch.PatternAngle = 0.0;
 			_hatch.SetHatchPattern(HatchPatternType.PreDefined, "SOLID");
@@ -124,7 +111,6 @@ public void Create(WorldDraw wd)
 			}
 			_hatch.ColorIndex = (int)Color;
 			_circle.ColorIndex = (int)Color;
-			BlockTableRecord.AppendEntity(_circle);
 			wd.Geometry.Draw(_hatch);
 			wd.Geometry.Draw(_circle);
 		}
@@ -136,16 +122,14 @@ public void Create(WorldDraw wd)
 			_circle.Layer = LayerName;
 		}
 		_circle.ColorIndex = (int)Color;
-		// The ObjectId returned by AppendEntity becomes the full-circle hatch boundary.
-		ObjectId item = BlockTableRecord.AppendEntity(_circle);
 		wd.Geometry.Draw(_circle);
-		ObjectIdCollection edgeArray = new ObjectIdCollection();
-		edgeArray.Add(item);
+		// The full-circle loop is two half turns counter-clockwise (bulge 1), from the right end of
+		// the horizontal diameter to the left end and back; nothing is added to a database.
+		Point2dCollection vertices = new Point2dCollection(new Point2d[] { new Point2d(Outpos.X + Radius, Outpos.Y), new Point2d(Outpos.X - Radius, Outpos.Y) });
 		Hatch _hatch = new Hatch();
 		_hatch.SetHatchPattern(HatchPatternType.PreDefined, "SOLID");
 		_hatch.SetDatabaseDefaults();
-		_hatch.Associative = true;
-		_hatch.AppendLoop(HatchLoopTypes.SelfIntersecting, edgeArray);
+		_hatch.AppendLoop(HatchLoopTypes.Polyline, vertices, new DoubleCollection(new double[] { 1.0, 1.0 }));
 		_hatch.PatternScale = 1.0;
 		_hatch.PatternAngle = 0.0;
 		_hatch.SetHatchPattern(HatchPatternType.PreDefined, "SOLID");
@@ -155,7 +139,6 @@ public void Create(WorldDraw wd)
 			_hatch.Layer = LayerName;
 		}
 		_hatch.ColorIndex = (int)Color;
-		BlockTableRecord.AppendEntity(_hatch);
 		wd.Geometry.Draw(_hatch);
 	}
 	if (!string.IsNullOrEmpty(LayerName))

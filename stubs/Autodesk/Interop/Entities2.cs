@@ -1,6 +1,7 @@
 // Plain stand-in of the CAD host's API: the entities and drawing settings the profile-view overrule draws
 // with (multiline text, hatch, text extents, DIMSCALE/LUPREC, linetype loading).
 using System.Collections.Generic;
+using System.Linq;
 using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.DatabaseServices
@@ -30,6 +31,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public HatchLoopTypes LoopType { get; set; }
         /// <summary>Handles of the boundary objects, space separated.</summary>
         public string Boundary { get; set; } = "";
+        /// <summary>The vertices of a polyline loop, each with the bulge of the segment it starts.</summary>
+        public List<BulgeVertex> Polyline { get; set; } = new List<BulgeVertex>();
+    }
+
+    public partial class BulgeVertex
+    {
+        public BulgeVertex() { }
+        public BulgeVertex(Point2d vertex, double bulge) { Vertex = vertex; Bulge = bulge; }
+        public Point2d Vertex { get; set; }
+        public double Bulge { get; set; }
     }
 
     /// <summary>A hatch: its pattern and its loops of boundary objects.</summary>
@@ -48,6 +59,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
         public void AppendLoop(HatchLoopTypes loopType, ObjectIdCollection dbObjIds) =>
             Loops.Add(new HatchLoop { LoopType = loopType, Boundary = string.Join(" ", dbObjIds.ConvertAll(id => id.Handle.ToString())) });
+        public void AppendLoop(HatchLoopTypes loopType, Point2dCollection vertices, DoubleCollection bulges) =>
+            Loops.Add(new HatchLoop { LoopType = loopType, Polyline = vertices.Select((v, i) => new BulgeVertex(v, bulges[i])).ToList() });
         /// <summary>The fill follows the loops; nothing is kept beside them.</summary>
         public void EvaluateHatch(bool underEstimateNumLines) { }
     }
