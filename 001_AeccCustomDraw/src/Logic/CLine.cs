@@ -66,9 +66,11 @@ namespace AeccCustomDraw.Logic
 
                 if (!String.IsNullOrEmpty(linestyle))
                 {
-                    // The pattern is loaded from acadiso.lin into the working database but never
-                    // assigned to this line.
-                    db.LoadLineTypeFile(linestyle, "acadiso.lin");
+                    // The pattern is loaded from acadiso.lin into the working database on its first
+                    // use (a later load finds it there already) and assigned to this line.
+                    try { db.LoadLineTypeFile(linestyle, "acadiso.lin"); }
+                    catch (Autodesk.AutoCAD.Runtime.Exception ex) when (ex.ErrorStatus == ErrorStatus.DuplicateRecordName) { }
+                    line.Linetype = linestyle;
                 }
             }
 

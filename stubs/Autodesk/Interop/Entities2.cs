@@ -79,6 +79,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public int Luprec { get; set; } = 4;
         /// <summary>Names of the linetypes the drawing holds.</summary>
         public IEnumerable<string> Linetypes => linetypes;
-        public void LoadLineTypeFile(string ltName, string filename) => linetypes.Add(ltName);
+        /// <summary>Loads the linetype; one the drawing holds already is a duplicate.</summary>
+        public void LoadLineTypeFile(string ltName, string filename)
+        {
+            if (!linetypes.Add(ltName)) throw new Runtime.Exception(Runtime.ErrorStatus.DuplicateRecordName, ltName);
+        }
     }
 }
