@@ -821,8 +821,8 @@ namespace AeccCustomDraw
         private String getAngStr(double val)
         {
             String strbuf = String.Empty;
-            String szbuf = "                      ";
-            CADCommon.AcdbAngToS(val, 1, -1, szbuf);
+            System.Text.StringBuilder szbuf = new System.Text.StringBuilder(64);
+            CADCommon.AcdbAngToS(val, 1, -1, szbuf, (ulong)szbuf.Capacity);
             // Surrounding spaces and NUL characters are trimmed from the buffer before it is
             // returned.
             strbuf = String.Format("{0}", szbuf).Trim(' ').Trim('\0');
