@@ -66,8 +66,7 @@ namespace AeccCustomDraw.Logic
             Color = 256;
         }
         /// <summary>
-        /// Draws the marker at Outpos; the hatch also needs a transaction on the working database
-        /// because a hatch loop is built from object ids.
+        /// Draws the marker at Outpos; nothing is added to a database, the hatch included.
         /// </summary>
         public void Create(WorldDraw wd)
         {
@@ -81,7 +80,6 @@ namespace AeccCustomDraw.Logic
             Circle acCir = new Circle(Outpos, vector, Radius);
             double x1, y1, z1, x2, y2, z2;
             double x, y, z;
-            Database acCurDb = HostApplicationServices.WorkingDatabase;
 
             x1 = 0;
             y1 = 0;
