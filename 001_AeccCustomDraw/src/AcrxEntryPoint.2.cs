@@ -151,6 +151,9 @@ namespace AeccCustomDraw
                     wd.Geometry.Draw(subLt);
 
                     wd.Geometry.Draw(MuTxt);
+                    Lt.Dispose();
+                    subLt.Dispose();
+                    MuTxt.Dispose();
                 }//3
             }//for
         }//2
