@@ -1383,13 +1383,13 @@ namespace AeccCustomDraw
                                 bSet3 = false;
                             }
 
-                            // The group end marker uses the entity before the spiral out as its
+                            // The group end marker uses the entity after the spiral out as its
                             // neighbor. It is drawn only when the group end is strictly inside the
                             // window.
                             if (dEndStation > dStart && dEndStation < dEnd)
                             {
                                 int nStart = 0;
-                                nStart = pSpiralOut.EntityBefore;
+                                nStart = pSpiralOut.EntityAfter;
                                 preEnt = null;
                                 if (nStart <= cnt && nStart > 0)
                                 {

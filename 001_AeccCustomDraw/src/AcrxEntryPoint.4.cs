@@ -374,7 +374,7 @@ namespace AeccCustomDraw
                             linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, bandheight / 2 + origin.Y, linestart.Z);
                             //绘制特征线
                             vlinestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, linestart.Y + 1000 * iratio / dRadus, vlinestart.Z);
-                            vlineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, lineend.Y, vlineend.Z);
+                            vlineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, lineend.Y + 1000 * iratio / dRadus, vlineend.Z);
                             Autodesk.AutoCAD.DatabaseServices.Line vLine6 = new Autodesk.AutoCAD.DatabaseServices.Line(vlinestart, vlineend);
                             vLine6.ColorIndex = titlecolor;
                             vLine6.Layer = strLayer;

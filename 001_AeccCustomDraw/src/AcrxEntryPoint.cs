@@ -540,7 +540,6 @@ namespace AeccCustomDraw
                 if (i == 0)
                 {
                     dbstr = string.Format(acrxEntryPoint.dbstrForm, 0.0);
-                    oldsta = sta;
                 }
                 else
                 {
@@ -551,62 +550,62 @@ namespace AeccCustomDraw
                         double db = sta - oldsta;
                         dbstr = string.Format(acrxEntryPoint.dbstrForm, db);
                     }
-
-                    // Only stations inside the view range are drawn. Stations outside the range
-                    // still update oldsta, so the first visible interval is measured from the
-                    // nearest earlier station even when that station is off the view.
-                    if (sta >= pSta1 && sta <= pSta2)
-                    {
-                        // The x position is one drawing unit per station unit from the band
-                        // origin. For example, a station 120 with pSta1 = 100 draws at origin X +
-                        // 20.
-                        Point3d ptTop = new Point3d(sta - pSta1 + realoriginBand.X,
-                            txtMoveY + realoriginBand.Y,
-                            0);
-                        Point3d ptBottom = new Point3d(sta - pSta1 + realoriginBand.X,
-                            txtMoveY - acrxEntryPoint.BandTextOffset + realoriginBand.Y,
-                            0);
-
-                        Point3d ptUpper = new Point3d(sta - pSta1 + realoriginBand.X,
-                            0 + realoriginBand.Y,
-                            0);
-                        // This tick rises BandTextOffset from the band bottom. The first tick
-                        // hangs BandTextOffset down from the band top, at txtMoveY.
-                        Point3d pttop = new Point3d(sta - pSta1 + realoriginBand.X,
-                            + acrxEntryPoint.BandTextOffset + realoriginBand.Y,
-                            0);
-
-                        Line lineTop = new Line(ptTop, ptBottom);
-                        Line lineUpper = new Line(ptUpper, pttop);
-
-                        lineTop.ColorIndex = nr;
-                        lineUpper.ColorIndex = nr;
-
-                        Point3d insertpt = new Point3d(sta - pSta1 + realoriginBand.X,
-                            txtMoveY / 2 + realoriginBand.Y,
-                            0);
-
-                        MText mtext = new MText();
-                        mtext.ColorIndex = nr;
-                        mtext.Contents = dbstr;
-                        mtext.Location = insertpt;
-                        // The text is rotated 90 degrees and centered at half the band height, so
-                        // the label reads along the tick line.
-                        mtext.Rotation = (Math.PI / 180) * 90;
-                        mtext.TextHeight =  acrxEntryPoint.bandtxtheight;
-                        mtext.Attachment = AttachmentPoint.MiddleCenter;
-
-                        lineTop.Layer = L;
-                        lineUpper.Layer = L;
-                        mtext.Layer = L;
-
-                        wd.Geometry.Draw(lineTop);
-                        wd.Geometry.Draw(lineUpper);
-                        wd.Geometry.Draw(mtext);
-                        
-                    }
-                    oldsta = sta;
                 }
+
+                // Only stations inside the view range are drawn. Stations outside the range
+                // still update oldsta, so the first visible interval is measured from the
+                // nearest earlier station even when that station is off the view.
+                if (sta >= pSta1 && sta <= pSta2)
+                {
+                    // The x position is one drawing unit per station unit from the band
+                    // origin. For example, a station 120 with pSta1 = 100 draws at origin X +
+                    // 20.
+                    Point3d ptTop = new Point3d(sta - pSta1 + realoriginBand.X,
+                        txtMoveY + realoriginBand.Y,
+                        0);
+                    Point3d ptBottom = new Point3d(sta - pSta1 + realoriginBand.X,
+                        txtMoveY - acrxEntryPoint.BandTextOffset + realoriginBand.Y,
+                        0);
+
+                    Point3d ptUpper = new Point3d(sta - pSta1 + realoriginBand.X,
+                        0 + realoriginBand.Y,
+                        0);
+                    // This tick rises BandTextOffset from the band bottom. The first tick
+                    // hangs BandTextOffset down from the band top, at txtMoveY.
+                    Point3d pttop = new Point3d(sta - pSta1 + realoriginBand.X,
+                        + acrxEntryPoint.BandTextOffset + realoriginBand.Y,
+                        0);
+
+                    Line lineTop = new Line(ptTop, ptBottom);
+                    Line lineUpper = new Line(ptUpper, pttop);
+
+                    lineTop.ColorIndex = nr;
+                    lineUpper.ColorIndex = nr;
+
+                    Point3d insertpt = new Point3d(sta - pSta1 + realoriginBand.X,
+                        txtMoveY / 2 + realoriginBand.Y,
+                        0);
+
+                    MText mtext = new MText();
+                    mtext.ColorIndex = nr;
+                    mtext.Contents = dbstr;
+                    mtext.Location = insertpt;
+                    // The text is rotated 90 degrees and centered at half the band height, so
+                    // the label reads along the tick line.
+                    mtext.Rotation = (Math.PI / 180) * 90;
+                    mtext.TextHeight =  acrxEntryPoint.bandtxtheight;
+                    mtext.Attachment = AttachmentPoint.MiddleCenter;
+
+                    lineTop.Layer = L;
+                    lineUpper.Layer = L;
+                    mtext.Layer = L;
+
+                    wd.Geometry.Draw(lineTop);
+                    wd.Geometry.Draw(lineUpper);
+                    wd.Geometry.Draw(mtext);
+                    
+                }
+                oldsta = sta;
             }
         }
 

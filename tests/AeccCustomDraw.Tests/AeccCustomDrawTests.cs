@@ -37,8 +37,9 @@ namespace AeccCustomDraw.Tests
         private static string[] Banner() =>
             Host.Document.Database.Objects.OfType<Autodesk.AutoCAD.DatabaseServices.MText>().Select(t => t.Contents).ToArray();
 
+        /// <summary>A point attribute; the runner leaves out points at the origin.</summary>
         private static double[] Point(XElement e, string name) =>
-            ((string)e.Attribute(name)).Split(',').Select(s => double.Parse(s, CultureInfo.InvariantCulture)).ToArray();
+            ((string)e.Attribute(name) ?? "0,0,0").Split(',').Select(s => double.Parse(s, CultureInfo.InvariantCulture)).ToArray();
 
         /// <summary>The texts drawn, without the Standard font wrapper, with their insertion point.</summary>
         private static List<(string Text, double X, double Y)> Texts(List<XElement> drawn) =>
@@ -167,6 +168,32 @@ namespace AeccCustomDraw.Tests
             Assert.True(HasLine(drawn, 100, 985, 150, 985 + 100.0 / 3 * 2 / 3));
             // Markers at the ends of the free spirals.
             Assert.Contains(Texts(drawn), t => t.Text == "No.12+10.000");
+        }
+
+        [Fact]
+        public void IntervalBand_TicksAndLabelsTheFirstStation()
+        {
+            var drawn = Regen(Data("profileview.xml"));
+            // The interval band's text sits at y 67.5, its top tick from y 75 to 74; station 0 opens it with 0.000.
+            Assert.Contains(Texts(drawn), t => t.Text == "0.000" && t.X == 0 && Math.Abs(t.Y - 67.5) < 1e-6);
+            Assert.True(HasLine(drawn, 0, 75, 0, 74));
+        }
+
+        [Fact]
+        public void MlitCurvatureBand_DrawsTheArcLevelAtItsOffset()
+        {
+            var drawn = Regen(Data("profileview.xml"), "JH_", "MLIT_");
+            // Middle line at y -30, the R 300 arc (100-250) at -30 + 1000 * 2.5 / 300.
+            Assert.True(HasLine(drawn, 100, -30 + 25 / 3.0, 250, -30 + 25 / 3.0));
+        }
+
+        [Fact]
+        public void ScsGroupEndMarker_TakesTheEntityAfterTheGroup()
+        {
+            // Half-hatched (an arc) where a group meets a tangent, fully hatched where it meets the next group.
+            var arcs = Regen(Data("scs.xml")).Where(e => e.Name == "Arc").Select(e => Math.Round(Point(e, "Center")[0], 6)).ToList();
+            Assert.Contains(550.0, arcs);
+            Assert.DoesNotContain(325.0, arcs);
         }
     }
 }
