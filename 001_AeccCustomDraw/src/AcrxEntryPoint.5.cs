@@ -587,8 +587,10 @@ namespace AeccCustomDraw
                                 }
                                 else
                                 {
-                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                    // The curved start gets the full offset; the end cut at k keeps what
+                                    // is left of it before the tangent end.
+                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart1.Z);
                                 }
 
                             }
@@ -762,11 +764,12 @@ namespace AeccCustomDraw
                             {
                                 gdbSta = lac.EndingStation;
                                 // The group's side is taken from the incoming spiral's direction.
-                                // When that spiral has zero length, gdbLR keeps the positive arc
-                                // radius.
+                                // When that spiral has zero length, the arc's own turn gives it.
                                 if (lac.Direction == AeccAlignmentSpiralDirectionType.aeccAlignmentSpiralDirectionLeft)
                                     gdbLR = gdbLR * -1;
                             }
+                            else if (!hqa.Clockwise)
+                                gdbLR = gdbLR * -1;
                             if (gdblengtho > 0)
                             {
                                 gdbSte = loa.StartingStation;

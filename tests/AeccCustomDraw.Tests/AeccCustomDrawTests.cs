@@ -12,7 +12,7 @@ using Xunit;
 namespace AeccCustomDraw.Tests
 {
     /// <summary>REGEN of a profile view through the runner: what the overrule draws, by view and band style.</summary>
-    public class AeccCustomDrawTests
+    public partial class AeccCustomDrawTests
     {
         private static string Data(string name) => File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name));
 

@@ -1,0 +1,32 @@
+using System;
+using Xunit;
+
+namespace AeccCustomDraw.Tests
+{
+    /// <summary>The HRDB curvature band: free spirals and spiral-curve-spiral groups.</summary>
+    public partial class AeccCustomDrawTests
+    {
+        [Fact]
+        public void HrdbFreeSpirals_RiseFallAndClipOnTheCurvature()
+        {
+            var drawn = Regen(Data("spirals.xml"), "JH_", "HRDB_");
+            // Middle line at y 85, curvature of R 300 at 85 + 1000 * 10 / 300; the spiral out of the curve falls.
+            Assert.True(HasLine(drawn, 100, 85, 175, 85 + 100.0 / 3));
+            Assert.True(HasLine(drawn, 175, 85 + 100.0 / 3, 250, 85));
+            // View cut at 150, two thirds into the first spiral.
+            Assert.True(HasLine(drawn, 100, 985, 150, 985 + 100.0 / 3 * 2 / 3));
+            // View cut at 200, a third into the second spiral: two thirds of the curvature are left there.
+            drawn = Regen(Data("spirals.xml"), "JH_", "HRDB_", "StationEnd=\"150\"", "StationEnd=\"200\"");
+            Assert.True(HasLine(drawn, 175, 985 + 100.0 / 3, 200, 985 + 100.0 / 3 * 2 / 3));
+        }
+
+        [Fact]
+        public void HrdbLeftGroupWithoutIncomingSpiral_HangsBelowTheMiddleLine()
+        {
+            var drawn = Regen(Data("scsgroup.xml"));
+            // R 300 at 1000 * 2.5 / 300 below the middle line (y 85).
+            Assert.True(HasLine(drawn, 100, 85 - 25.0 / 3, 175, 85 - 25.0 / 3));
+            Assert.Contains(Texts(drawn), t => t.Text.StartsWith("IP.1 (L)\n"));
+        }
+    }
+}
