@@ -168,6 +168,10 @@ namespace AeccCustomDraw
                 wd.Geometry.Draw(pLine2);
                 wd.Geometry.Draw(pLine3);
                 wd.Geometry.Draw(pLine4);
+                pLine1.Dispose();
+                pLine2.Dispose();
+                pLine3.Dispose();
+                pLine4.Dispose();
             }
             // ------------------
             Point3d BopPt1 = new Point3d();
@@ -199,6 +203,10 @@ namespace AeccCustomDraw
                 wd.Geometry.Draw(pLine2);
                 wd.Geometry.Draw(pLine3);
                 wd.Geometry.Draw(pLine4);
+                pLine1.Dispose();
+                pLine2.Dispose();
+                pLine3.Dispose();
+                pLine4.Dispose();
 
 
             }
@@ -219,6 +227,7 @@ namespace AeccCustomDraw
                 // MiddleCenter makes pTextInsertionPoint the centre of the title text.
                 mText.Attachment = AttachmentPoint.MiddleCenter;
                 wd.Geometry.Draw(mText);
+                mText.Dispose();
             }
             return pTextInsertionPoint;
         }

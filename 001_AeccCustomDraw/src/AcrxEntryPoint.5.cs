@@ -217,6 +217,7 @@ namespace AeccCustomDraw
                             line.Layer = strLayer;
                             line.ColorIndex = color;
                             wd.Geometry.Draw(line);
+                            line.Dispose();
                         }
                     }
 
@@ -289,6 +290,7 @@ namespace AeccCustomDraw
                                     line.ColorIndex = color;
                                     line.Layer = strLayer;
                                     wd.Geometry.Draw(line);
+                                    line.Dispose();
                                 }
                             }
                             else
@@ -333,6 +335,7 @@ namespace AeccCustomDraw
                                 line.ColorIndex = color;
                                 line.Layer = strLayer;
                                 wd.Geometry.Draw(line);
+                                line.Dispose();
                             }
                             CMText ct = new CMText();
                             ct.LayerName = strLayer;
@@ -415,6 +418,7 @@ namespace AeccCustomDraw
                                 line.ColorIndex = color;
                                 line.Layer = strLayer;
                                 wd.Geometry.Draw(line);
+                                line.Dispose();
                             }
                             CMText ct1 = new CMText();
                             ct1.LayerName = strLayer;
@@ -456,6 +460,7 @@ namespace AeccCustomDraw
                             line.Layer = strLayer;
                             line.ColorIndex = color;
                             wd.Geometry.Draw(line);
+                            line.Dispose();
                             CMText ct1 = new CMText();
                             ct1.LayerName = strLayer;
                             ct1.Color = (ushort)color;
@@ -696,6 +701,7 @@ namespace AeccCustomDraw
                             line.ColorIndex = color;
                             line.Layer = strLayer;
                             wd.Geometry.Draw(line);
+                            line.Dispose();
                             CMText ct1o = new CMText();
                             ct1o.LayerName = strLayer;
                             ct1o.Color = (ushort)color;
@@ -832,6 +838,7 @@ namespace AeccCustomDraw
                                 linetmp.Layer = strLayer;
                                 linetmp.ColorIndex = color;
                                 wd.Geometry.Draw(linetmp);
+                                linetmp.Dispose();
                                 double scsLength = 0;
                                 scsLength = lac.Length;
                                 if (scsLength > 0)
@@ -965,6 +972,7 @@ namespace AeccCustomDraw
                                 linetmp1.Layer = strLayer;
                                 linetmp1.ColorIndex = color;
                                 wd.Geometry.Draw(linetmp1);
+                                linetmp1.Dispose();
                                 CMText scs = new CMText();
                                 scs.Color = (ushort)color;
                                 scs.LayerName = strLayer;
@@ -1053,6 +1061,7 @@ namespace AeccCustomDraw
                                 linetmp4.Layer = strLayer;
                                 linetmp4.ColorIndex = color;
                                 wd.Geometry.Draw(linetmp4);
+                                linetmp4.Dispose();
                                 double scsLengthO = 0;
                                 scsLengthO = loa.Length;
                                 // With a zero-length out-spiral, only an EC label at the group end

@@ -276,6 +276,7 @@ namespace AeccCustomDraw
                                 mline.ColorIndex = ccolor;
                                 mline.Layer = layername;
                                 wd.Geometry.Draw(mline);
+                                mline.Dispose();
                             }
                         }
 
@@ -289,6 +290,7 @@ namespace AeccCustomDraw
                                 mline.ColorIndex = ccolor;
                                 mline.Layer = layername;
                                 wd.Geometry.Draw(mline);
+                                mline.Dispose();
                             }
                             // The label value uses the unscaled major step. For example, minelev
                             // 100 with a step of 5 gives 100, 105 and 110.
@@ -364,6 +366,10 @@ namespace AeccCustomDraw
                             wd.Geometry.Draw(mline2);
                             wd.Geometry.Draw(mline3);
                             wd.Geometry.Draw(mline4);
+                            mline1.Dispose();
+                            mline2.Dispose();
+                            mline3.Dispose();
+                            mline4.Dispose();
                         }
                         // The JH and MLIT standards share the axis drawing and differ only in the
                         // band layout.
@@ -392,6 +398,7 @@ namespace AeccCustomDraw
                                 mline.ColorIndex = ccolor;
                                 mline.Layer = layername;
                                 wd.Geometry.Draw(mline);
+                                mline.Dispose();
                             }
                         }
                         // HRDB uses the same major tick and label layout as the JH/MLIT branch.
@@ -405,6 +412,7 @@ namespace AeccCustomDraw
                                 mline.ColorIndex = ccolor;
                                 mline.Layer = layername;
                                 wd.Geometry.Draw(mline);
+                                mline.Dispose();
                             }
                             double vvv = minelev + ix * minint1;
                             string fmt = string.Format("{0}", "{0:0.");
@@ -492,6 +500,10 @@ namespace AeccCustomDraw
                             wd.Geometry.Draw(mline2);
                             wd.Geometry.Draw(mline3);
                             wd.Geometry.Draw(mline4);
+                            mline1.Dispose();
+                            mline2.Dispose();
+                            mline3.Dispose();
+                            mline4.Dispose();
                         }
 
                         // HRDB has its own band routine, called after the axis so that both use
