@@ -72,13 +72,12 @@ namespace AeccCustomDraw
                 if (pProfileViews.Count <= 0)
                 {
                     // The chosen alignment may have no profile views. In that case the first site
-                    // alignment is tried before giving up.
-                    AeccProfileViews pProfileTemp1 = pSites.Item(0).Alignments.Item(0).ProfileViews;
-                    if (pProfileTemp1.Count <= 0)
+                    // alignment is tried; the view drawn is found below through its own alignment.
+                    AeccProfileViews pProfileTemp1 = pSites.Count > 0 ? pSites.Item(0).Alignments.Item(0).ProfileViews : pProfileViews;
+                    if (pProfileTemp1.Count > 0)
                     {
-                        return ret;
+                        pProfileView = pProfileTemp1.Item(0);
                     }
-                    pProfileView = pProfileTemp1.Item(0);
                 }
                 else
                 {

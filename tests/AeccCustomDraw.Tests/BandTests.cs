@@ -3,7 +3,7 @@ using Xunit;
 
 namespace AeccCustomDraw.Tests
 {
-    /// <summary>The HRDB curvature band: free spirals and spiral-curve-spiral groups.</summary>
+    /// <summary>The HRDB curvature band (free spirals, spiral-curve-spiral groups) and the axis of a view.</summary>
     public partial class AeccCustomDrawTests
     {
         [Fact]
@@ -27,6 +27,16 @@ namespace AeccCustomDraw.Tests
             // R 300 at 1000 * 2.5 / 300 below the middle line (y 85).
             Assert.True(HasLine(drawn, 100, 85 - 25.0 / 3, 175, 85 - 25.0 / 3));
             Assert.Contains(Texts(drawn), t => t.Text.StartsWith("IP.1 (L)\n"));
+        }
+
+        [Fact]
+        public void ViewOfALaterAlignment_GetsItsAxisAndBanner()
+        {
+            // The drawing's first alignment has no profile view, and the drawing has no site.
+            var texts = Texts(Regen(Data("profileview.xml"), "<Alignment Name=\"A1\"",
+                "<Alignment Name=\"A0\"><AlignmentLine StartPoint=\"0,50\" EndPoint=\"100,50\" /></Alignment><Alignment Name=\"A1\""));
+            Assert.Contains(("DL=100.000", -1.5, 100.25), texts);
+            Assert.Contains(@"{\fStandard;1:1000}", Banner());
         }
     }
 }
