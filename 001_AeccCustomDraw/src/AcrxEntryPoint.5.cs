@@ -217,6 +217,7 @@ namespace AeccCustomDraw
                             line.Layer = strLayer;
                             line.ColorIndex = color;
                             wd.Geometry.Draw(line);
+                            line.Dispose();
                         }
                     }
 
@@ -289,6 +290,7 @@ namespace AeccCustomDraw
                                     line.ColorIndex = color;
                                     line.Layer = strLayer;
                                     wd.Geometry.Draw(line);
+                                    line.Dispose();
                                 }
                             }
                             else
@@ -333,6 +335,7 @@ namespace AeccCustomDraw
                                 line.ColorIndex = color;
                                 line.Layer = strLayer;
                                 wd.Geometry.Draw(line);
+                                line.Dispose();
                             }
                             CMText ct = new CMText();
                             ct.LayerName = strLayer;
@@ -415,6 +418,7 @@ namespace AeccCustomDraw
                                 line.ColorIndex = color;
                                 line.Layer = strLayer;
                                 wd.Geometry.Draw(line);
+                                line.Dispose();
                             }
                             CMText ct1 = new CMText();
                             ct1.LayerName = strLayer;
@@ -456,6 +460,7 @@ namespace AeccCustomDraw
                             line.Layer = strLayer;
                             line.ColorIndex = color;
                             wd.Geometry.Draw(line);
+                            line.Dispose();
                             CMText ct1 = new CMText();
                             ct1.LayerName = strLayer;
                             ct1.Color = (ushort)color;
@@ -587,8 +592,10 @@ namespace AeccCustomDraw
                                 }
                                 else
                                 {
-                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                    // The curved start gets the full offset; the end cut at k keeps what
+                                    // is left of it before the tangent end.
+                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
+                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart1.Z);
                                 }
 
                             }
@@ -694,6 +701,7 @@ namespace AeccCustomDraw
                             line.ColorIndex = color;
                             line.Layer = strLayer;
                             wd.Geometry.Draw(line);
+                            line.Dispose();
                             CMText ct1o = new CMText();
                             ct1o.LayerName = strLayer;
                             ct1o.Color = (ushort)color;
@@ -762,11 +770,12 @@ namespace AeccCustomDraw
                             {
                                 gdbSta = lac.EndingStation;
                                 // The group's side is taken from the incoming spiral's direction.
-                                // When that spiral has zero length, gdbLR keeps the positive arc
-                                // radius.
+                                // When that spiral has zero length, the arc's own turn gives it.
                                 if (lac.Direction == AeccAlignmentSpiralDirectionType.aeccAlignmentSpiralDirectionLeft)
                                     gdbLR = gdbLR * -1;
                             }
+                            else if (!hqa.Clockwise)
+                                gdbLR = gdbLR * -1;
                             if (gdblengtho > 0)
                             {
                                 gdbSte = loa.StartingStation;
@@ -829,6 +838,7 @@ namespace AeccCustomDraw
                                 linetmp.Layer = strLayer;
                                 linetmp.ColorIndex = color;
                                 wd.Geometry.Draw(linetmp);
+                                linetmp.Dispose();
                                 double scsLength = 0;
                                 scsLength = lac.Length;
                                 if (scsLength > 0)
@@ -962,6 +972,7 @@ namespace AeccCustomDraw
                                 linetmp1.Layer = strLayer;
                                 linetmp1.ColorIndex = color;
                                 wd.Geometry.Draw(linetmp1);
+                                linetmp1.Dispose();
                                 CMText scs = new CMText();
                                 scs.Color = (ushort)color;
                                 scs.LayerName = strLayer;
@@ -1050,6 +1061,7 @@ namespace AeccCustomDraw
                                 linetmp4.Layer = strLayer;
                                 linetmp4.ColorIndex = color;
                                 wd.Geometry.Draw(linetmp4);
+                                linetmp4.Dispose();
                                 double scsLengthO = 0;
                                 scsLengthO = loa.Length;
                                 // With a zero-length out-spiral, only an EC label at the group end

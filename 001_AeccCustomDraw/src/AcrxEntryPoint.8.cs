@@ -72,13 +72,12 @@ namespace AeccCustomDraw
                 if (pProfileViews.Count <= 0)
                 {
                     // The chosen alignment may have no profile views. In that case the first site
-                    // alignment is tried before giving up.
-                    AeccProfileViews pProfileTemp1 = pSites.Item(0).Alignments.Item(0).ProfileViews;
-                    if (pProfileTemp1.Count <= 0)
+                    // alignment is tried; the view drawn is found below through its own alignment.
+                    AeccProfileViews pProfileTemp1 = pSites.Count > 0 ? pSites.Item(0).Alignments.Item(0).ProfileViews : pProfileViews;
+                    if (pProfileTemp1.Count > 0)
                     {
-                        return ret;
+                        pProfileView = pProfileTemp1.Item(0);
                     }
-                    pProfileView = pProfileTemp1.Item(0);
                 }
                 else
                 {
@@ -276,6 +275,7 @@ namespace AeccCustomDraw
                                 mline.ColorIndex = ccolor;
                                 mline.Layer = layername;
                                 wd.Geometry.Draw(mline);
+                                mline.Dispose();
                             }
                         }
 
@@ -289,6 +289,7 @@ namespace AeccCustomDraw
                                 mline.ColorIndex = ccolor;
                                 mline.Layer = layername;
                                 wd.Geometry.Draw(mline);
+                                mline.Dispose();
                             }
                             // The label value uses the unscaled major step. For example, minelev
                             // 100 with a step of 5 gives 100, 105 and 110.
@@ -364,6 +365,10 @@ namespace AeccCustomDraw
                             wd.Geometry.Draw(mline2);
                             wd.Geometry.Draw(mline3);
                             wd.Geometry.Draw(mline4);
+                            mline1.Dispose();
+                            mline2.Dispose();
+                            mline3.Dispose();
+                            mline4.Dispose();
                         }
                         // The JH and MLIT standards share the axis drawing and differ only in the
                         // band layout.
@@ -392,6 +397,7 @@ namespace AeccCustomDraw
                                 mline.ColorIndex = ccolor;
                                 mline.Layer = layername;
                                 wd.Geometry.Draw(mline);
+                                mline.Dispose();
                             }
                         }
                         // HRDB uses the same major tick and label layout as the JH/MLIT branch.
@@ -405,6 +411,7 @@ namespace AeccCustomDraw
                                 mline.ColorIndex = ccolor;
                                 mline.Layer = layername;
                                 wd.Geometry.Draw(mline);
+                                mline.Dispose();
                             }
                             double vvv = minelev + ix * minint1;
                             string fmt = string.Format("{0}", "{0:0.");
@@ -492,6 +499,10 @@ namespace AeccCustomDraw
                             wd.Geometry.Draw(mline2);
                             wd.Geometry.Draw(mline3);
                             wd.Geometry.Draw(mline4);
+                            mline1.Dispose();
+                            mline2.Dispose();
+                            mline3.Dispose();
+                            mline4.Dispose();
                         }
 
                         // HRDB has its own band routine, called after the axis so that both use
