@@ -81,6 +81,7 @@ namespace AeccCustomDraw.Logic
             }
 
             wd.Geometry.Draw(line);
+            line.Dispose();
         }
 
     }

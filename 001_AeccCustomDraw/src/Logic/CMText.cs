@@ -95,6 +95,7 @@ namespace AeccCustomDraw.Logic
             // Unlike CLine, the colour is always applied here, so 0 sets ByBlock.
             mText.ColorIndex = Color;
             wd.Geometry.Draw(mText);
+            mText.Dispose();
         }
 
     }
