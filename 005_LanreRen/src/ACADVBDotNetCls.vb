@@ -157,6 +157,15 @@ Public Class ACADVBDotNetCls
     ''' </summary>
     ''' <remarks></remarks>
     <CommandMethod("SetCreatePointOnGrid")> _
+    Public Sub SetCreatePointOnGrid()
+        ' The host calls a command with no arguments, so the command asks for the two points.
+        Dim acEd As Editor = Application.DocumentManager.MdiActiveDocument.Editor
+        Dim sRes As PromptPointResult = acEd.GetPoint(vbLf & "Start point: ")
+        If sRes.Status <> PromptStatus.OK Then Return
+        Dim eRes As PromptPointResult = acEd.GetPoint(vbLf & "End point: ")
+        If eRes.Status <> PromptStatus.OK Then Return
+        SetCreatePointOnGrid(sRes.Value.X, sRes.Value.Y, sRes.Value.Z, eRes.Value.X, eRes.Value.Y, eRes.Value.Z)
+    End Sub
    Public Sub SetCreatePointOnGrid(ByVal sx As Double, ByVal sy As Double, ByVal sz As Double, ByVal ex As Double, ByVal ey As Double, ByVal ez As Double, Optional ByVal bFirst As Boolean = False)
         ' nIndex starts at the current count, so each call without bFirst appends one entry at the
         ' end.
@@ -184,6 +193,11 @@ Public Class ACADVBDotNetCls
     ''' </summary>
     ''' <remarks></remarks>
     <CommandMethod("CreatePointOnGrid")> _
+    Public Sub CreatePointOnGrid()
+        ' The host calls a command with no arguments, so the command asks for the interval.
+        Dim iRes As PromptDoubleResult = Application.DocumentManager.MdiActiveDocument.Editor.GetDouble(vbLf & "Grid interval: ")
+        If iRes.Status = PromptStatus.OK Then CreatePointOnGrid(iRes.Value)
+    End Sub
    Public Sub CreatePointOnGrid(ByVal interval As Double)
         ' Gets the current document.
         'start transaction
@@ -761,10 +775,10 @@ Public Class ACADVBDotNetCls
         Dim x(k) As Double
         Dim y(k) As Double
         ' These limits act as starting values, so the first vertex read replaces them.
-        Dim xMax As Double = -99999.99
-        Dim xMin As Double = 99999.99
-        Dim yMax As Double = -99999.99
-        Dim yMin As Double = 99999.99
+        Dim xMax As Double = Double.MinValue
+        Dim xMin As Double = Double.MaxValue
+        Dim yMax As Double = Double.MinValue
+        Dim yMin As Double = Double.MaxValue
 
         '１－１．ポリラインから座標値取得
         For i = 0 To k    '座標数-1
@@ -785,7 +799,6 @@ Public Class ACADVBDotNetCls
             If y(i) < yMin Then
                 yMin = y(i)
             End If
-            i += 1
         Next i
         ' The result is the midpoint of the min/max box of the vertices read above, not an
         ' area-weighted centroid. Example: x from 0 to 10 and y from 0 to 4 gives (5,2).

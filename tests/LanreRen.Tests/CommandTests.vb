@@ -48,4 +48,23 @@ Public Class CommandTests
         Run("SelectObjectsOnscreen", pl.Handle.ToString() & " " & line.Handle.ToString())
         Assert.Equal({3, 3}, {pl.ColorIndex, line.ColorIndex})
     End Sub
+
+    <Fact>
+    Public Sub TheGridCommandsAskForTheBoundsAndTheIntervalAndSendTheGridCommand()
+        NewDrawing()
+        Dim printed = Run("SetCreatePointOnGrid", "0,0,0", "10,10,0", "SetCreatePointOnGrid", "20,0,0", "30,10,0", "CreatePointOnGrid", "1")
+        Assert.Contains("Command: -CreatePointOnGrid 0,0,0 0 1 1 10,10,0 n 20,0,0 0 1 1 30,10,0 n" & vbLf, printed.Replace(vbCr, ""))
+    End Sub
+
+    <Fact>
+    Public Sub ThePolylineCentreIsTheMiddleOfTheBoxOfAllFourVertices()
+        For Each c In {New With {.Pts = {New Point2d(0, 0), New Point2d(10, 0), New Point2d(7, 4), New Point2d(3, 4)}, .Centre = New Point2d(5, 2)},
+                       New With {.Pts = {New Point2d(200000, -150000), New Point2d(200010, -150000), New Point2d(200010, -149996), New Point2d(200000, -149996)}, .Centre = New Point2d(200005, -149998)}}
+            Dim pl As New Polyline()
+            For i As Integer = 0 To 3
+                pl.AddVertexAt(i, c.Pts(i), 0, 0, 0)
+            Next
+            Assert.Equal(c.Centre, ACADVBDotNetCls.CenterPointasPline(pl))
+        Next
+    End Sub
 End Class
