@@ -354,7 +354,7 @@ Partial Public Class Dekigatakanri
                                 0.5, 0.5, 0.0)
 
                 Dim surface As GridVolumeSurface = _
-                    GridVolSurfId.GetObject(OpenMode.ForRead)
+                    GridVolSurfId.GetObject(OpenMode.ForWrite)
 
                 surface.BoundariesDefinition. _
                     AddBoundaries(New ObjectIdCollection(curveIds), _
@@ -363,7 +363,6 @@ Partial Public Class Dekigatakanri
                               True)
 
                 surface.Rebuild()
-                trans.Commit()
 
                 Dim generalProperties As GeneralSurfaceProperties = surface.GetGeneralProperties()
                 Dim volumeProperties As GridVolumeSurfaceVolumeProperties = surface.GetVolumeProperties()
@@ -380,6 +379,7 @@ Partial Public Class Dekigatakanri
                 surface.Dispose()
 
             Next
+            trans.Commit()
 
         End Using
 
@@ -394,10 +394,15 @@ Partial Public Class Dekigatakanri
 
             SelectFlineNameCommand = ftLine
 
-            ' The selected line's name and area are echoed to the command line.
-            strcurve &= vbLf & "Feauture Line(Name) : " & _
-                    ftLine.Name & ", (Area) : " & _
-                              Convert.ToString(ftLine.Area)
+            ' The selected line's name and area are echoed to the command line. The returned line is
+            ' closed with its transaction, so they are read through one that opens it again.
+            Using trans As Transaction = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction()
+                ftLine = trans.GetObject(ftLine.ObjectId, OpenMode.ForRead)
+                strcurve &= vbLf & "Feauture Line(Name) : " & _
+                        ftLine.Name & ", (Area) : " & _
+                                  Convert.ToString(ftLine.Area)
+                trans.Commit()
+            End Using
 
             Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(strcurve)
         Else
@@ -755,7 +760,7 @@ Partial Public Class Dekigatakanri
                                                GridInterval, GridInterval, 0.0)
 
                 Dim surface As GridVolumeSurface = _
-                  GridVolSurfId.GetObject(OpenMode.ForRead)
+                  GridVolSurfId.GetObject(OpenMode.ForWrite)
 
                 ' This value goes in the midordinate-distance argument of AddBoundaries. It
                 ' controls how finely curved boundary segments are tessellated.

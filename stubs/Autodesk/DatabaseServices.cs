@@ -34,6 +34,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             if (Target == null) throw new AcEx(ErrorStatus.NullObjectId);
             if (Target.IsErased && !openErased) throw new AcEx(ErrorStatus.WasErased);
+            Target.Database?.TransactionManager.Open(Target, mode);
             return Target;
         }
         public bool Equals(ObjectId other) => ReferenceEquals(Target, other.Target);
@@ -58,7 +59,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId Id => ObjectId;
         public ObjectId OwnerId { get; set; }
         public bool IsErased { get; private set; }
-        public bool IsWriteEnabled { get; private set; } = true;
+        public bool IsWriteEnabled { get; internal set; } = true;
+        /// <summary>Opened by a transaction that has ended, and not opened since.</summary>
+        internal bool IsClosed { get; set; }
+        public void AssertReadEnabled() { if (IsClosed) throw new AcEx(ErrorStatus.NotOpenForRead); }
+        public void AssertWriteEnabled() { if (IsClosed || !IsWriteEnabled) throw new AcEx(ErrorStatus.NotOpenForWrite); }
         public bool IsNewObject => Database == null;
         public void UpgradeOpen() => IsWriteEnabled = true;
         public void DowngradeOpen() { }
@@ -189,6 +194,23 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             if (open.Count > 0 && open.Peek() == t) open.Pop();
         }
+        private bool Holds(DBObject obj, bool forWrite) => open.Any(t => t.Opened.TryGetValue(obj, out var m) && (!forWrite || m == OpenMode.ForWrite));
+        /// <summary>The top transaction (if any) holds the object open; it can be changed while one holds it for write.</summary>
+        internal void Open(DBObject obj, OpenMode mode)
+        {
+            var top = TopTransaction;
+            if (top != null && (mode == OpenMode.ForWrite || !top.Opened.ContainsKey(obj))) top.Opened[obj] = mode;
+            obj.IsClosed = false;
+            obj.IsWriteEnabled = mode == OpenMode.ForWrite || Holds(obj, true);
+        }
+        /// <summary>An ended transaction's objects pass to the one around it when it committed, else they close.</summary>
+        internal void Close(Transaction t, bool committed)
+        {
+            foreach (var o in t.Opened)
+                if (committed && TopTransaction != null) Open(o.Key, o.Value);
+                else if (Holds(o.Key, false)) o.Key.IsWriteEnabled = Holds(o.Key, true);
+                else o.Key.IsClosed = true;
+        }
     }
 
     /// <summary>Opens objects and adds new ones; Commit keeps what was added, Dispose without Commit drops it.</summary>
@@ -196,6 +218,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         private readonly TransactionManager manager;
         internal readonly List<DBObject> Created = new List<DBObject>();
+        internal readonly Dictionary<DBObject, OpenMode> Opened = new Dictionary<DBObject, OpenMode>();
         private bool ended;
         internal Transaction(TransactionManager manager, Database db) { this.manager = manager; Database = db; }
         public Database Database { get; }
@@ -211,10 +234,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
         public void Commit()
         {
-            if (ended) return;
+            if (ended) throw new AcEx(ErrorStatus.NotTopTransaction);
             ended = true;
             manager.End(this);
             manager.TopTransaction?.Created.AddRange(Created);
+            manager.Close(this, true);
         }
         public void Abort()
         {
@@ -222,6 +246,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             ended = true;
             manager.End(this);
             foreach (var o in Created) Database.Drop(o);
+            manager.Close(this, false);
         }
         public void Dispose() => Abort();
     }

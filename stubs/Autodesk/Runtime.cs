@@ -38,7 +38,7 @@ namespace Autodesk.AutoCAD.Runtime
         void Terminate();
     }
 
-    public enum ErrorStatus { OK = 0, NotApplicable, InvalidInput, KeyNotFound, NullObjectId, WasErased, DuplicateKey, NotOpenForWrite, InvalidIndex, DuplicateRecordName }
+    public enum ErrorStatus { OK = 0, NotApplicable, InvalidInput, KeyNotFound, NullObjectId, WasErased, DuplicateKey, NotOpenForWrite, InvalidIndex, DuplicateRecordName, NotOpenForRead, NotTopTransaction }
 
     public partial class Exception : System.Exception
     {

@@ -75,6 +75,20 @@ Public Class PipelineTests
     End Sub
 
     <Fact>
+    Public Sub EachAreaGetsItsHalfMetreGridVolumeSurfaceAndItsFigures()
+        Dim db = Drawing()
+        Dim area2 As New FeatureLine With {.Name = "エリア2"}
+        For Each p In {New Point3d(0, 0, 10), New Point3d(4, 0, 10), New Point3d(4, 4, 10), New Point3d(0, 4, 10)}
+            area2.Points.Add(New FeatureLinePoint With {.Location = p})
+        Next
+        db.AddToDrawing(area2)
+        Dim data = New Dekigatakanri().makeGridVolumeSurf("設計", "計測")
+        Assert.Equal({"エリア1", "エリア2"}, data.surfData.Select(Function(d) d.SurfName))
+        Assert.Equal({169, 81}, data.surfData.Select(Function(d) d.SurfDataNo))
+        Assert.Equal({"エリア1", "エリア2"}, ModelSpace(Of GridVolumeSurface)(db).Select(Function(g) g.Name))
+    End Sub
+
+    <Fact>
     Public Sub TheGridIntervalShownWithBothSurfacesSetsTheNodeCount()
         Drawing()
         Using f = OpenForm()
@@ -163,14 +177,16 @@ Public Class PipelineTests
             Assert.True(f.Panel1.Visible)
 
             Dim area = ModelSpace(Of FeatureLine)(db).Single()
+            Dim echo As String = ""
             Autodesk.AutoCAD.EditorInput.Editor.Input = Function(prompt) area.Handle.ToString()
             OnDialogs(Sub(d)
                           Dim make = CType(d, frmMakeFLine1)
                           make.txtFlineName.Text = "法面A"
-                          Output(Sub() make.btnSelect.PerformClick())
+                          echo = Output(Sub() make.btnSelect.PerformClick())
                           make.btnClose.PerformClick()
                       End Sub)
             f.btn_DesignArea.PerformClick()
+            Assert.Contains("Feauture Line(Name) : エリア1, (Area) : 36", echo)
             Assert.Equal("法面A", area.Name)
             Assert.Equal("法面A", f.dgvDesignArea.Rows(0).Cells(1).Value)
         End Using
