@@ -11,7 +11,7 @@ Public Class ClosdXMLExcel
         Using wb As New XLWorkbook(filename)
 
 
-            Dim ws = wb.Worksheet("計算用シート")
+            Dim ws = wb.Worksheet(sheetname)
             ws.Cell(1, 2).Value = AdocName
             ' Entry 0 is read regardless of the count, so at least one surface is required.
             ws.Cell(2, 2).Value = surfData.surfData(0).SurfName

@@ -185,6 +185,7 @@ Partial Public Class frmSetting
         ' before showing itself again.
         Me.Hide()
         Application.ShowModalDialog(frmMakeFLine1)
+        frmMakeFLine1.Dispose()
         CheckDesignArea()
 
         dgvDesignArea.Visible = True
@@ -290,6 +291,7 @@ Partial Public Class frmSetting
         End If
         '後始末
         ofd.Dispose()
+        fbd.Dispose()
     End Function
 
     Private Sub 書出ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 書出ToolStripMenuItem.Click
@@ -499,9 +501,9 @@ Partial Public Class frmSetting
         Return True
     End Function
     Private Sub ReadLegendTables()
+        Dim sr As System.IO.StreamReader = Nothing
         Try
             Dim enc As System.Text.Encoding
-            Dim sr As System.IO.StreamReader
             Dim line As String
 
             ' .NET does not include Shift_JIS by default. Registering the code-page provider is
@@ -554,6 +556,8 @@ Partial Public Class frmSetting
         Catch SE As SystemException
             Application.ShowAlertDialog("凡例設定ファイルの読込に失敗しました。")
 
+        Finally
+            If Not sr Is Nothing Then sr.Close()
         End Try
 
     End Sub
