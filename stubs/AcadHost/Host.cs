@@ -94,7 +94,7 @@ namespace AcadHost
                 var sent = doc.SentCommands.Dequeue();
                 Console.WriteLine("Command: " + sent.TrimEnd());
                 var word = sent.Trim().Split(' ', '\n', '\r')[0];
-                var first = word.TrimStart('.', '_', '-', '\'');
+                var first = word.TrimStart('.', '_', '\''); // a leading '-' is part of a command's name
                 if (IsCommand(first)) Execute(first);
                 else if (first.Length > 0)
                 {
