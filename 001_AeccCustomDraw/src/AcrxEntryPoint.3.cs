@@ -763,8 +763,10 @@ namespace AeccCustomDraw
                                 }
                                 else
                                 {
-                                    ep = new Point3d(ep.X, dscale / 2 + varOriginBand1.Y, ep.Z);
-                                    dp = new Point3d(dp.X, dscale / 2 + 1000 * maxRadius / R * (dCurveEnd - dEnd) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, dp.Z);
+                                    // Falling, the curved start keeps the full offset and the cut
+                                    // end what is left of it before the tangent end.
+                                    ep = new Point3d(ep.X, dscale / 2 + 1000 * maxRadius / R * (dCurveEnd - dEnd) / (dCurveEnd - dCurveStart) + varOriginBand1.Y, ep.Z);
+                                    dp = new Point3d(dp.X, dscale / 2 + 1000 * maxRadius / R + varOriginBand1.Y, dp.Z);
                                 }
                             }
                             bSet = true;
@@ -1054,12 +1056,16 @@ namespace AeccCustomDraw
                             {
                                 dCurveArcStart1 = pSpiralIn.EndingStation;
                                 // The curvature sign for the whole group comes from the spiral
-                                // in's direction. When the spiral in has zero length, R stays
-                                // positive whatever the arc's direction.
+                                // in's direction. When the spiral in has zero length, the arc's
+                                // own turn gives it.
                                 if (pSpiralIn.Direction == AeccAlignmentSpiralDirectionType.aeccAlignmentSpiralDirectionLeft)
                                 {
                                     R = R * -1;
                                 }
+                            }
+                            else if (!pCurveArc.Clockwise)
+                            {
+                                R = R * -1;
                             }
                             if (dlenArcOut > 0)
                             {

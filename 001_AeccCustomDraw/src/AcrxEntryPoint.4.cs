@@ -496,10 +496,10 @@ namespace AeccCustomDraw
                                 }
                                 else
                                 {
-                                    lineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, bandheight / 2 + origin.Y, lineend.Z);
                                     // In the falling case, the remaining fraction (end - dStaMax)
-                                    // / length scales the start height.
-                                    linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, bandheight / 2 + 1000 * iratio / dRadus * (dCurStaEnd - dStaMax) / (dCurStaEnd - dCurStaStart) + origin.Y, linestart.Z);
+                                    // / length scales the cut end's height; the start keeps the full offset.
+                                    lineend = new Autodesk.AutoCAD.Geometry.Point3d(lineend.X, bandheight / 2 + 1000 * iratio / dRadus * (dCurStaEnd - dStaMax) / (dCurStaEnd - dCurStaStart) + origin.Y, lineend.Z);
+                                    linestart = new Autodesk.AutoCAD.Geometry.Point3d(linestart.X, bandheight / 2 + 1000 * iratio / dRadus + origin.Y, linestart.Z);
                                 }
                             }
                             bdraw = true;
@@ -622,11 +622,13 @@ namespace AeccCustomDraw
                             if (scslenth > 0)
                             {
                                 dCurStaStart = perScs.EndingStation;
-                                // Only the entry spiral's direction sets the radius sign for the
-                                // whole group.
+                                // The entry spiral's direction sets the radius sign for the
+                                // whole group; without an entry spiral, the arc's own turn does.
                                 if (perScs.Direction == Autodesk.AECC.Interop.Land.AeccAlignmentSpiralDirectionType.aeccDirectionLeft)
                                     dRadus = -1 * dRadus;
                             }
+                            else if (!perArc.Clockwise)
+                                dRadus = -1 * dRadus;
                             if (scslenth1 > 0)
                             {
                                 arclenth = perScz.StartingStation;

@@ -168,6 +168,9 @@ namespace AeccCustomDraw.Tests
             Assert.True(HasLine(drawn, 100, 985, 150, 985 + 100.0 / 3 * 2 / 3));
             // Markers at the ends of the free spirals.
             Assert.Contains(Texts(drawn), t => t.Text == "No.12+10.000");
+            // View cut at 200, a third into the spiral out of the curve: two thirds of the curvature are left there (JH, MLIT).
+            foreach (string style in new[] { "JH_", "MLIT_" })
+                Assert.True(HasLine(Regen(Data("spirals.xml"), "JH_", style, "StationEnd=\"150\"", "StationEnd=\"200\""), 175, 985 + 100.0 / 3, 200, 985 + 100.0 / 3 * 2 / 3));
         }
 
         [Fact]

@@ -3,7 +3,7 @@ using Xunit;
 
 namespace AeccCustomDraw.Tests
 {
-    /// <summary>The HRDB curvature band (free spirals, spiral-curve-spiral groups) and the axis of a view.</summary>
+    /// <summary>The curvature bands (free spirals, spiral-curve-spiral groups) and the axis of a view.</summary>
     public partial class AeccCustomDrawTests
     {
         [Fact]
@@ -21,12 +21,15 @@ namespace AeccCustomDraw.Tests
         }
 
         [Fact]
-        public void HrdbLeftGroupWithoutIncomingSpiral_HangsBelowTheMiddleLine()
+        public void LeftGroupWithoutIncomingSpiral_HangsBelowTheMiddleLine()
         {
             var drawn = Regen(Data("scsgroup.xml"));
             // R 300 at 1000 * 2.5 / 300 below the middle line (y 85).
             Assert.True(HasLine(drawn, 100, 85 - 25.0 / 3, 175, 85 - 25.0 / 3));
             Assert.Contains(Texts(drawn), t => t.Text.StartsWith("IP.1 (L)\n"));
+            // The JH and MLIT bands hang it there too.
+            foreach (string style in new[] { "JH_", "MLIT_" })
+                Assert.True(HasLine(Regen(Data("scsgroup.xml"), "HRDB_", style), 100, 85 - 25.0 / 3, 175, 85 - 25.0 / 3));
         }
 
         [Fact]
