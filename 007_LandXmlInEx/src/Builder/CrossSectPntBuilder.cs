@@ -154,9 +154,8 @@ namespace LandXmlInEx.Builder
                         {
                             SingletonBase<Stack>.Instance.RightPnt.Add(pnt.Convert2d(new Autodesk.AutoCAD.Geometry.Plane()));
                         }
-                        // The stored elevation is the raw Param2 even when a profile elevation was
-                        // added to the point's Z.
-                        elevation = a.Param2;
+                        // The stored elevation is the point's Z, with any profile elevation added.
+                        elevation = pnt.Z;
                     }
                     else
                     {
@@ -164,19 +163,18 @@ namespace LandXmlInEx.Builder
                         // The sign of Param2 picks the side, and the sign of Param1 sets whether
                         // the slope rises or falls.
                         double angle = a.Param2 < 0 ? vop.LeftAngle : vop.RightAngle;
-                        // Param1 is divided by 100 and passed through Tan, so a Param1 of 2 gives
-                        // tan(0.02), about 0.02.
-                        double slope = Math.Tan(Math.Abs(a.Param1) / 100);
+                        // Param1 is a percentage, so a Param1 of 2 gives a gradient of 0.02.
+                        double slope = Math.Abs(a.Param1) / 100;
                         if (a.Param1 < 0)
                         {
                             slope *= -1;
                         }
 
-                        pos = vop.Position.Polar(a.Param2, angle, slope);
+                        // The side is in the angle, so the distance along it is unsigned.
+                        pos = vop.Position.Polar(Math.Abs(a.Param2), angle, slope);
                         pointCollection.Add(pos);
-                        // Left or right here follows the sign of Param1, the slope, not the side
-                        // chosen from Param2.
-                        if (a.Param1 < 0)
+                        // Left or right follows the side chosen from Param2.
+                        if (a.Param2 < 0)
                         {
                             SingletonBase<Stack>.Instance.LeftPnt.Add(pos.Convert2d(new Autodesk.AutoCAD.Geometry.Plane()));
                         }

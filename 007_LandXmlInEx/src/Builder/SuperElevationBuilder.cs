@@ -549,8 +549,8 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
             Grp = "",
             Desc = "End Alignment",
             Station = convertToStaString(AlignmentEnd),
-            LeftOutsideSlode = IsCcw(AlignmentEnd) ? -NormalCrown : NormalCrown,
-            RightOutsideSlode = IsCcw(AlignmentEnd) ? -NormalCrown : NormalCrown
+            LeftOutsideSlode = -NormalCrown,
+            RightOutsideSlode = -NormalCrown
         });
 
         // Rows are appended in XML order, so they must be sorted before the neighbour filter and
@@ -754,8 +754,8 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
             Grp = "",
             Desc = "End Alignment",
             Station = convertToStaStringF2(AlignmentEnd),
-            LeftOutsideSlode = IsCcw(AlignmentEnd) ? -NormalCrown : NormalCrown,
-            RightOutsideSlode = IsCcw(AlignmentEnd) ? -NormalCrown : NormalCrown
+            LeftOutsideSlode = -NormalCrown,
+            RightOutsideSlode = -NormalCrown
         });
 
         if (items.Count > 2)
