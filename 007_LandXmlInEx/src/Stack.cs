@@ -49,8 +49,8 @@ namespace LandXmlInEx
 
 
         /// <summary>
-        /// Clears every collection except LeftPnt and RightPnt, then reads existing site and
-        /// CogoPoint names from model space and point group names from the Civil document, so later
+        /// Clears every collection except LeftPnt and RightPnt, then reads existing CogoPoint names
+        /// from model space and site and point group names from the Civil document, so later
         /// names are made unique against the drawing.
         /// </summary>
         public void Initialize()
@@ -86,8 +86,18 @@ namespace LandXmlInEx
                         }
                     }
                 }
-                // Point groups are read from the Civil document's collection because the model
-                // space loop only records sites and CogoPoints.
+                // Sites and point groups are read from the Civil document's collections because
+                // they are not model space entities.
+                foreach (ObjectId id in CivilApplication.ActiveDocument.GetSiteIds())
+                {
+                    using (DBObject obj = tr.GetObject(id, OpenMode.ForRead))
+                    {
+                        if (obj is Site)
+                        {
+                            _siteNames.Add((obj as Site).Name);
+                        }
+                    }
+                }
                 foreach (ObjectId id in CivilApplication.ActiveDocument.PointGroups)
                 {
                     using (DBObject obj = tr.GetObject(id, OpenMode.ForRead))

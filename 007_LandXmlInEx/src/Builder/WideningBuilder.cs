@@ -85,11 +85,11 @@ internal class WideningBuilder : Builder<WideningBuilder>
                 var isNotCarried = true;
 
                 // The classification lookup runs once per cross-section surface but gives the same
-                // value each time; it is overwritten by any width read from the surface data
-                // below.
+                // value each time; a width read from the surface data below overrides it, and is
+                // not overwritten by it on a later surface.
                 foreach (var crossSect in ((IEnumerable<object>)(crossSectGroup as XElement).XPathEvaluate("./prefix:DesignCrossSectSurf", namespaceManager)).ToList())
                 {
-                    if (classificationValue != null)
+                    if (classificationValue != null && isNotCarried)
                     {
                         //取得した設計速度から拡幅幅を決定
                         step = this.GetWideningOffSet(classificationValue.ToString());
@@ -186,8 +186,8 @@ internal class WideningBuilder : Builder<WideningBuilder>
                     {
                         ObjectIdCollection alignmentIds = civDoc.GetAlignmentIds();
                         // A null style id ends the build with no offset alignment created and the
-                        // transaction left uncommitted.
-                        var alignmentStyleId = civDoc.Styles.AlignmentStyles.Add("Widening");
+                        // transaction left uncommitted. A style left by an earlier import is reused.
+                        var alignmentStyleId = civDoc.Styles.AlignmentStyles.Contains("Widening") ? civDoc.Styles.AlignmentStyles["Widening"] : civDoc.Styles.AlignmentStyles.Add("Widening");
                         if (alignmentStyleId == ObjectId.Null)
                         {
                             return;
@@ -355,7 +355,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
             region.EntryTransition.PreviousRegion.ExitTransition.TransitionDescription.EndStation =
                 region.EntryTransition.PreviousRegion.ExitTransition.TransitionDescription.EndStation - widening.InTransitionLength;
 
-            region.EntryTransition.TransitionDescription.Length = widening.OutTransitionLength;
+            region.EntryTransition.TransitionDescription.Length = widening.InTransitionLength;
 
             //トランジションタイプを変更することで初めて変更が有効になるらしく、二回作ってる
             region.EntryTransition.TransitionType = TransitionType.Length;

@@ -141,6 +141,7 @@ namespace Autodesk.Civil.ApplicationServices
     public partial class CivilDocument
     {
         public StylesRoot Styles => new StylesRoot(Database);
+        public ObjectIdCollection GetSiteIds() => Ids<Site>();
     }
 }
 
