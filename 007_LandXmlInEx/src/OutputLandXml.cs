@@ -24,7 +24,7 @@ public class OutputLandXml
     {
         // The file is read fully into memory, so the XPath queries below run on the whole document
         // at once.
-        XmlReader xr = XmlReader.Create(new StringReader(new StreamReader(temppath).ReadToEnd()));
+        XmlReader xr = XmlReader.Create(new StringReader(File.ReadAllText(temppath)));
         XDocument xDoc = XDocument.Load(xr, LoadOptions.SetLineInfo);
         var ns = new XmlNamespaceManager(xr.NameTable);
         // Every query below depends on this namespace, so a file in another LandXML version
@@ -156,21 +156,21 @@ public class OutputLandXml
                                 // this instance is kept.
                                 if (staStart != null)
                                 {
-                                    AlignmentBegin = Convert.ToDouble(staStart);
+                                    AlignmentBegin = Convert.ToDouble(staStart, System.Globalization.CultureInfo.InvariantCulture);
                                 }
                                 if (length != null)
                                 {
                                     // The end is begin plus length, so for staStart 100 and length
                                     // 250 it gives 350, and the length written back is 250 again.
-                                    AlignmentEnd = AlignmentBegin + Convert.ToDouble(length);
+                                    AlignmentEnd = AlignmentBegin + Convert.ToDouble(length, System.Globalization.CultureInfo.InvariantCulture);
                                 }
 
                                 landXmlAliDesc = new XElement(
                                      prefix + "Alignments", "",
                                      new XElement(prefix + "Alignment",
                                          new XAttribute("name", name),
-                                         new XAttribute("staStart", AlignmentBegin.ToString()),
-                                         new XAttribute("length", (AlignmentEnd - AlignmentBegin).ToString()),
+                                         new XAttribute("staStart", AlignmentBegin.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                                         new XAttribute("length", (AlignmentEnd - AlignmentBegin).ToString(System.Globalization.CultureInfo.InvariantCulture)),
                                          ((XElement)ele).Elements().Select(item => item)
                                          ),
                                      new XElement(prefix + "Feature",
@@ -266,7 +266,7 @@ public class OutputLandXml
 
                     if (xsfp.LastAttribute.Value.Equals(lineName))
                     {
-                        result = TryAddMatchingChildElements(addElement, xsfp, lineName);
+                        result |= TryAddMatchingChildElements(addElement, xsfp, lineName);
 
                     }
                 }
@@ -363,7 +363,7 @@ public class OutputLandXml
     /// </summary>
     public Boolean IsMultiLine(string xmlPath)
     {
-        XmlReader xr = XmlReader.Create(new StringReader(new StreamReader(xmlPath).ReadToEnd()));
+        XmlReader xr = XmlReader.Create(new StringReader(File.ReadAllText(xmlPath)));
         XDocument xDoc = XDocument.Load(xr, LoadOptions.SetLineInfo);
 
         var ns = new XmlNamespaceManager(xr.NameTable);

@@ -14,7 +14,7 @@ namespace LandXmlInEx
     {
         /// <summary>
         /// Returns the existing definition when one with this name is already in the dictionary;
-        /// the freshly built def is then discarded without being added. Any exception gives null,
+        /// the freshly built def is then disposed without being added. Any exception gives null,
         /// so callers must check for it.
         /// </summary>
         public static PropertySetDefinition CreatePsetDefinition(Document doc, string propSetDefName, string propSetDefDescription, string targetObjectName,List<PropertyDefinition> propertyDefinitionList)
@@ -47,6 +47,7 @@ namespace LandXmlInEx
                         new DictionaryPropertySetDefinitions(db);
                     if (dict.Has(propSetDefName, trans))
                     {
+                        def.Dispose();
                         return (PropertySetDefinition)trans.GetObject(dict.GetAt(propSetDefName),OpenMode.ForRead);
                     }
 

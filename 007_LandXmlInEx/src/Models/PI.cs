@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Linq;
 
 namespace LandXmlInEx.Models
@@ -24,15 +25,15 @@ namespace LandXmlInEx.Models
         {
             if (xyz.Count() <= 2)
             {
-                X = Convert.ToDouble(xyz[1]);
-                Y = Convert.ToDouble(xyz[0]);
+                X = Convert.ToDouble(xyz[1], CultureInfo.InvariantCulture);
+                Y = Convert.ToDouble(xyz[0], CultureInfo.InvariantCulture);
                 Z = 0;
             }
             else if (xyz.Count() == 3)
             {
-                X = Convert.ToDouble(xyz[1]);
-                Y = Convert.ToDouble(xyz[0]);
-                Z = Convert.ToDouble(xyz[2]);
+                X = Convert.ToDouble(xyz[1], CultureInfo.InvariantCulture);
+                Y = Convert.ToDouble(xyz[0], CultureInfo.InvariantCulture);
+                Z = Convert.ToDouble(xyz[2], CultureInfo.InvariantCulture);
             }
 
             // Null or empty names become "default".
