@@ -15,6 +15,7 @@ using Autodesk.Civil.Settings;
 using Autodesk.Gis.Map;
 using LandXmlInEx;
 using LandXmlInEx.Builder;
+using LandXmlInEx.GeneralImport;
 using LandXmlInEx.Import;
 using Xunit;
 
@@ -150,6 +151,44 @@ namespace LandXmlInEx.Tests
         }
 
         [Fact]
+        public void Import_DesignSectionPointsAndEndCrown()
+        {
+            Assert.DoesNotContain("Exception", Import("design.xml"));
+            // The alignment ends on a clockwise curve: its end row keeps the normal crown.
+            var end = Align("L4").SuperelevationCurves.SelectMany(c => c.CriticalStations).Single(c => c.Station == 50);
+            Assert.Equal((-0.02, -0.02), (end.GetSlope(SuperelevationCrossSegmentType.LeftOutLane), end.GetSlope(SuperelevationCrossSegmentType.RightOutLane)));
+
+            CogoPoint Point(string name) => All<CogoPoint>().Single(p => p.PointName == "CS4_10.000000_" + name);
+            // Profile-relative heights: the point keeps the profile elevation 100 too.
+            Assert.Equal(99.94, Point("道路面_計画_L").Elevation, 9);
+            // Slope-distance: a 50 % rise 2 m to the left, a 50 % fall 2 m to the right, each listed on its side.
+            var left = Point("法面_計画_L");
+            var right = Point("法面_計画_R");
+            Assert.Equal((298.0, 10.0, 1.0), (Math.Round(left.Easting, 9), Math.Round(left.Northing, 9), left.Elevation));
+            Assert.Equal((302.0, 10.0, -1.0), (Math.Round(right.Easting, 9), Math.Round(right.Northing, 9), right.Elevation));
+            Assert.Contains(Stack.Instance.LeftPnt, p => Math.Abs(p.X - 298) < 1e-9 && Math.Abs(p.Y - 10) < 1e-9);
+            Assert.Contains(Stack.Instance.RightPnt, p => Math.Abs(p.X - 302) < 1e-9 && Math.Abs(p.Y - 10) < 1e-9);
+        }
+
+        [Fact]
+        public void Import_WideningOnBothSidesToTheEndAndSecondRun()
+        {
+            Assert.DoesNotContain("Exception", Import("widening.xml"));
+            // The width comes from the road surface (3.5 m), not from the classification (3.25 m),
+            // though another surface follows it.
+            var left = Align("Offset_Alignment-左");
+            Assert.Equal(-3.5, left.OffsetAlignmentInfo.NominalOffset);
+            // The widening ends at the alignment's end: its entry takes the in length (10 to 25).
+            var regions = left.OffsetAlignmentInfo.Regions;
+            Assert.Equal((15.0, 10.0), (regions[1].EntryTransition.TransitionDescription.Length, regions[0].ExitTransition.TransitionDescription.EndStation));
+
+            // A second run in the same drawing reuses the widening style and names its site apart.
+            Importer.Import(Path.Combine(Data, "widening.xml"));
+            Assert.Equal(new[] { "CS2", "CS2(1)" }, All<Site>().Select(s => s.Name));
+            Assert.Equal(4, All<Alignment>().Count(a => a.IsOffsetAlignment));
+        }
+
+        [Fact]
         public void Extract_KeepsOnlyTheChosenAlignment()
         {
             Import("two.xml", form =>
@@ -164,6 +203,26 @@ namespace LandXmlInEx.Tests
             Assert.Matches(new Regex(@"^\d{2}:\d{2}:\d{2}$"), (string)extract.Root.Attribute("time"));
             Assert.Equal(40.0, Align("L2").DesignSpeeds[0].Value);
             Assert.Equal(0, Align("L1").DesignSpeeds.Count);
+        }
+
+        [Fact]
+        public void Extract_CommaDecimalCultureKeepsXmlNumbers()
+        {
+            var culture = System.Globalization.CultureInfo.CurrentCulture;
+            System.Globalization.CultureInfo.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                Assert.Equal(2.25, new Models.PI(new[] { "1.5", "2.25" }, "P").X);
+                Import("two.xml", form =>
+                {
+                    ((ListBox)form.Controls.Find("lineListBox", true)[0]).SelectedItem = "L2";
+                    ((Button)form.Controls.Find("okButton", true)[0]).PerformClick();
+                });
+            }
+            finally { System.Globalization.CultureInfo.CurrentCulture = culture; }
+            XNamespace ns = "http://www.landxml.org/schema/LandXML-1.2";
+            var l2 = XDocument.Load(Path.Combine(Path.GetTempPath(), "newlandxml.xml")).Descendants(ns + "Alignment").Single();
+            Assert.Equal(("0", "50.5"), ((string)l2.Attribute("staStart"), (string)l2.Attribute("length")));
         }
 
         [Fact]
