@@ -189,6 +189,23 @@ namespace LandXmlInEx.Tests
         }
 
         [Fact]
+        public void Import_CommaDecimalCultureReadsTheFileAlike()
+        {
+            var culture = System.Globalization.CultureInfo.CurrentCulture;
+            System.Globalization.CultureInfo.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try { Assert.DoesNotContain("Exception", Import("road.xml")); }
+            finally { System.Globalization.CultureInfo.CurrentCulture = culture; }
+            var stations = Align("L1").SuperelevationCurves.SelectMany(c => c.CriticalStations).ToList();
+            Assert.Equal(new double[] { 0, 25, 30, 40, 80, 90, 95, 120 }, stations.Select(c => c.Station));
+            Assert.Equal((SuperelevationCriticalStationType.BeginFullSuper, 0.06), (stations[3].StationType, stations[3].GetSlope(SuperelevationCrossSegmentType.LeftOutLane)));
+            var widened = Align("Offset_Alignment-中央").OffsetAlignmentInfo.Regions[1];
+            Assert.Equal((20.0, 60.0, 0.5), (widened.StartStation, Math.Round(widened.EndStation, 6), Math.Round(widened.Offset, 6)));
+            Assert.Contains(All<Polyline3d>(), p => p.Layer == "CS1_道路面_計画" && p.Vertices[0].Position.Z == 10.88);
+            Assert.Contains(All<Polyline3d>(), p => p.Layer == "CS1_地盤_現況" && p.Vertices[0].Position.Z == 9.5);
+            Assert.Contains("直線部横断勾配 = 2\r\n", Align("L1").Description);
+        }
+
+        [Fact]
         public void Extract_KeepsOnlyTheChosenAlignment()
         {
             Import("two.xml", form =>

@@ -1,6 +1,7 @@
 using Autodesk.Civil.DatabaseServices;
 using Legacy.WPF;
 using System.Collections.Generic;
+using System.Globalization;
 using LandXmlInEx.GeneralImport;
 using ObjectId = Autodesk.AutoCAD.DatabaseServices.ObjectId;
 using DBObject = Autodesk.AutoCAD.DatabaseServices.DBObject;
@@ -96,11 +97,11 @@ namespace LandXmlInEx.Builder
             double value;
             // Reparsing normalises the number's text; a value that does not parse leaves the entry
             // blank.
-            if (!double.TryParse(getValue(doubleObject), out value))
+            if (!double.TryParse(getValue(doubleObject), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out value))
             {
                 return "";
             }
-            return value.ToString();
+            return value.ToString(CultureInfo.InvariantCulture);
         }
     }
 }

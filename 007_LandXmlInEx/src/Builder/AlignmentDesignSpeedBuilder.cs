@@ -3,6 +3,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.Civil.DatabaseServices;
 using Legacy.WPF;
 using System;
+using System.Globalization;
 using ObjectId = Autodesk.AutoCAD.DatabaseServices.ObjectId;
 using DBObject = Autodesk.AutoCAD.DatabaseServices.DBObject;
 
@@ -34,7 +35,7 @@ namespace LandXmlInEx.Builder
                         alignment.UpgradeOpen();
                         double startSta = 0, startSpeed = 0;
                         startSta = alignment.StartingStation;
-                        startSpeed = double.Parse(getValue(designSpeed));
+                        startSpeed = double.Parse(getValue(designSpeed), CultureInfo.InvariantCulture);
                         if (alignment.DesignSpeeds.Count == 0)
                         {
                             alignment.DesignSpeeds.Add(startSta, startSpeed);

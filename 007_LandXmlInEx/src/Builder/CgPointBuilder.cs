@@ -7,6 +7,7 @@ using Legacy.WPF;
 using LandXmlInEx.Models;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 namespace LandXmlInEx.Builder
@@ -33,7 +34,7 @@ namespace LandXmlInEx.Builder
             if (!isFormation)
             {
                 string ptName = "sta" + getValue(sta) + "_cl";
-                double sta2 = Convert.ToDouble(getValue(sta));
+                double sta2 = Convert.ToDouble(getValue(sta), CultureInfo.InvariantCulture);
                 // Stations within 1e-5 of an earlier one count as duplicates. The second gets
                 // "(2)", the third "(3)", and so on, so names stay distinct while both stations
                 // are kept.
@@ -48,7 +49,7 @@ namespace LandXmlInEx.Builder
             else
             {
                 string ptName = "sta" + getValue(sta) + "_wl";
-                double sta2 = Convert.ToDouble(getValue(sta));
+                double sta2 = Convert.ToDouble(getValue(sta), CultureInfo.InvariantCulture);
                 int cnt = stas.Count(ano => Math.Abs(ano.Value - sta2) < 1e-5);
                 if (cnt > 0)
                 {

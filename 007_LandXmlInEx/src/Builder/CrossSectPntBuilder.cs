@@ -4,6 +4,7 @@ using Legacy.Autocad.Lib;
 using Legacy.WPF;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 namespace LandXmlInEx.Builder
@@ -30,7 +31,7 @@ namespace LandXmlInEx.Builder
             {
                 try
                 {
-                    return Convert.ToDouble(Value.Split(' ')[0]);
+                    return Convert.ToDouble(Value.Split(' ')[0], CultureInfo.InvariantCulture);
                 }
                 catch (Exception)
                 {
@@ -45,7 +46,7 @@ namespace LandXmlInEx.Builder
             {
                 try
                 {
-                    return Convert.ToDouble(Value.Split(' ')[1]);
+                    return Convert.ToDouble(Value.Split(' ')[1], CultureInfo.InvariantCulture);
                 }
                 catch (Exception)
                 {
@@ -239,7 +240,7 @@ namespace LandXmlInEx.Builder
                                         }
                                         if (!string.IsNullOrEmpty(typicalThickness))
                                         {
-                                            record[4].Assign(Convert.ToDouble(typicalThickness));
+                                            record[4].Assign(Convert.ToDouble(typicalThickness, CultureInfo.InvariantCulture));
                                         }
                                         // Field 5 lists the point codes in input order, joined by
                                         // commas.
@@ -270,7 +271,7 @@ namespace LandXmlInEx.Builder
                                         }
                                         if (!string.IsNullOrEmpty(typicalThickness))
                                         {
-                                            record[4].Assign(Convert.ToDouble(typicalThickness));
+                                            record[4].Assign(Convert.ToDouble(typicalThickness, CultureInfo.InvariantCulture));
                                         }
                                         record[5].Assign(string.Join(",", Items.Select(a => a.Code)));
                                         ODTable.AddRecord(record, pl3.Id);

@@ -4,6 +4,7 @@ using Legacy.Autocad.Lib;
 using Legacy.WPF;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 namespace LandXmlInEx.Builder
@@ -27,7 +28,7 @@ namespace LandXmlInEx.Builder
                     // pair index past the end and throws.
                     for (int i = 0; i < listValues.Count(); i += 2)
                     {
-                        pnts.Add(new Point2d(Convert.ToDouble(listValues[i]), Convert.ToDouble(listValues[i + 1])));
+                        pnts.Add(new Point2d(Convert.ToDouble(listValues[i], CultureInfo.InvariantCulture), Convert.ToDouble(listValues[i + 1], CultureInfo.InvariantCulture)));
                     }
                 }
                 catch (Exception)

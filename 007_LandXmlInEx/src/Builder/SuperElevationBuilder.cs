@@ -4,6 +4,7 @@ using Autodesk.Civil.Settings;
 using LandXmlInEx.Import;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text;
@@ -36,13 +37,13 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
         AlignmentBegin = Convert.ToDouble((ali.First()
             as XElement)
             ?.Attribute("staStart")
-            ?.Value);
+            ?.Value, CultureInfo.InvariantCulture);
         // The end station is start plus length, e.g. staStart 100 and length 250 give an end of
         // 350.
         AlignmentEnd = AlignmentBegin +
                        Convert.ToDouble((ali.First()
                            as XElement)
-                           ?.Attribute("length")?.Value);
+                           ?.Attribute("length")?.Value, CultureInfo.InvariantCulture);
 
         var coordGeom = ((ali.First()
                 as XElement ?? throw new InvalidOperationException())
@@ -70,11 +71,11 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
 
                 // 要素の開始位置を取得（なければ currentPos を使用
                 var currentElementStart = double.TryParse(element.Attribute("staStart")
-                    ?.Value, out var startPos)
+                    ?.Value, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out var startPos)
                     ? startPos
                     : currentPos;
 
-                if (double.TryParse(lengthStr, out var length))
+                if (double.TryParse(lengthStr, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out var length))
                 {
                     // For a Line only, a following Curve also records the line end, so the turn
                     // direction has a key at the curve side of the tangent.
@@ -129,7 +130,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
                 "./prefix:Feature[@name='SuperelevationConfig']/prefix:Property[@label='normalCrown']/@value",
                 namespaceManager) as IEnumerable<object>)?.FirstOrDefault();
         if (normalCrowwn != null)
-            NormalCrown = Convert.ToDouble((normalCrowwn as XAttribute)?.Value);
+            NormalCrown = Convert.ToDouble((normalCrowwn as XAttribute)?.Value, CultureInfo.InvariantCulture);
 
         // "singleLaneRoad" の値を取得
         var singleLaneRoadObj = ((ali.First()
@@ -161,7 +162,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
     private string convertToStaString(double value)
     {
         // Plain metres with eight decimals, e.g. 728.175 becomes "728.17500000m".
-        return string.Format("{0:F8}", value) + "m";
+        return string.Format(CultureInfo.InvariantCulture, "{0:F8}", value) + "m";
     }
 
     /// <summary>
@@ -172,7 +173,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
     {
         // 指定された形式で文字列に変換するメソッド
         var valueAfter = value * 0.01;
-        var parts = $"{valueAfter:F8}".Split('.');
+        var parts = valueAfter.ToString("F8", CultureInfo.InvariantCulture).Split('.');
 
         return parts[0] + "+" + parts[1].Substring(0, 2) + "." + parts[1].Substring(2, 6) + "m";
     }
@@ -189,7 +190,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
             station = station.Substring(0, station.Length - 1);
         }
 
-        return double.Parse(station);
+        return double.Parse(station, CultureInfo.InvariantCulture);
     }
 
     private List<SuperElevationItem> SortItemsByStation(List<SuperElevationItem> items)
@@ -349,7 +350,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
                 foreach (var element in seElement.Elements())
                 {
                     if (element.Name.LocalName == "FullSuperelev")
-                        fullSuperElevation = Convert.ToDouble(element.Value);
+                        fullSuperElevation = Convert.ToDouble(element.Value, CultureInfo.InvariantCulture);
                 }
 
                 // Missing stations stay 0, which the interpolation below then uses as real
@@ -369,7 +370,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
 
                     if (elementName == "BeginRunoutSta")
                     {
-                        var station = Convert.ToDouble(element.Value);
+                        var station = Convert.ToDouble(element.Value, CultureInfo.InvariantCulture);
                         items.Add(new SuperElevationItem
                         {
                             Grp = groupNo.ToString(),
@@ -382,7 +383,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
 
                     if (elementName == "BeginRunoffSta" || elementName == "StartofRunoutSta")
                     {
-                        var station = Convert.ToDouble(element.Value);
+                        var station = Convert.ToDouble(element.Value, CultureInfo.InvariantCulture);
                         // The level-crown side follows the curve direction at that station:
                         // counter-clockwise flattens the right side, clockwise flattens the left.
                         var ccw = IsCcw(station);
@@ -410,7 +411,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
 
                     if (elementName == "FullSuperSta")
                     {
-                        var station = Convert.ToDouble(element.Value);
+                        var station = Convert.ToDouble(element.Value, CultureInfo.InvariantCulture);
                         items.Add(new SuperElevationItem
                         {
                             Grp = groupNo.ToString(),
@@ -424,7 +425,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
 
                     if (elementName == "RunoffSta")
                     {
-                        var station = Convert.ToDouble(element.Value);
+                        var station = Convert.ToDouble(element.Value, CultureInfo.InvariantCulture);
                         items.Add(new SuperElevationItem
                         {
                             Grp = groupNo.ToString(),
@@ -438,7 +439,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
 
                     if (elementName == "EndofRunoutSta")
                     {
-                        var station = Convert.ToDouble(element.Value);
+                        var station = Convert.ToDouble(element.Value, CultureInfo.InvariantCulture);
                         items.Add(new SuperElevationItem
                         {
                             Grp = groupNo.ToString(),
@@ -457,7 +458,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
                                 "./prefix:Property[@label='sta']", namespaceManager)).ToList();
                             foreach (var property in properties)
                             {
-                                var station = Convert.ToDouble((property as XElement)?.Attribute("value")?.Value);
+                                var station = Convert.ToDouble((property as XElement)?.Attribute("value")?.Value, CultureInfo.InvariantCulture);
                                 var ccw = IsCcw(station);
                                 items.Add(new SuperElevationItem
                                 {
@@ -477,7 +478,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
                                 "./prefix:Property[@label='sta']", namespaceManager)).ToList();
                             foreach (var property in properties)
                             {
-                                var station = Convert.ToDouble((property as XElement)?.Attribute("value")?.Value);
+                                var station = Convert.ToDouble((property as XElement)?.Attribute("value")?.Value, CultureInfo.InvariantCulture);
                                 // FlatSta points are also labelled "Reverse Crown" with both
                                 // slopes zero, so they go through the same neighbour filter.
                                 items.Add(new SuperElevationItem
@@ -569,14 +570,14 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
                     "Superelevation Region,Station,Description,Smoothing Curve Length,Left Outside Shoulder,Left Outside Lane,Left Inside Lane,Left Inside Shoulder,Right Outside Shoulder,Right Outside Lane,Right Inside Lane,Right Inside Shoulder");
 
                 foreach (var item in filteredItems)
-                    writer.WriteLine(
+                    writer.WriteLine(string.Format(CultureInfo.InvariantCulture,
                         "{0},{1},{2},0,{3:F6}%,{3:F6}%,0.00%,0.00%,{4:F6}%,{4:F6}%,0.00%,0.00%",
                         item.Grp,
                         item.Station,
                         item.Desc,
                         item.LeftOutsideSlode,
                         item.RightOutsideSlode
-                    );
+                    ));
             }
 
             // The alignment is opened for write inside the transaction before the import call.
@@ -618,7 +619,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
             {
                 foreach (var item in (element as XElement).Elements())
                 {
-                    nextStation = nextStation + double.Parse(item.Attribute("length").Value.ToString());
+                    nextStation = nextStation + double.Parse(item.Attribute("length").Value.ToString(), CultureInfo.InvariantCulture);
                     nodes.Add(nextStation);
                     // The end of the element after a Curve is recorded as a region break;
                     // AlignmentEnd is appended after each geometry group.
@@ -660,7 +661,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
                     var numbers = new List<double>();
                     foreach (Match m in match)
                     {
-                        if (double.TryParse(m.Value, out var num))
+                        if (double.TryParse(m.Value, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out var num))
                         {
                             numbers.Add(num);
                         }
@@ -771,14 +772,14 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
                     "Superelevation Region,Station,Description,Smoothing Curve Length,Left Outside Shoulder,Left Outside Lane,Left Inside Lane,Left Inside Shoulder,Right Outside Shoulder,Right Outside Lane,Right Inside Lane,Right Inside Shoulder");
 
                 foreach (var item in items)
-                    writer.WriteLine(
+                    writer.WriteLine(string.Format(CultureInfo.InvariantCulture,
                         "{0},{1},{2},0,{3:F6}%,{3:F6}%,0.00%,0.00%,{4:F6}%,{4:F6}%,0.00%,0.00%",
                         item.Grp,
                         item.Station,
                         item.Desc,
                         item.LeftOutsideSlode,
                         item.RightOutsideSlode
-                    );
+                    ));
             }
 
             using var alignment = provider.Transaction.GetObject(alignmentId, OpenMode.ForWrite) as Alignment;

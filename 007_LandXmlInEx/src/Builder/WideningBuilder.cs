@@ -9,6 +9,7 @@ using Autodesk.Civil.DatabaseServices;
 using Autodesk.Civil.Settings;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using System.Runtime.ConstrainedExecution;
 using System.Xml;
@@ -113,7 +114,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
                         {
                             var heightDouble = 0.0;
 
-                            Double.TryParse(height, out heightDouble);
+                            Double.TryParse(height, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out heightDouble);
 
                             heightDoubleList.Add(heightDouble);
                         }
@@ -126,7 +127,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
 
                         var stepForHikkake = heightDoubleList[indexOfCarried - 1];
 
-                        step = stepForHikkake.ToString();
+                        step = stepForHikkake.ToString(CultureInfo.InvariantCulture);
 
                         // Only the first surface named "道路面" in a group is read this way.
                         isNotCarried = false;

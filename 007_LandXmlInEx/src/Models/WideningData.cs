@@ -2,6 +2,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.Civil.DatabaseServices;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 namespace LandXmlInEx.Models
@@ -43,7 +44,7 @@ namespace LandXmlInEx.Models
         {
             var wideningDic = MakeDistanceMakerLengthDic(wideningList, crossSectsForWideningDataList);
             double callOffset = 0.0;
-            double.TryParse(crossSectsForWideningDataList.Where(crossData => crossData.CrossName == wideningDic.First().Value).FirstOrDefault().CallOffset, out callOffset);
+            double.TryParse(crossSectsForWideningDataList.Where(crossData => crossData.CrossName == wideningDic.First().Value).FirstOrDefault().CallOffset, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out callOffset);
             double wideningAmount = 0.0;
             string wideningType = "";
             GetWideningAmountAndWideningType(wideningList, out wideningAmount, out wideningType);
@@ -80,7 +81,7 @@ namespace LandXmlInEx.Models
             foreach (var wideningData in wideningList)
             {
                 var data = wideningData.Split(' ');
-                double.TryParse(data[0], out sta);
+                double.TryParse(data[0], NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out sta);
                 // Gap from the previous entry; the first entry is measured from 0.
                 double mi = prevSta - sta;
                 mi = Math.Abs(mi);
@@ -125,7 +126,7 @@ namespace LandXmlInEx.Models
             {
                 var data = wideningData.Split(' ');
                 double wideS = 0.0;
-                double.TryParse(data[1], out wideS);
+                double.TryParse(data[1], NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out wideS);
                 list.Add(wideS);
                 if (data.Length > 2)
                     typeList.Add(data[2]);
@@ -149,7 +150,7 @@ namespace LandXmlInEx.Models
             foreach (var crossData in crossSectForWideningDataList)
             {
                 double inputsta = 0.0;
-                double.TryParse(crossData.CrossSta, out inputsta);
+                double.TryParse(crossData.CrossSta, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out inputsta);
                 double floorsta = Math.Floor(inputsta * 10000) / 10000;
                 if (!crossA1Dic.ContainsKey(floorsta.ToString()))
                 {
@@ -161,7 +162,7 @@ namespace LandXmlInEx.Models
             {
                 var data = wData.Split(' ');
                 double sta = 0.0;
-                double.TryParse(data[0].ToString(), out sta);
+                double.TryParse(data[0].ToString(), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out sta);
 
                 string floorsta = "";
                 double d_4 = Math.Floor(sta * 10000) / 10000;
@@ -192,14 +193,14 @@ namespace LandXmlInEx.Models
         public double GetDistanceMakerStartStation()
         {
             double sta = 0.0;
-            double.TryParse(DistanceMarkerLengthDic.First().Key, out sta);
+            double.TryParse(DistanceMarkerLengthDic.First().Key, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out sta);
             return sta;
         }
 
         public double GetDistanceMakerEndStation()
         {
             double sta = 0.0;
-            double.TryParse(DistanceMarkerLengthDic.Last().Key, out sta);
+            double.TryParse(DistanceMarkerLengthDic.Last().Key, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out sta);
             return sta;
         }
 
