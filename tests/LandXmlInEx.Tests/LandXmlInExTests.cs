@@ -171,7 +171,7 @@ namespace LandXmlInEx.Tests
         }
 
         [Fact]
-        public void Import_WideningOnBothSidesToTheEndAndSecondRun()
+        public void Import_WideningAtTheEndsOnBothSidesAndSecondRun()
         {
             Assert.DoesNotContain("Exception", Import("widening.xml"));
             // The width comes from the road surface (3.5 m), not from the classification (3.25 m),
@@ -186,6 +186,10 @@ namespace LandXmlInEx.Tests
             Importer.Import(Path.Combine(Data, "widening.xml"));
             Assert.Equal(new[] { "CS2", "CS2(1)" }, All<Site>().Select(s => s.Name));
             Assert.Equal(4, All<Alignment>().Count(a => a.IsOffsetAlignment));
+
+            // A widening from the alignment's start leaves with its out length (20 to 30).
+            Import("widening-start.xml");
+            Assert.Equal(10.0, Align("Offset_Alignment-中央").OffsetAlignmentInfo.Regions[0].ExitTransition.TransitionDescription.Length);
         }
 
         [Fact]

@@ -342,7 +342,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
         // entry transition, and any other has both.
         if (widening.GetDistanceMakerStartStation() == offsetAlignment.StartingStation)//始端のみ
         {
-            region.ExitTransition.TransitionDescription.Length = widening.InTransitionLength;
+            region.ExitTransition.TransitionDescription.Length = widening.OutTransitionLength;
 
             //トランジションタイプを変更することで初めて変更が有効になるらしく、二回作ってる
             region.ExitTransition.TransitionType = TransitionType.Length;
