@@ -12,7 +12,7 @@ namespace DMOut
     public class DMOut
     {
         [Autodesk.AutoCAD.Runtime.CommandMethod("DMOUT")]
-        public void allias()
+        public void dmoutAlias()
         {
             // The short DMOUT command runs the same code as AECCJPDMOUT, so both names reset the
             // origin and open the same dialog.

@@ -87,15 +87,15 @@ namespace DMOut.Common
                 case Line l:
                     return new Elem { Type = "E2", Is3D = l.StartPoint.Z != l.EndPoint.Z, Points = { l.StartPoint, l.EndPoint }, Elevation = l.StartPoint.Z * 1000 };
                 case Polyline pl:
-                    var e2 = new Elem { Type = pl.Closed ? "E1" : "E2", Elevation = pl.Elevation * 1000 };
-                    for (int i = 0; i < pl.NumberOfVertices; i++) e2.Points.Add(pl.GetPoint3dAt(i));
-                    if (pl.Closed && e2.Points.Count > 0) e2.Points.Add(e2.Points[0]);
-                    return e2.Points.Count > 1 ? e2 : null;
+                    var poly = new Elem { Type = pl.Closed ? "E1" : "E2", Elevation = pl.Elevation * 1000 };
+                    for (int i = 0; i < pl.NumberOfVertices; i++) poly.Points.Add(pl.GetPoint3dAt(i));
+                    if (pl.Closed && poly.Points.Count > 0) poly.Points.Add(poly.Points[0]);
+                    return poly.Points.Count > 1 ? poly : null;
                 case Polyline3d p3:
-                    var e3 = new Elem { Type = p3.Closed ? "E1" : "E2", Is3D = true };
-                    foreach (ObjectId vid in p3) e3.Points.Add(((PolylineVertex3d)tr.GetObject(vid, OpenMode.ForRead)).Position);
-                    if (p3.Closed && e3.Points.Count > 0) e3.Points.Add(e3.Points[0]);
-                    return e3.Points.Count > 1 ? e3 : null;
+                    var poly3d = new Elem { Type = p3.Closed ? "E1" : "E2", Is3D = true };
+                    foreach (ObjectId vid in p3) poly3d.Points.Add(((PolylineVertex3d)tr.GetObject(vid, OpenMode.ForRead)).Position);
+                    if (p3.Closed && poly3d.Points.Count > 0) poly3d.Points.Add(poly3d.Points[0]);
+                    return poly3d.Points.Count > 1 ? poly3d : null;
                 case Circle c:
                     return new Elem { Type = "E3", Points = { c.Center }, Elevation = c.Center.Z * 1000, Parameter = c.Radius * 1000 };
                 case Arc a:
