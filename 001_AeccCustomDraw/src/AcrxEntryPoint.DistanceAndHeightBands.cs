@@ -76,8 +76,8 @@ namespace AeccCustomDraw
             // 256 is ByLayer in the AutoCAD color index. It stays ByLayer unless getBandStyle
             // supplies a color.
             int bandstyleColor = 256;
-            double bandstyletxtHeight = (double)acrxEntryPoint.bandtxtheight;
-            string bandstyleformat = (string)acrxEntryPoint.dbstrForm;
+            double bandstyletxtHeight = acrxEntryPoint.bandtxtheight;
+            string bandstyleformat = acrxEntryPoint.dbstrForm;
             // Height and format are seeded from the shared fields and written back afterward. The
             // last band style read becomes the default for the next band drawn by this instance.
             acrxEntryPoint.getBandStyle(profileView, "profiledata", acrxEntryPoint.bandName, ref bandstyleColor, ref bandstyletxtHeight, ref bandstyleformat);
@@ -101,14 +101,14 @@ namespace AeccCustomDraw
                 // Every point uses X = sta - start + origin.X, so one station unit is one drawing
                 // unit across the band. For example, start 100, sta 120 and origin.X 5000 give X
                 // 5020.
-                Point3d pt1 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(m_band_length + m_profileViewOrigin.Y), 0.0);
-                Point3d pt2 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(m_band_length - acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y), 0.0);
-                Point3d pt3 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(0.0 + m_profileViewOrigin.Y), 0.0);
-                Point3d pt4 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y), 0.0);
+                Point3d pt1 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, m_band_length + m_profileViewOrigin.Y, 0.0);
+                Point3d pt2 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, m_band_length - acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y, 0.0);
+                Point3d pt3 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, 0.0 + m_profileViewOrigin.Y, 0.0);
+                Point3d pt4 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y, 0.0);
                 var line1 = new Autodesk.AutoCAD.DatabaseServices.Line(pt1, pt2);
                 var line2 = new Autodesk.AutoCAD.DatabaseServices.Line(pt3, pt4);
                 // The label sits at half the band height on the tick's X.
-                Point3d pt = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(m_band_length / 2 + m_profileViewOrigin.Y), 0.0);
+                Point3d pt = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, m_band_length / 2 + m_profileViewOrigin.Y, 0.0);
                 MText dText = new MText();
                 dText.ColorIndex = (ushort)bandstyleColor;
                 dText.Contents = strSta;
@@ -190,8 +190,8 @@ namespace AeccCustomDraw
                 acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m_profileViewOrigin, wd, 7);
             }
             int bandstyleColor = 256;
-            double bandstyletxtHeight = (double)acrxEntryPoint.bandtxtheight;
-            string bandstyleformat = (string)acrxEntryPoint.dbstrForm;
+            double bandstyletxtHeight = acrxEntryPoint.bandtxtheight;
+            string bandstyleformat = acrxEntryPoint.dbstrForm;
             acrxEntryPoint.getBandStyle(profileView, "profiledata", acrxEntryPoint.bandName, ref bandstyleColor, ref bandstyletxtHeight, ref bandstyleformat);
             acrxEntryPoint.bandtxtheight = bandstyletxtHeight;
             acrxEntryPoint.dbstrForm = bandstyleformat;
@@ -245,13 +245,13 @@ namespace AeccCustomDraw
                 {
                     continue;
                 }
-                Point3d pt1 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(m_band_length + m_profileViewOrigin.Y), 0.0);
-                Point3d pt2 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(m_band_length - acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y), 0.0);
-                Point3d pt3 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(0.0 + m_profileViewOrigin.Y), 0.0);
-                Point3d pt4 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y), 0.0);
+                Point3d pt1 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, m_band_length + m_profileViewOrigin.Y, 0.0);
+                Point3d pt2 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, m_band_length - acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y, 0.0);
+                Point3d pt3 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, 0.0 + m_profileViewOrigin.Y, 0.0);
+                Point3d pt4 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y, 0.0);
                 var line1 = new Autodesk.AutoCAD.DatabaseServices.Line(pt1, pt2);
                 var line2 = new Autodesk.AutoCAD.DatabaseServices.Line(pt3, pt4);
-                Point3d pt = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(m_band_length / 2 + m_profileViewOrigin.Y), 0.0);
+                Point3d pt = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, m_band_length / 2 + m_profileViewOrigin.Y, 0.0);
 
                 // The 0.00001 tolerance still labels a station that lies just past the profile
                 // end. For example, with endSta 250.0, a sta of 250.000004 is labelled.
@@ -347,8 +347,8 @@ namespace AeccCustomDraw
                 return;
             }
             int bandstyleColor = 256;
-            double bandstyletxtHeight = (double)acrxEntryPoint.bandtxtheight;
-            string bandstyleformat = (string)acrxEntryPoint.dbstrForm;
+            double bandstyletxtHeight = acrxEntryPoint.bandtxtheight;
+            string bandstyleformat = acrxEntryPoint.dbstrForm;
             acrxEntryPoint.getBandStyle(profileView, "profiledata", acrxEntryPoint.bandName, ref bandstyleColor, ref bandstyletxtHeight, ref bandstyleformat);
             acrxEntryPoint.bandtxtheight = bandstyletxtHeight;
             acrxEntryPoint.dbstrForm = bandstyleformat;
@@ -394,13 +394,13 @@ namespace AeccCustomDraw
                 {
                     continue;
                 }
-                Point3d pt1 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(m_band_length + m_profileViewOrigin.Y), 0.0);
-                Point3d pt2 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(m_band_length - acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y), 0.0);
-                Point3d pt3 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(0.0 + m_profileViewOrigin.Y), 0.0);
-                Point3d pt4 = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y), 0.0);
+                Point3d pt1 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, m_band_length + m_profileViewOrigin.Y, 0.0);
+                Point3d pt2 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, m_band_length - acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y, 0.0);
+                Point3d pt3 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, 0.0 + m_profileViewOrigin.Y, 0.0);
+                Point3d pt4 = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, acrxEntryPoint.BandTextOffset + m_profileViewOrigin.Y, 0.0);
                 var line1 = new Autodesk.AutoCAD.DatabaseServices.Line(pt1, pt2);
                 var line2 = new Autodesk.AutoCAD.DatabaseServices.Line(pt3, pt4);
-                Point3d pt = new Point3d((double)(sta - m_pvSta_start + m_profileViewOrigin.X), (double)(m_band_length / 2 + m_profileViewOrigin.Y), 0.0);
+                Point3d pt = new Point3d(sta - m_pvSta_start + m_profileViewOrigin.X, m_band_length / 2 + m_profileViewOrigin.Y, 0.0);
 
                 // No end tolerance applies here. A station even slightly past EndingStation gets
                 // ticks but no label.
@@ -494,8 +494,8 @@ namespace AeccCustomDraw
                 return;
             }
             int bandstyleColor = 256;
-            double bandstyletxtHeight = (double)acrxEntryPoint.bandtxtheight;
-            string bandstyleformat = (string)acrxEntryPoint.dbstrForm;
+            double bandstyletxtHeight = acrxEntryPoint.bandtxtheight;
+            string bandstyleformat = acrxEntryPoint.dbstrForm;
             // The style is read and stored in the shared fields even though nothing is drawn with
             // it. This still changes the defaults used by the next band drawn.
             acrxEntryPoint.getBandStyle(profileView, "profiledata", acrxEntryPoint.bandName, ref bandstyleColor, ref bandstyletxtHeight, ref bandstyleformat);

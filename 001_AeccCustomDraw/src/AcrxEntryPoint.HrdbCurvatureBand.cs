@@ -540,8 +540,8 @@ namespace AeccCustomDraw
                             iType = 1;
                         }
                         dir = hsa.Direction;
-                        dmStationStart = (double)hsa.StartingStation;
-                        dmStationEnd = (double)hsa.EndingStation;
+                        dmStationStart = hsa.StartingStation;
+                        dmStationEnd = hsa.EndingStation;
                         // The signed radius comes from the curved end: RadiusOut for iType 0 and
                         // RadiusIn for iType 1. It is negated for left-hand spirals so that the
                         // offset direction matches the arcs.

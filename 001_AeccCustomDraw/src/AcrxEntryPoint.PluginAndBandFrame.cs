@@ -87,7 +87,7 @@ namespace AeccCustomDraw
             public int type;
             public double oldval;
             public double newval;
-            public STAPRO(int _type = -1, double _old = (double)0, double _newval = (double)0)
+            public STAPRO(int _type = -1, double _old = 0, double _newval = 0)
             {
                 this.type = _type;
                 this.oldval = _old;
@@ -129,7 +129,7 @@ namespace AeccCustomDraw
 
 
             AeccProfileViewBandSetItem pProFileviewBandStyle = pProfileView.BandSet.Item(nBandIndex);
-            double dHeight = (double)0;
+            double dHeight = 0;
             dHeight = pProFileviewBandStyle.BandStyle.Height;
             double dNowHeight = processunits(dHeight);
             String bandtype = String.Empty;
@@ -137,7 +137,7 @@ namespace AeccCustomDraw
             // takes its colour from its own display style.
             String layername = oTitleTextDisplayStyle.Layer;
             //枠描画
-            if ((DrawItem & (int)ObiItem.obiFrame) != (int)0)
+            if ((DrawItem & (int)ObiItem.obiFrame) != 0)
             {
                 int pColor = 256;
                 pColor = oTitleBoxDisplayStyle.Color;
@@ -145,10 +145,10 @@ namespace AeccCustomDraw
                 // The frame spans xPt.X - offsetval to xPt.X + dRange + offsetval and rises from
                 // xPt.Y by the band height. Example: offsetval 5, dRange 200, xPt (1000, 50) and
                 // height 10 give the corners (995,50), (1205,50), (1205,60) and (995,60).
-                Autodesk.AutoCAD.Geometry.Point3d p1p = new Autodesk.AutoCAD.Geometry.Point3d(-1 * offsetval + xPt.X, 0 + xPt.Y, (double)0);
-                Autodesk.AutoCAD.Geometry.Point3d p2p = new Autodesk.AutoCAD.Geometry.Point3d(dRange + offsetval + xPt.X, 0 + xPt.Y, (double)0);
-                Autodesk.AutoCAD.Geometry.Point3d p3p = new Autodesk.AutoCAD.Geometry.Point3d(dRange + offsetval + xPt.X, dNowHeight + xPt.Y, (double)0);
-                Autodesk.AutoCAD.Geometry.Point3d p4p = new Autodesk.AutoCAD.Geometry.Point3d(-1 * offsetval + xPt.X, dNowHeight + xPt.Y, (double)0);
+                Autodesk.AutoCAD.Geometry.Point3d p1p = new Autodesk.AutoCAD.Geometry.Point3d(-1 * offsetval + xPt.X, 0 + xPt.Y, 0);
+                Autodesk.AutoCAD.Geometry.Point3d p2p = new Autodesk.AutoCAD.Geometry.Point3d(dRange + offsetval + xPt.X, 0 + xPt.Y, 0);
+                Autodesk.AutoCAD.Geometry.Point3d p3p = new Autodesk.AutoCAD.Geometry.Point3d(dRange + offsetval + xPt.X, dNowHeight + xPt.Y, 0);
+                Autodesk.AutoCAD.Geometry.Point3d p4p = new Autodesk.AutoCAD.Geometry.Point3d(-1 * offsetval + xPt.X, dNowHeight + xPt.Y, 0);
                 
 
                 Autodesk.AutoCAD.DatabaseServices.Line pLine1 = new Autodesk.AutoCAD.DatabaseServices.Line(p1p, p2p);
@@ -181,7 +181,7 @@ namespace AeccCustomDraw
             // return value is the method's result.
             pTextInsertionPoint = GetTitleBox(pProfileView, nBandIndex, ref xPt, false, ref BopPt1, ref BopPt2, ref BopPt3, ref BopPt4,wd);
             //タイトル枠描画
-            if ((DrawItem & (int)ObiItem.obiTitleFrame) != (int)0)
+            if ((DrawItem & (int)ObiItem.obiTitleFrame) != 0)
             {
                 int pColor = 256;
                 pColor = oTitleBoxRectangleDisplayStyle.Color;
@@ -212,11 +212,11 @@ namespace AeccCustomDraw
             }
 
             //タイトル文字描画
-            if ((DrawItem & (int)ObiItem.obiTitleText) != (int)0)
+            if ((DrawItem & (int)ObiItem.obiTitleText) != 0)
             {
                 int pColor = 256;
                 pColor = oTitleTextDisplayStyle.Color;
-                double titleheight = (double)0;
+                double titleheight = 0;
                 MText mText = new MText();
                 mText.Layer = layername;
                 mText.Contents = txt;
@@ -440,7 +440,7 @@ namespace AeccCustomDraw
                 int color = 0;
 
                 String txtformat = String.Empty;
-                double text_height = (double)0;
+                double text_height = 0;
                 String value = txt.Value;
                 text_height = height.Value;
                 color = pro.Value;

@@ -97,7 +97,7 @@ namespace AeccCustomDraw
                             mt1.Contents = string.Format(txtfmt, dimtext);
                             mt1.Attachment = AttachmentPoint.TopCenter;
                             mt1.Layer = axislayer;
-                            mt1.ColorIndex = (int)((ushort)axiscolor);
+                            mt1.ColorIndex = (ushort)axiscolor;
 
                             
                             MText mt2 = new MText();
@@ -112,7 +112,7 @@ namespace AeccCustomDraw
                             mt2.Contents = string.Format(txtfmt, vecttext);
                             mt2.Attachment = AttachmentPoint.TopCenter;
                             mt2.Layer = axislayer;
-                            mt2.ColorIndex = (int)((ushort)axiscolor);
+                            mt2.ColorIndex = (ushort)axiscolor;
 
                            
                             pBTR.AppendEntity(mt1);
@@ -189,7 +189,7 @@ namespace AeccCustomDraw
                             mtx1.Contents = string.Format(txtfmt, dimtext);
                             mtx1.Attachment = AttachmentPoint.TopCenter;
                             mtx1.Layer = axislayer;
-                            mtx1.ColorIndex = (int)((ushort)axiscolor);
+                            mtx1.ColorIndex = (ushort)axiscolor;
 
                             
                             MText mtx2 = new MText();
@@ -202,7 +202,7 @@ namespace AeccCustomDraw
                             mtx2.Contents = string.Format(txtfmt, vecttext);
                             mtx2.Attachment = AttachmentPoint.TopCenter;
                             mtx2.Layer = axislayer;
-                            mtx2.ColorIndex = (int)((ushort)axiscolor);
+                            mtx2.ColorIndex = (ushort)axiscolor;
 
                            
 
@@ -225,7 +225,7 @@ namespace AeccCustomDraw
                             mtx3.Contents = string.Format(txtfmt, "S");
                             mtx3.Attachment = AttachmentPoint.BottomRight;
                             mtx3.Layer = axislayer;
-                            mtx3.ColorIndex = (int)((ushort)axiscolor);
+                            mtx3.ColorIndex = (ushort)axiscolor;
 
                             
                             pBTR.AppendEntity(mtx3);
@@ -656,10 +656,10 @@ namespace AeccCustomDraw
             // Counts how many majorval steps fit into the absolute station, so afterwards i - 1 is
             // the major count. The 1E-05 tolerance keeps a station such as 1200 with majorval 100
             // as 12+0.000 instead of 11+100.000. A majorval of 0 or less never ends the loop.
-            for (i = 0; (double)i * majorval <= Math.Abs(sta) + 1E-05; i++)
+            for (i = 0; i * majorval <= Math.Abs(sta) + 1E-05; i++)
             {
-                mod1 = (double)Math.Abs(sta);
-                mod2 = (double)i * majorval;
+                mod1 = Math.Abs(sta);
+                mod2 = i * majorval;
                 double fal = Math.Abs(mod1 - mod2);
             }
 
@@ -669,7 +669,7 @@ namespace AeccCustomDraw
                 {
                     // For example, majorval 100 and sta 1234.5 give "12+34.500", prefixed with
                     // stapre.
-                    retstr = string.Format("{0}+{1:0.000}", i - 1, sta - (double)(i - 1) * majorval);
+                    retstr = string.Format("{0}+{1:0.000}", i - 1, sta - (i - 1) * majorval);
                     return stapre + retstr;
                 }
                 else if (sta == 0)
@@ -883,7 +883,7 @@ namespace AeccCustomDraw
 
            // Centre of the box: midway between the left and right edges and half the band height
            // above xPt.
-           return new Point3d((pt1.X + pt2.X) / 2, (double)(dBHd / 2.0) + xPt.Y, 0);
+           return new Point3d((pt1.X + pt2.X) / 2, dBHd / 2.0 + xPt.Y, 0);
 
 
         }

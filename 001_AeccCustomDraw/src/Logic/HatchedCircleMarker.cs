@@ -87,8 +87,8 @@ public void Create(WorldDraw wd)
 			_line2.Layer = LayerName;
 			arc.Layer = LayerName;
 		}
-		_line2.ColorIndex = (int)Color;
-		arc.ColorIndex = (int)Color;
+		_line2.ColorIndex = Color;
+		arc.ColorIndex = Color;
 		wd.Geometry.Draw(_line2);
 		wd.Geometry.Draw(arc);
 		{
@@ -109,8 +109,8 @@ public void Create(WorldDraw wd)
 				_hatch.Layer = LayerName;
 				_circle.Layer = LayerName;
 			}
-			_hatch.ColorIndex = (int)Color;
-			_circle.ColorIndex = (int)Color;
+			_hatch.ColorIndex = Color;
+			_circle.ColorIndex = Color;
 			wd.Geometry.Draw(_hatch);
 			wd.Geometry.Draw(_circle);
 		}
@@ -121,7 +121,7 @@ public void Create(WorldDraw wd)
 		{
 			_circle.Layer = LayerName;
 		}
-		_circle.ColorIndex = (int)Color;
+		_circle.ColorIndex = Color;
 		wd.Geometry.Draw(_circle);
 		// The full-circle loop is two half turns counter-clockwise (bulge 1), from the right end of
 		// the horizontal diameter to the left end and back; nothing is added to a database.
@@ -138,7 +138,7 @@ public void Create(WorldDraw wd)
 		{
 			_hatch.Layer = LayerName;
 		}
-		_hatch.ColorIndex = (int)Color;
+		_hatch.ColorIndex = Color;
 		wd.Geometry.Draw(_hatch);
 	}
 	if (!string.IsNullOrEmpty(LayerName))
@@ -146,8 +146,8 @@ public void Create(WorldDraw wd)
 		_mtext.Layer = LayerName;
 		_line.Layer = LayerName;
 	}
-	_mtext.ColorIndex = (int)Color;
-	_line.ColorIndex = (int)Color;
+	_mtext.ColorIndex = Color;
+	_line.ColorIndex = Color;
 	wd.Geometry.Draw(_mtext);
 	wd.Geometry.Draw(_line);
 }
