@@ -69,7 +69,7 @@ namespace AeccCustomDraw
             }
             else
             {
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m_profileViewOrigin, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m_profileViewOrigin, wd, (int)ObiItem.obiAll);
             }
 
 
@@ -187,7 +187,7 @@ namespace AeccCustomDraw
             }
             else
             {
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m_profileViewOrigin, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m_profileViewOrigin, wd, (int)ObiItem.obiAll);
             }
             int bandstyleColor = 256;
             double bandstyletxtHeight = acrxEntryPoint.bandtxtheight;
@@ -337,7 +337,7 @@ namespace AeccCustomDraw
             }
             else
             {
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m_profileViewOrigin, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m_profileViewOrigin, wd, (int)ObiItem.obiAll);
             }
 
             // With either profile missing, only the frame is drawn. This check comes before
@@ -484,7 +484,7 @@ namespace AeccCustomDraw
             }
             else
             {
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m_profileViewOrigin, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m_profileViewOrigin, wd, (int)ObiItem.obiAll);
             }
 
             // Only the frame from DrawObiFrame is drawn for this band. The check only decides

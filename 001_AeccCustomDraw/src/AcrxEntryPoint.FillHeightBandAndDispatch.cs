@@ -96,7 +96,7 @@ namespace AeccCustomDraw
             {
                 // For older band styles the frame is drawn first, and DrawObiFrame may shift
                 // originBand by reference before any ticks are placed.
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref originBand, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref originBand, wd, (int)ObiItem.obiAll);
             }
 
 
@@ -262,7 +262,7 @@ namespace AeccCustomDraw
             originBand = varOriginBand;
             if (!Is2009)
             {
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref originBand, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref originBand, wd, (int)ObiItem.obiAll);
             }
         }
         /// <summary>
@@ -547,7 +547,7 @@ namespace AeccCustomDraw
         private BANNERTYPE GetBannerType(ref string pviewstrStyle, ref bool Is2009)
         {
 
-            for (int i = 0; i < 3; i++)
+            for (int i = 0; i < BANNERDRAWINFO_COUNT; i++)
             {
                 if (pviewstrStyle.ToUpper().CompareTo(this.BannerDrawInfo[i].ViewName) == 0)
                 {

@@ -78,7 +78,7 @@ namespace AeccCustomDraw
                 m = new Point3d(xOrigin, m.Y, m.Z);
             }
             else
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m, wd, (int)ObiItem.obiAll);
             
 
             // These are initial placeholders. The arc branches overwrite pStart and pEnd before

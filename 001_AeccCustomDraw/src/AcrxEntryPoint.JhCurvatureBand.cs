@@ -89,7 +89,7 @@ namespace AeccCustomDraw
                 // Otherwise the frame helper draws the band box and may move varOriginBand1
                 // through the ref argument. Every X and Y position below depends on that moved
                 // origin.
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref varOriginBand1, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref varOriginBand1, wd, (int)ObiItem.obiAll);
             }
 
             int iColor = 256;

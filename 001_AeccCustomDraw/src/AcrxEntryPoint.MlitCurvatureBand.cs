@@ -72,7 +72,7 @@ namespace AeccCustomDraw
                 origin = new Autodesk.AutoCAD.Geometry.Point3d(sx, origin.Y, origin.Z);
             }
             else
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref origin, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref origin, wd, (int)ObiItem.obiAll);
             // 256 is the ByLayer color index. It stays the title color unless getBandStyle
             // overrides it.
             titlecolor = 256;

@@ -82,7 +82,7 @@ namespace AeccCustomDraw
             {
                 // When Is2009 is false, DrawObiFrame is given varOBand by ref and may move the
                 // band origin before any tick is placed.
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref varOBand, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref varOBand, wd, (int)ObiItem.obiAll);
             }
            // 256 is the ByLayer colour index, kept unless getBandStyle supplies a colour.
            int bandcolor = 256;

@@ -79,7 +79,7 @@ namespace AeccCustomDraw
             }
             else
             {
-                DrawObiFrame(pv, nBandIndex, ref origin, wd, 7);
+                DrawObiFrame(pv, nBandIndex, ref origin, wd, (int)ObiItem.obiAll);
             }
             color = 256;
             double txtH = bandtxtheight;

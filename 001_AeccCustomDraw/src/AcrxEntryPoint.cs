@@ -498,9 +498,9 @@ namespace AeccCustomDraw
             }
             else
             {
-                acrxEntryPoint.DrawObiFrame(profileView,nBandIndex , ref realoriginBand, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView,nBandIndex , ref realoriginBand, wd, (int)ObiItem.obiAll);
                 //2024対応
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref realoriginBand, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref realoriginBand, wd, (int)ObiItem.obiAll);
             }
 
             // Color index 256 is ByLayer in AutoCAD and serves as the default when the style gives
