@@ -106,14 +106,14 @@ namespace AeccCustomDraw
             double dStart = 0;
             double dEnd = 0;
             double dRange = 0;
-            IAeccStationEquations pSta300s = ((IAeccAlignment)pProfileView.Parent).StationEquations;
+            IAeccStationEquations pStaEQT = ((IAeccAlignment)pProfileView.Parent).StationEquations;
             dStart = pProfileView.StationStart;
             dEnd = pProfileView.StationEnd;
             // dRange must be taken from the view's own start and end here, before dStart and dEnd
             // are overwritten on the next two lines.
-            dRange = getBackSta(dEnd, ref pSta300s,false) - getBackSta1(dStart, ref pSta300s, false);
-            dStart = getBackSta1(dStart, ref pSta300s);
-            dEnd = getBackSta(dEnd, ref pSta300s);
+            dRange = getBackSta(dEnd, ref pStaEQT,false) - getBackSta1(dStart, ref pStaEQT, false);
+            dStart = getBackSta1(dStart, ref pStaEQT);
+            dEnd = getBackSta(dEnd, ref pStaEQT);
 
             IAeccDisplayStyle oTitleBoxDisplayStyle = null;
             IAeccDisplayStyle oTitleBoxRectangleDisplayStyle = null;
