@@ -25,47 +25,47 @@ namespace AeccCustomDraw
         /// </summary>
         private static void DrawHeimen2(AeccDisplayOrientation viewMode, IAeccProfileView profileView, int nBandIndex, Point3d varOriginBand, string titletxt, bool Is2009, WorldDraw wd, AcrxEntryPoint acrxEntryPoint)
         {
-            IAeccProfileView ds = profileView;
-            IAeccAlignment e = ds.Parent;
-            IAeccStationEquations i = e.StationEquations;
+            IAeccProfileView pView = profileView;
+            IAeccAlignment pAlign = pView.Parent;
+            IAeccStationEquations stationEquations = pAlign.StationEquations;
 
 
 
             double j;
             double k;
             double l = 50;
-            j = ds.StationStart;
-            k = ds.StationEnd;
+            j = pView.StationStart;
+            k = pView.StationEnd;
             // These two calls run with false before their results are taken by the calls below.
             // Only the second pair is assigned back to j and k, and the order of end before start
             // is kept as it stands.
-            acrxEntryPoint.getBackSta(k, ref i, false);  //视图的结束桩号
-            acrxEntryPoint.getBackSta1(j, ref i, false);  //视图的起点桩号
+            acrxEntryPoint.getBackSta(k, ref stationEquations, false);  //视图的结束桩号
+            acrxEntryPoint.getBackSta1(j, ref stationEquations, false);  //视图的起点桩号
             // From here on, j and k are the view's start and end stations after the
             // station-equation mapping. Every in-view test below compares entity stations against
             // this pair.
-            j = acrxEntryPoint.getBackSta1(j, ref i);
-            k = acrxEntryPoint.getBackSta(k, ref i);
+            j = acrxEntryPoint.getBackSta1(j, ref stationEquations);
+            k = acrxEntryPoint.getBackSta(k, ref stationEquations);
             Point3d m = varOriginBand;
 
-            AeccProfileViewBandSetItem dt = ds.BandSet.Item(nBandIndex);
-            double n = 0;
-            n = dt.BandStyle.Height;
+            AeccProfileViewBandSetItem band = pView.BandSet.Item(nBandIndex);
+            double dHeight = 0;
+            dHeight = band.BandStyle.Height;
             // The band height is converted into drawing units. l then decides the baseline
             // position (l / 2) and the vertical room available to the curve offsets.
-            l = acrxEntryPoint.processunits(n);
-            IAeccDisplayStyle o = null;
-            IAeccDisplayStyle p = null;
-            IAeccDisplayStyle q = null;
-            IAeccBandTitleStyle r = null;
-            IAeccProfile s = null;
-            IAeccProfile t = null;
-            // The call fills these by reference. q must come back non-null, because its layer is
-            // read on the next line and every line and label in the band is placed on it.
-            acrxEntryPoint.getBandCommonStyle(profileView, nBandIndex, ref o, ref p, ref q, ref r, ref titletxt, ref s, ref t);
-            string COLOR;
-            COLOR = string.Empty;
-            String strLayer = q.Layer;
+            l = acrxEntryPoint.processunits(dHeight);
+            IAeccDisplayStyle pBorderDisplayStyle = null;
+            IAeccDisplayStyle pTitleBoxDisplayStyle = null;
+            IAeccDisplayStyle pTitleBoxTextDisplayStyle = null;
+            IAeccBandTitleStyle pBandTitleStyle = null;
+            IAeccProfile pProfile1 = null;
+            IAeccProfile pProfile2 = null;
+            // The call fills these by reference. pTitleBoxTextDisplayStyle must come back non-null,
+            // because its layer is read on the next line and every line and label in the band is placed on it.
+            acrxEntryPoint.getBandCommonStyle(profileView, nBandIndex, ref pBorderDisplayStyle, ref pTitleBoxDisplayStyle, ref pTitleBoxTextDisplayStyle, ref pBandTitleStyle, ref titletxt, ref pProfile1, ref pProfile2);
+            string label;
+            label = string.Empty;
+            String strLayer = pTitleBoxTextDisplayStyle.Layer;
             // In the Is2009 path, the band's X origin is moved to the X of the view start station
             // j (at elevation 0), and Y and Z stay as they were. In the other path, DrawObiFrame
             // draws the frame and can adjust m by reference.
@@ -93,13 +93,13 @@ namespace AeccCustomDraw
             acrxEntryPoint.getBandStyle(profileView, "horizontalgeometry", acrxEntryPoint.bandName, ref color, ref bandtxtheight, ref strForm);
             acrxEntryPoint.bandtxtheight = bandtxtheight;
             acrxEntryPoint.dbstrForm = strForm;
-            IAeccAlignmentEntities me = e.Entities;
+            IAeccAlignmentEntities pEntities = pAlign.Entities;
             int en_Before = 0;
             int en_After = 0;
-            IAeccAlignmentEntity az = null;
-            IAeccAlignmentEntity aza = null;
-            AeccAlignmentEntityType bz = AeccAlignmentEntityType.aeccArc;
-            AeccAlignmentEntityType bza = AeccAlignmentEntityType.aeccArc;
+            IAeccAlignmentEntity entityBefore = null;
+            IAeccAlignmentEntity entityAfter = null;
+            AeccAlignmentEntityType typeBefore = AeccAlignmentEntityType.aeccArc;
+            AeccAlignmentEntityType typeAfter = AeccAlignmentEntityType.aeccArc;
             int ecount = 0;
             int mcount = 0;
             // The first pass over the entities picks a vertical scale so that the sharpest curve
@@ -108,15 +108,15 @@ namespace AeccCustomDraw
             // gives 25, 2.5 gives 12.5, 1.25 gives 6.25, and 0.625 gives 3.125, which is below 9.
             // A radius of 0 would never leave the loop.
             double dmScale = 10;
-            ecount = me.Count;
+            ecount = pEntities.Count;
             mcount = 0;
             while (mcount < ecount)
             {
-                IAeccAlignmentEntity hc = me.Item(mcount);
-                AeccAlignmentEntityType ht = hc.Type;
-                if (ht == AeccAlignmentEntityType.aeccArc)
+                IAeccAlignmentEntity pEntity = pEntities.Item(mcount);
+                AeccAlignmentEntityType etype = pEntity.Type;
+                if (etype == AeccAlignmentEntityType.aeccArc)
                 {
-                    IAeccAlignmentArc hqa = (IAeccAlignmentArc)hc;
+                    IAeccAlignmentArc hqa = (IAeccAlignmentArc)pEntity;
                     if (hqa != null)
                     {
                         double ldbR = 0;
@@ -130,11 +130,11 @@ namespace AeccCustomDraw
                         }
                     }
                 }
-                else if (ht == AeccAlignmentEntityType.aeccSpiralCurveSpiralGroup)
+                else if (etype == AeccAlignmentEntityType.aeccSpiralCurveSpiralGroup)
                 {
                     // For a spiral-curve-spiral group, only the inner arc's radius counts, because
                     // the spirals run to that radius and never go past it.
-                    IAeccAlignmentArc hqa = ((IAeccAlignmentSCSGroup)hc).Arc;
+                    IAeccAlignmentArc hqa = ((IAeccAlignmentSCSGroup)pEntity).Arc;
                     if (hqa != null)
                     {
                         double ldbR = 0;
@@ -167,11 +167,11 @@ namespace AeccCustomDraw
             // the whole view. Anything else is skipped.
             while (mcount < ecount)
             {
-                IAeccAlignmentEntity hc = me.Item(mcount);
-                AeccAlignmentEntityType ht = hc.Type;
-                if (ht == AeccAlignmentEntityType.aeccTangent)
+                IAeccAlignmentEntity pEntity = pEntities.Item(mcount);
+                AeccAlignmentEntityType etype = pEntity.Type;
+                if (etype == AeccAlignmentEntityType.aeccTangent)
                 {
-                    IAeccAlignmentTangent hta = (IAeccAlignmentTangent)hc;
+                    IAeccAlignmentTangent hta = (IAeccAlignmentTangent)pEntity;
                     //切线
                     if (hta != null)//直线
                     {
@@ -222,9 +222,9 @@ namespace AeccCustomDraw
                     }
 
                 }
-                else if (ht == AeccAlignmentEntityType.aeccArc)
+                else if (etype == AeccAlignmentEntityType.aeccArc)
                 {
-                    IAeccAlignmentArc hqa = (IAeccAlignmentArc)hc;
+                    IAeccAlignmentArc hqa = (IAeccAlignmentArc)pEntity;
                     //圆曲线
                     if (hqa != null)//arc
                     {
@@ -263,28 +263,28 @@ namespace AeccCustomDraw
                                 // required to be no greater than ecount.
                                 en_Before = hqa.EntityBefore;
                                 en_After = hqa.EntityAfter;
-                                az = null;
-                                aza = null;
+                                entityBefore = null;
+                                entityAfter = null;
                                 if (en_Before > 0)
                                 {
-                                    az = me.EntityAtId(en_Before);
+                                    entityBefore = pEntities.EntityAtId(en_Before);
                                 }
                                 if (en_After <= ecount && en_After > 0)
                                 {
-                                    aza = me.EntityAtId(en_After);
+                                    entityAfter = pEntities.EntityAtId(en_After);
                                 }
-                                bz = AeccAlignmentEntityType.aeccArc;
-                                bza = AeccAlignmentEntityType.aeccArc;
-                                if (az != null)
+                                typeBefore = AeccAlignmentEntityType.aeccArc;
+                                typeAfter = AeccAlignmentEntityType.aeccArc;
+                                if (entityBefore != null)
                                 {
-                                    bz = az.Type;
+                                    typeBefore = entityBefore.Type;
                                 }
-                                if (aza != null)
+                                if (entityAfter != null)
                                 {
-                                    bza = aza.Type;
+                                    typeAfter = entityAfter.Type;
                                 }
-                                if (bz != AeccAlignmentEntityType.aeccSpiral
-                                       && bza != AeccAlignmentEntityType.aeccSpiral)
+                                if (typeBefore != AeccAlignmentEntityType.aeccSpiral
+                                       && typeAfter != AeccAlignmentEntityType.aeccSpiral)
                                 {
                                     Line line = new Line(pStart, pEnd);
                                     line.ColorIndex = color;
@@ -304,30 +304,30 @@ namespace AeccCustomDraw
                             en_After = 0;
                             en_Before = hqa.EntityBefore;
                             en_After = hqa.EntityAfter;
-                            az = null;
-                            aza = null;
+                            entityBefore = null;
+                            entityAfter = null;
                             if (en_Before > 0)
                             {
-                                az = me.EntityAtId(en_Before);
+                                entityBefore = pEntities.EntityAtId(en_Before);
                             }
                             if (en_After <= ecount && en_After > 0)
                             {
-                                aza = me.EntityAtId(en_After);
+                                entityAfter = pEntities.EntityAtId(en_After);
                             }
-                            bz = AeccAlignmentEntityType.aeccArc;
-                            bza = AeccAlignmentEntityType.aeccArc;
-                            if (az != null)
+                            typeBefore = AeccAlignmentEntityType.aeccArc;
+                            typeAfter = AeccAlignmentEntityType.aeccArc;
+                            if (entityBefore != null)
                             {
-                                bz = az.Type;
+                                typeBefore = entityBefore.Type;
                             }
-                            if (aza != null)
+                            if (entityAfter != null)
                             {
-                                bza = aza.Type;
+                                typeAfter = entityAfter.Type;
                             }
                             // This is the start tick at the arc's BC, following the same
                             // no-adjacent-spiral rule as the end tick.
-                            if (bz != AeccAlignmentEntityType.aeccSpiral
-                                   && bza != AeccAlignmentEntityType.aeccSpiral)
+                            if (typeBefore != AeccAlignmentEntityType.aeccSpiral
+                                   && typeAfter != AeccAlignmentEntityType.aeccSpiral)
                             {
                                 pStart = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart.Z);
                                 pEnd = new Point3d(pStart1.X, l / 2 + m.Y, pEnd.Z);
@@ -348,12 +348,12 @@ namespace AeccCustomDraw
                             else
                                 ct.Align = 9;
 
-                            COLOR = string.Empty;
-                            COLOR = "BC={0}";
+                            label = string.Empty;
+                            label = "BC={0}";
 
                             // Labels show the ahead station, meaning the station-equation-adjusted
                             // value of the raw station, to 3 decimals.
-                            ct.TextString = string.Format(COLOR, acrxEntryPoint.getAheadSta(dmStationStart, ref i).ToString("F3"));
+                            ct.TextString = string.Format(label, acrxEntryPoint.getAheadSta(dmStationStart, ref stationEquations).ToString("F3"));
                             ct.TextHeight = acrxEntryPoint.bandtxtheight;
                             if (ldbR > 0)
                                 ptmp = new Point3d(pStart1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pStart1.Z);
@@ -369,8 +369,8 @@ namespace AeccCustomDraw
                                 ct1.Align = 1;
                             else
                                 ct1.Align = 7;
-                            COLOR = "EC={0}";
-                            ct1.TextString = string.Format(COLOR, acrxEntryPoint.getAheadSta(dmStationEnd, ref i).ToString("F3"));
+                            label = "EC={0}";
+                            ct1.TextString = string.Format(label, acrxEntryPoint.getAheadSta(dmStationEnd, ref stationEquations).ToString("F3"));
                             ct1.TextHeight = acrxEntryPoint.bandtxtheight;
                             if (ldbR > 0)
                                 ptmp = new Point3d(pEnd1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
@@ -391,28 +391,28 @@ namespace AeccCustomDraw
                             en_After = 0;
                             en_Before = hqa.EntityBefore;
                             en_After = hqa.EntityAfter;
-                            az = null;
-                            aza = null;
+                            entityBefore = null;
+                            entityAfter = null;
                             if (en_Before > 0)
                             {
-                                az = me.EntityAtId(en_Before);
+                                entityBefore = pEntities.EntityAtId(en_Before);
                             }
                             if (en_After <= ecount && en_After > 0)
                             {
-                                aza = me.EntityAtId(en_After);
+                                entityAfter = pEntities.EntityAtId(en_After);
                             }
-                            bz = AeccAlignmentEntityType.aeccArc;
-                            bza = AeccAlignmentEntityType.aeccArc;
-                            if (az != null)
+                            typeBefore = AeccAlignmentEntityType.aeccArc;
+                            typeAfter = AeccAlignmentEntityType.aeccArc;
+                            if (entityBefore != null)
                             {
-                                bz = az.Type;
+                                typeBefore = entityBefore.Type;
                             }
-                            if (aza != null)
+                            if (entityAfter != null)
                             {
-                                bza = aza.Type;
+                                typeAfter = entityAfter.Type;
                             }
-                            if (bz != AeccAlignmentEntityType.aeccSpiral
-                                   && bza != AeccAlignmentEntityType.aeccSpiral)
+                            if (typeBefore != AeccAlignmentEntityType.aeccSpiral
+                                   && typeAfter != AeccAlignmentEntityType.aeccSpiral)
                             {
                                 Line line = new Line(pStart, pEnd);
                                 line.ColorIndex = color;
@@ -427,9 +427,9 @@ namespace AeccCustomDraw
                                 ct1.Align = 1;
                             else
                                 ct1.Align = 7;
-                            COLOR = string.Empty;
-                            COLOR = "EC={0}";
-                            ct1.TextString = string.Format(COLOR, acrxEntryPoint.getAheadSta(dmStationEnd, ref i).ToString("F3"));
+                            label = string.Empty;
+                            label = "EC={0}";
+                            ct1.TextString = string.Format(label, acrxEntryPoint.getAheadSta(dmStationEnd, ref stationEquations).ToString("F3"));
                             ct1.TextHeight = acrxEntryPoint.bandtxtheight;
                             if (ldbR > 0)
                                 ptmp = new Point3d(pEnd1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
@@ -483,14 +483,13 @@ namespace AeccCustomDraw
                             CL = hqa.Length;
                             double SL = 0;
                             SL = hqa.ExternalSecant;
-                            COLOR = string.Empty;
+                            label = string.Empty;
                             strForm.Substring(2);
                             // These are the label fields: the IP number and side, then IA, R as
                             // |R|, TL, CL and SL, each to 3 decimals.
-                            COLOR = "IP.{0} {1}\nIA={2} R={3}\nTL={4} CL={5} SL={6}";
+                            label = "IP.{0} {1}\nIA={2} R={3}\nTL={4} CL={5} SL={6}";
 
-                            string chinese = string.Format(COLOR, isstart, string_X, (IA).ToString("F3"), (Math.Abs(ldbR)).ToString("F3"), (TL).ToString("F3"), (CL).ToString("F3"), (SL).ToString("F3"));
-                            ct1.TextString = chinese;
+                            ct1.TextString = string.Format(label, isstart, string_X, (IA).ToString("F3"), (Math.Abs(ldbR)).ToString("F3"), (TL).ToString("F3"), (CL).ToString("F3"), (SL).ToString("F3"));
                             ct1.TextHeight = acrxEntryPoint.bandtxtheight;
                             // The curve-data block is centred over the offset line. It sits 0.1
                             // text heights outside it, above for left curves and below for right
@@ -504,9 +503,9 @@ namespace AeccCustomDraw
 
                     }
                 }
-                else if (ht == AeccAlignmentEntityType.aeccSpiral)
+                else if (etype == AeccAlignmentEntityType.aeccSpiral)
                 {
-                    IAeccAlignmentSpiral hsa = (IAeccAlignmentSpiral)hc;
+                    IAeccAlignmentSpiral hsa = (IAeccAlignmentSpiral)pEntity;
                     //缓和曲线
                     if (hsa != null)//spiral
                     {
@@ -657,10 +656,10 @@ namespace AeccCustomDraw
                                         ct.Align = 3;
                                     else
                                         ct.Align = 9;
-                                    COLOR = string.Empty;
-                                    COLOR = "KA={0}";
+                                    label = string.Empty;
+                                    label = "KA={0}";
 
-                                    ct.TextString = string.Format(COLOR, acrxEntryPoint.getAheadSta(dmStationStart, ref i).ToString("F3"));
+                                    ct.TextString = string.Format(label, acrxEntryPoint.getAheadSta(dmStationStart, ref stationEquations).ToString("F3"));
 
                                     ct.TextHeight = acrxEntryPoint.bandtxtheight;
                                     if (ldbR > 0)
@@ -683,9 +682,9 @@ namespace AeccCustomDraw
                                         ct1.Align = 1;
                                     else
                                         ct1.Align = 7;
-                                    COLOR = string.Empty;
-                                    COLOR = "KE={0}";
-                                    ct1.TextString = string.Format(COLOR, acrxEntryPoint.getAheadSta(dmStationEnd, ref i).ToString("F3"));
+                                    label = string.Empty;
+                                    label = "KE={0}";
+                                    ct1.TextString = string.Format(label, acrxEntryPoint.getAheadSta(dmStationEnd, ref stationEquations).ToString("F3"));
                                     ct1.TextHeight = acrxEntryPoint.bandtxtheight;
                                     if (ldbR > 0)
                                         ptmp = new Point3d(pEnd1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
@@ -706,10 +705,10 @@ namespace AeccCustomDraw
                             ct1o.LayerName = strLayer;
                             ct1o.Color = (ushort)color;
                             ct1o.Align = 8;
-                            COLOR = string.Empty;
-                            COLOR = "A={0}";
-                            COLOR = string.Format(COLOR, Math.Abs(ldbA).ToString("F3"));
-                            ct1o.TextString = COLOR;
+                            label = string.Empty;
+                            label = "A={0}";
+                            label = string.Format(label, Math.Abs(ldbA).ToString("F3"));
+                            ct1o.TextString = label;
                             // Text angle is the slope of the spiral line in degrees. A zero-length
                             // clipped segment gives a zero X difference, and that division
                             // produces NaN or infinity.
@@ -726,9 +725,9 @@ namespace AeccCustomDraw
                             ct1o.Create(wd);
 
                             CMText spiralD = new CMText() { LayerName = strLayer, Color = (ushort)color, Angle = 180 * Math.Atan((pEnd.Y - pStart.Y) / (pEnd.X - pStart.X)) / Math.PI, Align = 2 };
-                            COLOR = "L={0}";
-                            COLOR = string.Format(COLOR, ldbl.ToString("F3"));
-                            spiralD.TextString = COLOR;
+                            label = "L={0}";
+                            label = string.Format(label, ldbl.ToString("F3"));
+                            spiralD.TextString = label;
                             spiralD.TextHeight = acrxEntryPoint.bandtxtheight;
                             pTmp13 = new Point3d(ptmp.X + acrxEntryPoint.bandtxtheight * 0.1 * mValue13 / Math.Sqrt(1 + mValue13 * mValue13), ptmp.Y - acrxEntryPoint.bandtxtheight * 0.1 / Math.Sqrt(1 + mValue13 * mValue13), ptmp.Z);
                             spiralD.Location = pTmp13;
@@ -736,9 +735,9 @@ namespace AeccCustomDraw
                         }
                     }
                 }
-                else if (ht == AeccAlignmentEntityType.aeccSpiralCurveSpiralGroup)
+                else if (etype == AeccAlignmentEntityType.aeccSpiralCurveSpiralGroup)
                 {
-                    IAeccAlignmentSCSGroup hsa = (IAeccAlignmentSCSGroup)hc;
+                    IAeccAlignmentSCSGroup hsa = (IAeccAlignmentSCSGroup)pEntity;
                     if (hsa != null)
                     {
                         IAeccAlignmentSpiral lac;
@@ -845,11 +844,11 @@ namespace AeccCustomDraw
                                 {
                                     CMText scs = new CMText() { LayerName = strLayer, Color = (ushort)color, Angle = 180 * Math.Atan((pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X)) / Math.PI, Align = 8 };
                                     double dStaStart1 = lac.A;
-                                    COLOR = "A={0}";
-                                    COLOR = string.Format(COLOR, dStaStart1.ToString("F3"));
+                                    label = "A={0}";
+                                    label = string.Format(label, dStaStart1.ToString("F3"));
 
 
-                                    scs.TextString = COLOR;
+                                    scs.TextString = label;
                                     scs.TextHeight = acrxEntryPoint.bandtxtheight;
                                     ptmp = new Point3d((pStart1.X + pEnd1.X) / 2, (pEnd1.Y + pStart1.Y) / 2, ptmp.Z);
                                     double mValue = (pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X);
@@ -858,11 +857,11 @@ namespace AeccCustomDraw
                                     scs.Location = pTmp;
                                     scs.Create(wd);
                                     CMText sLength = new CMText() { Color = (ushort)color, LayerName = strLayer, Align = 2, Angle = 180 * Math.Atan((pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X)) / Math.PI };
-                                    COLOR = "L={0}";
-                                    COLOR = string.Format(COLOR, scsLength.ToString("F3"));
+                                    label = "L={0}";
+                                    label = string.Format(label, scsLength.ToString("F3"));
 
 
-                                    sLength.TextString = COLOR;
+                                    sLength.TextString = label;
                                     sLength.TextHeight = acrxEntryPoint.bandtxtheight;
                                     pTmp = new Point3d(ptmp.X + acrxEntryPoint.bandtxtheight * 0.1 * mValue / Math.Sqrt(1 + mValue * mValue), ptmp.Y - acrxEntryPoint.bandtxtheight * 0.1 / Math.Sqrt(1 + mValue * mValue), ptmp.Z);
                                     sLength.Location = pTmp;
@@ -872,10 +871,10 @@ namespace AeccCustomDraw
                                         CMText ctScsStartKA = new CMText();
                                         ctScsStartKA.LayerName = strLayer;
                                         ctScsStartKA.Color = (ushort)color;
-                                        COLOR = "KA={0}";
-                                        COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(dStaStart, ref i).ToString("F3"));
+                                        label = "KA={0}";
+                                        label = string.Format(label, acrxEntryPoint.getAheadSta(dStaStart, ref stationEquations).ToString("F3"));
 
-                                        ctScsStartKA.TextString = COLOR;
+                                        ctScsStartKA.TextString = label;
                                         ctScsStartKA.TextHeight = acrxEntryPoint.bandtxtheight;
                                         if (gdbLR < 0)
                                         {
@@ -895,10 +894,10 @@ namespace AeccCustomDraw
                                         CMText rowsScsStartBC = new CMText();
                                         rowsScsStartBC.Color = (ushort)color;
                                         rowsScsStartBC.LayerName = strLayer;
-                                        COLOR = "BC={0}";
-                                        COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(gdbSta, ref i).ToString("F3"));
+                                        label = "BC={0}";
+                                        label = string.Format(label, acrxEntryPoint.getAheadSta(gdbSta, ref stationEquations).ToString("F3"));
 
-                                        rowsScsStartBC.TextString = COLOR;
+                                        rowsScsStartBC.TextString = label;
                                         rowsScsStartBC.TextHeight = acrxEntryPoint.bandtxtheight;
                                         if (gdbLR < 0)
                                         {
@@ -931,10 +930,10 @@ namespace AeccCustomDraw
                                         rowsBC.Align = 9;
 
                                     }
-                                    COLOR = "BC={0}";
-                                    COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(dStaStart, ref i).ToString("F3"));
+                                    label = "BC={0}";
+                                    label = string.Format(label, acrxEntryPoint.getAheadSta(dStaStart, ref stationEquations).ToString("F3"));
 
-                                    rowsBC.TextString = COLOR;
+                                    rowsBC.TextString = label;
                                     rowsBC.TextHeight = acrxEntryPoint.bandtxtheight;
                                     rowsBC.Location = ptmp;
                                     rowsBC.Create(wd);
@@ -995,13 +994,12 @@ namespace AeccCustomDraw
                                 CL = hqa.Length;
                                 double SL = 0;
                                 SL = hqa.ExternalSecant;
-                                COLOR = string.Empty;
+                                label = string.Empty;
                                 strForm.Substring(2);
 
-                                COLOR = "IP.{0} {1}\nIA={2} R={3}\nTL={4} CL={5} SL={6}";
+                                label = "IP.{0} {1}\nIA={2} R={3}\nTL={4} CL={5} SL={6}";
 
-                                string chinese = string.Format(COLOR, isstart.ToString("D"), str_x, (IA).ToString("F3"), (Math.Abs(gdbLR)).ToString("F3"), (TL).ToString("F3"), (CL).ToString("F3"), (SL).ToString("F3"));
-                                scs.TextString = chinese;
+                                scs.TextString = string.Format(label, isstart.ToString("D"), str_x, (IA).ToString("F3"), (Math.Abs(gdbLR)).ToString("F3"), (TL).ToString("F3"), (CL).ToString("F3"), (SL).ToString("F3"));
                                 scs.TextHeight = acrxEntryPoint.bandtxtheight;
                                 ptmp = new Point3d((pStart1.X + pEnd1.X) / 2, l / 2 + 1000 * dmScale / gdbLR + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
                                 if (gdbLR > 0)
@@ -1075,10 +1073,10 @@ namespace AeccCustomDraw
                                     double dStaStart1 = loa.A;
 
 
-                                    COLOR = "A={0}";
-                                    COLOR = string.Format(COLOR, dStaStart1.ToString("F3"));
+                                    label = "A={0}";
+                                    label = string.Format(label, dStaStart1.ToString("F3"));
 
-                                    scs.TextString = COLOR;
+                                    scs.TextString = label;
                                     scs.TextHeight = acrxEntryPoint.bandtxtheight;
                                     ptmp = new Point3d((pStart1.X + pEnd1.X) / 2, (pEnd1.Y + pStart1.Y) / 2, ptmp.Z);
                                     double mValue = (pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X);
@@ -1089,9 +1087,9 @@ namespace AeccCustomDraw
                                     CMText sLength = new CMText() { Color = (ushort)color, LayerName = strLayer, Align = 2, Angle = 180 * Math.Atan((pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X)) / Math.PI };
 
 
-                                    COLOR = "L={0}";
-                                    COLOR = string.Format(COLOR, scsLengthO.ToString("F3"));
-                                    sLength.TextString = COLOR;
+                                    label = "L={0}";
+                                    label = string.Format(label, scsLengthO.ToString("F3"));
+                                    sLength.TextString = label;
                                     sLength.TextHeight = acrxEntryPoint.bandtxtheight;
                                     pTmp = new Point3d(ptmp.X + acrxEntryPoint.bandtxtheight * 0.1 * mValue / Math.Sqrt(1 + mValue * mValue), ptmp.Y - acrxEntryPoint.bandtxtheight * 0.1 / Math.Sqrt(1 + mValue * mValue), ptmp.Z);
                                     sLength.Location = pTmp;
@@ -1101,10 +1099,10 @@ namespace AeccCustomDraw
                                         CMText rowsScsStartEC = new CMText();
                                         rowsScsStartEC.Color = (ushort)color;
                                         rowsScsStartEC.LayerName = strLayer;
-                                        COLOR = "EC={0}";
-                                        COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(gdbSte, ref i).ToString("F3"));
+                                        label = "EC={0}";
+                                        label = string.Format(label, acrxEntryPoint.getAheadSta(gdbSte, ref stationEquations).ToString("F3"));
 
-                                        rowsScsStartEC.TextString = COLOR;
+                                        rowsScsStartEC.TextString = label;
                                         rowsScsStartEC.TextHeight = acrxEntryPoint.bandtxtheight;
                                         if (gdbLR < 0)
                                         {
@@ -1124,10 +1122,10 @@ namespace AeccCustomDraw
                                         CMText rowsScsStartKE = new CMText();
                                         rowsScsStartKE.Color = (ushort)color;
                                         rowsScsStartKE.LayerName = strLayer;
-                                        COLOR = "KE={0}";
-                                        COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(dStaEnd, ref i).ToString("F3"));
+                                        label = "KE={0}";
+                                        label = string.Format(label, acrxEntryPoint.getAheadSta(dStaEnd, ref stationEquations).ToString("F3"));
 
-                                        rowsScsStartKE.TextString = COLOR;
+                                        rowsScsStartKE.TextString = label;
                                         rowsScsStartKE.TextHeight = acrxEntryPoint.bandtxtheight;
                                         if (gdbLR < 0)
                                         {
@@ -1159,10 +1157,10 @@ namespace AeccCustomDraw
                                         rowsEC.Align = 7;
                                     }
 
-                                    COLOR = "EC={0}";
-                                    COLOR = string.Format(COLOR, acrxEntryPoint.getAheadSta(dStaEnd, ref i).ToString("F3"));
+                                    label = "EC={0}";
+                                    label = string.Format(label, acrxEntryPoint.getAheadSta(dStaEnd, ref stationEquations).ToString("F3"));
 
-                                    rowsEC.TextString = COLOR;
+                                    rowsEC.TextString = label;
                                     rowsEC.TextHeight = acrxEntryPoint.bandtxtheight;
                                     rowsEC.Location = ptmp;
                                     rowsEC.Create(wd);
