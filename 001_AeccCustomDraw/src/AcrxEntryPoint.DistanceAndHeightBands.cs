@@ -204,7 +204,7 @@ namespace AeccCustomDraw
             }
 
             AeccProfileType pRfTYpe = pProfile2d_existing.Type;
-            AeccProfileType pDfTYpe = (AeccProfileType)pProfile2d_design.Type;
+            AeccProfileType pDfTYpe = pProfile2d_design.Type;
             IAeccProfile pFinalProfile = null;
             // The design slot is checked first for the existing-ground type. If both profiles have
             // that type, the design profile is the one labelled.
@@ -356,7 +356,7 @@ namespace AeccCustomDraw
             IAeccProfiles pPrfiles = m_align.Profiles;
             AeccProfileType pRfTYpe, pDfTYpe;
             pRfTYpe = pProfile2d_existing.Type;
-            pDfTYpe = (AeccProfileType)pProfile2d_design.Type;
+            pDfTYpe = pProfile2d_design.Type;
             IAeccProfile pFinalProfile = null;
             // This reverses the priority of the existing-ground band: the existing slot is checked
             // first for finished ground. If both slots hold finished ground, the existing-slot
