@@ -43,10 +43,10 @@ namespace AeccCustomDraw
             originBand = varOriginBand;
             AeccProfileViewBandSetItem iBandSetItem;
             iBandSetItem = (AeccProfileViewBandSetItem)pProfileView.BandSet.Item(nBandIndex);
-            double d = 0.0;
-            d = iBandSetItem.BandStyle.Height;
+            double dHeight = 0.0;
+            dHeight = iBandSetItem.BandStyle.Height;
 
-            moviy = acrxEntryPoint.processunits(d);
+            moviy = acrxEntryPoint.processunits(dHeight);
 
             IAeccDisplayStyle pTopDispStyle = null;
             IAeccDisplayStyle pBotDispStyle = null;

@@ -177,7 +177,7 @@ namespace AeccCustomDraw
                     {
                         dmStationStart = hta.StartingStation;
                         dmStationEnd = hta.EndingStation;
-                        bool isdogline = false;
+                        bool bdraw = false;
                         // Tangents are drawn on the baseline itself, because their curvature is
                         // zero.
                         if (dmStationStart >= j && dmStationStart < k)
@@ -192,24 +192,24 @@ namespace AeccCustomDraw
                             {
                                 pEnd1 = new Point3d(pStart1.X + k - dmStationStart, pEnd1.Y, pEnd1.Z);
                             }
-                            isdogline = true;
+                            bdraw = true;
                         }
                         else if (dmStationEnd > j && dmStationEnd < k)
                         {
-                            isdogline = true;
+                            bdraw = true;
                             pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
                             pEnd1 = new Point3d(pStart1.X + dmStationEnd - j, pEnd1.Y, pEnd1.Z);
                         }
                         else if (j > dmStationStart && j < dmStationEnd)
                         {
-                            isdogline = true;
+                            bdraw = true;
                             pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
                             pEnd1 = new Point3d(pStart1.X + k - j, pEnd1.Y, pEnd1.Z);
 
                         }
                         else
-                            isdogline = false;
-                        if (isdogline)
+                            bdraw = false;
+                        if (bdraw)
                         {
                             pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
                             pStart1 = new Point3d(pStart1.X, l / 2 + m.Y, pStart1.Z);
@@ -242,7 +242,7 @@ namespace AeccCustomDraw
                             //逆时针
                             ldbR = -1 * ldbR;
                         }
-                        bool isdogline = false;
+                        bool bdraw = false;
                         if (dmStationStart >= j && dmStationStart < k)
                         {
                             pStart1 = new Point3d(dmStationStart - j + m.X, pStart1.Y, pStart1.Z);
@@ -299,7 +299,7 @@ namespace AeccCustomDraw
                             }
                             // Besides the offset line and the IP data below, this branch draws
                             // the arc's start and end ticks and the BC and EC labels.
-                            isdogline = true;
+                            bdraw = true;
                             en_Before = 0;
                             en_After = 0;
                             en_Before = hqa.EntityBefore;
@@ -382,7 +382,7 @@ namespace AeccCustomDraw
                         }
                         else if (dmStationEnd > j && dmStationEnd < k)
                         {
-                            isdogline = true;
+                            bdraw = true;
                             pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
                             pEnd1 = new Point3d(pStart1.X + dmStationEnd - j, pEnd1.Y, pEnd1.Z);
                             pStart = new Point3d(dmStationEnd - j + m.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart.Z);
@@ -440,15 +440,15 @@ namespace AeccCustomDraw
                         }
                         else if (j > dmStationStart && j < dmStationEnd)
                         {
-                            isdogline = true;
+                            bdraw = true;
                             pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
                             pEnd1 = new Point3d(pStart1.X + k - j, pEnd1.Y, pEnd1.Z);
                         }
                         else
                         {
-                            isdogline = false;
+                            bdraw = false;
                         }
-                        if (isdogline)
+                        if (bdraw)
                         {
                             pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
                             pStart1 = new Point3d(pStart1.X, l / 2 + m.Y, pStart1.Z);
@@ -753,9 +753,9 @@ namespace AeccCustomDraw
                         {
                             isstart++;
                             double gdbLR = 0;
-                            bool isdogline = true;
-                            bool isdogline2 = true;
-                            bool isdogline3 = true;
+                            bool bdraw = true;
+                            bool bdraw2 = true;
+                            bool bdraw3 = true;
                             gdbLR = hqa.Radius;
                             double gdbSta = 0;
                             double gdbSte = 0;
@@ -827,11 +827,11 @@ namespace AeccCustomDraw
                                 pEnd1 = new Point3d(k - j + m.X, pEnd1.Y, 0);
                             }
                             else
-                                isdogline = false;
+                                bdraw = false;
                             // The spiral labels are drawn only when the in-spiral has length.
                             // Otherwise the group begins directly with a curve, and only a BC
                             // label is placed at the start.
-                            if (isdogline)
+                            if (bdraw)
                             {
                                 Line linetmp = new Line(pStart1, pEnd1);
                                 linetmp.Layer = strLayer;
@@ -964,8 +964,8 @@ namespace AeccCustomDraw
                                 pEnd1 = new Point3d(k - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
                             }
                             else
-                                isdogline2 = false;
-                            if (isdogline2)
+                                bdraw2 = false;
+                            if (bdraw2)
                             {
                                 Line linetmp1 = new Line(pStart1, pEnd1);
                                 linetmp1.Layer = strLayer;
@@ -1052,8 +1052,8 @@ namespace AeccCustomDraw
                             }
 
                             else
-                                isdogline3 = false;
-                            if (isdogline3)
+                                bdraw3 = false;
+                            if (bdraw3)
                             {
                                 Line linetmp4 = new Line(pStart1, pEnd1);
                                 linetmp4.Layer = strLayer;

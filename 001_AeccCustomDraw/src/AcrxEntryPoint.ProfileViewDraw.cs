@@ -37,11 +37,11 @@ namespace AeccCustomDraw
             }
 
             IAeccDocument doc = (IAeccDocument)aeccApp.ActiveDocument;
-            IAeccDatabase aceCurrendDatabase;
+            IAeccDatabase aeccCurrentDatabase;
             Autodesk.AutoCAD.Interop.Common.AcadDatabase acCurrendDatabase =
                 (Autodesk.AutoCAD.Interop.Common.AcadDatabase)
                 acadApp.ActiveDocument.Database;
-            aceCurrendDatabase = (IAeccDatabase)aeccApp.ActiveDocument.Database;
+            aeccCurrentDatabase = (IAeccDatabase)aeccApp.ActiveDocument.Database;
             try
             {
                 AeccAlignmentsSiteless pAlignmentSiteless = doc.AlignmentsSiteless;
@@ -52,7 +52,7 @@ namespace AeccCustomDraw
                 // the fallback source of profile views.
                 if (pAlignmentSiteless.Count == 0)
                 {
-                    pAligment = aceCurrendDatabase.Sites.Item(0).Alignments.Item(0);
+                    pAligment = aeccCurrentDatabase.Sites.Item(0).Alignments.Item(0);
                 }
 
                 if (pAlignmentSiteless.Count <= 0 && pSites.Count <= 0)
@@ -95,9 +95,9 @@ namespace AeccCustomDraw
 
             if (acCurrendDatabase != null)
             {
-                if (aceCurrendDatabase != null)
+                if (aeccCurrentDatabase != null)
                 {
-                    IAeccSettingsRoot pSettingsRoot = aceCurrendDatabase.Settings;
+                    IAeccSettingsRoot pSettingsRoot = aeccCurrentDatabase.Settings;
                     if (pSettingsRoot != null)
                     {
                         IAeccSettingsDrawing pSetDrawing = pSettingsRoot.DrawingSettings;
@@ -252,7 +252,7 @@ namespace AeccCustomDraw
                     // minint2 keep the unscaled elevation steps for the label values.
                     tminintver *= verscale;
                     mintickinv *= verscale;
-                    string mmm = string.Empty;
+                    string tickLabel = string.Empty;
                     string profilename = pProfileview.Style.Name;
                     bool isOverrideDraw = false;
                     BANNERTYPE btype = GetBannerType(ref profilename, ref isOverrideDraw);
@@ -293,7 +293,7 @@ namespace AeccCustomDraw
                             }
                             // The label value uses the unscaled major step. For example, minelev
                             // 100 with a step of 5 gives 100, 105 and 110.
-                            double vvv = minelev + ix * minint1;
+                            double tickElev = minelev + ix * minint1;
                             // This builds a custom numeric format with prec zeros after the point.
                             // For example, prec 3 gives "{0:0.000}", and 105 prints as "105.000".
                             string fmt = string.Format("{0}", "{0:0.");
@@ -302,12 +302,12 @@ namespace AeccCustomDraw
                                 fmt += "0";
                             }
                             fmt += "}";
-                            mmm = string.Format(fmt, vvv);
+                            tickLabel = string.Format(fmt, tickElev);
                             // The lowest label marks the datum and gets a "DL=" prefix.
                             if (ix == 0)
                             {
-                                string txtm = mmm;
-                                mmm = string.Format("DL={0}", txtm);
+                                string txtm = tickLabel;
+                                tickLabel = string.Format("DL={0}", txtm);
                             }
                             double tempx = ptt0.X;
                             double tempy = ptt0.Y;
@@ -323,14 +323,14 @@ namespace AeccCustomDraw
                                 mtext.Color = (ushort)ccolor;
                                 mtext.LayerName = layername;
                                 mtext.Align = 9;
-                                mtext.TextString = mmm;
+                                mtext.TextString = tickLabel;
                                 mtext.TextHeight = processunits(mDrawsize);
                                 mtext.Location = pt1pp;
                                 mtext.Create(wd);
                             }
                             if (ix == 0)
                             {
-                                Extents2d eExtents2d = CADCommon.FromAcDbTextStyleAndExtents(mmm, processunits(mDrawsize));
+                                Extents2d eExtents2d = CADCommon.FromAcDbTextStyleAndExtents(tickLabel, processunits(mDrawsize));
                                 double tpx = pt1pp.X;
                                 tpx -= (eExtents2d.MaxPoint.X - eExtents2d.MinPoint.X);
                                 if (isOverrideDraw)
@@ -413,26 +413,26 @@ namespace AeccCustomDraw
                                 wd.Geometry.Draw(mline);
                                 mline.Dispose();
                             }
-                            double vvv = minelev + ix * minint1;
+                            double tickElev = minelev + ix * minint1;
                             string fmt = string.Format("{0}", "{0:0.");
                             for (int x = 0; x < prec; x++)
                             {
                                 fmt += "0";
                             }
                             fmt += "}";
-                            mmm = string.Format(fmt, vvv);
+                            tickLabel = string.Format(fmt, tickElev);
                             // Unlike the JH/MLIT branch, HRDB leaves the "DL=" prefix off the
                             // datum label in override mode.
                             if (ix == 0)
                             {
-                                string txtm = mmm;
+                                string txtm = tickLabel;
                                 if (isOverrideDraw)
                                 {
-                                    mmm = string.Format("{0}", txtm);
+                                    tickLabel = string.Format("{0}", txtm);
                                 }
                                 else
                                 {
-                                    mmm = string.Format("DL={0}", txtm);
+                                    tickLabel = string.Format("DL={0}", txtm);
                                 }
 
                             }
@@ -446,14 +446,14 @@ namespace AeccCustomDraw
                                 mtext.Color = (ushort)ccolor;
                                 mtext.LayerName = layername;
                                 mtext.Align = 9;
-                                mtext.TextString = mmm;
+                                mtext.TextString = tickLabel;
                                 mtext.TextHeight = processunits(mDrawsize);
                                 mtext.Location = ptt0;
                                 mtext.Create(wd);
                             }
                             if (ix == 0)
                             {
-                                Extents2d eExtents2d = CADCommon.FromAcDbTextStyleAndExtents(mmm, processunits(mDrawsize));
+                                Extents2d eExtents2d = CADCommon.FromAcDbTextStyleAndExtents(tickLabel, processunits(mDrawsize));
                                 double tpx = 0;
                                 if (isOverrideDraw)
                                 {
