@@ -37,8 +37,7 @@ namespace AeccCustomDraw
             j = pView.StationStart;
             k = pView.StationEnd;
             // These two calls run with false before their results are taken by the calls below.
-            // Only the second pair is assigned back to j and k, and the order of end before start
-            // is kept as it stands.
+            // Only the second pair is assigned back to j and k.
             acrxEntryPoint.getBackSta(k, ref stationEquations, false);  //视图的结束桩号
             acrxEntryPoint.getBackSta1(j, ref stationEquations, false);  //视图的起点桩号
             // From here on, j and k are the view's start and end stations after the
