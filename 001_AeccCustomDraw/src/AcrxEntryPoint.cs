@@ -411,10 +411,7 @@ namespace AeccCustomDraw
         /// </summary>
         private static int StaCmp(STAPRO sta1, STAPRO sta2)
         {
-            STAPRO s1 = sta1;
-            STAPRO s2 = sta2;
-
-            double val = s1.oldval - s2.oldval;
+            double val = sta1.oldval - sta2.oldval;
             if (Math.Abs(val) < 0.0001)
             {
                 return 0;
