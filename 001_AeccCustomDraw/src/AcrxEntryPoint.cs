@@ -411,10 +411,7 @@ namespace AeccCustomDraw
         /// </summary>
         private static int StaCmp(STAPRO sta1, STAPRO sta2)
         {
-            STAPRO s1 = sta1;
-            STAPRO s2 = sta2;
-
-            double val = s1.oldval - s2.oldval;
+            double val = sta1.oldval - sta2.oldval;
             if (Math.Abs(val) < 0.0001)
             {
                 return 0;
@@ -498,9 +495,9 @@ namespace AeccCustomDraw
             }
             else
             {
-                acrxEntryPoint.DrawObiFrame(profileView,nBandIndex , ref realoriginBand, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView,nBandIndex , ref realoriginBand, wd, (int)ObiItem.obiAll);
                 //2024対応
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref realoriginBand, wd, 7);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref realoriginBand, wd, (int)ObiItem.obiAll);
             }
 
             // Color index 256 is ByLayer in AutoCAD and serves as the default when the style gives
