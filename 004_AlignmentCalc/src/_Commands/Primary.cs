@@ -69,20 +69,20 @@ internal class Primary
                 case AlignmentEntityType.SpiralCurveSpiral:
                 case AlignmentEntityType.SpiralCurve:
                 case AlignmentEntityType.CurveSpiral:
-                var modeunteiscs = entity as AlignmentSCS;
+                var scs = entity as AlignmentSCS;
                 try
                 {
-                    result.Add(modeunteiscs.SpiralIn);
+                    result.Add(scs.SpiralIn);
                 }
                 catch { }
                 try
                 {
-                    result.Add(modeunteiscs.Arc);
+                    result.Add(scs.Arc);
                 }
                 catch { }
                 try
                 {
-                    result.Add(modeunteiscs.SpiralOut);
+                    result.Add(scs.SpiralOut);
                 }
                 catch { }
                 break;
@@ -91,30 +91,30 @@ internal class Primary
                 case AlignmentEntityType.SpiralSpiralCurveSpiralSpiral:
                 case AlignmentEntityType.SpiralSpiralCurve:
                 case AlignmentEntityType.CurveSpiralSpiral:
-                var modeunteiss = entity as AlignmentSSCSS;
+                var sscss = entity as AlignmentSSCSS;
                 try
                 {
-                    result.Add(modeunteiss.Spiral1);
+                    result.Add(sscss.Spiral1);
                 }
                 catch { }
                 try
                 {
-                    result.Add(modeunteiss.Spiral2);
+                    result.Add(sscss.Spiral2);
                 }
                 catch { }
                 try
                 {
-                    result.Add(modeunteiss.Arc);
+                    result.Add(sscss.Arc);
                 }
                 catch { }
                 try
                 {
-                    result.Add(modeunteiss.Spiral3);
+                    result.Add(sscss.Spiral3);
                 }
                 catch { }
                 try
                 {
-                    result.Add(modeunteiss.Spiral4);
+                    result.Add(sscss.Spiral4);
                 }
                 catch { }
                 break;
@@ -123,20 +123,20 @@ internal class Primary
                 case AlignmentEntityType.SpiralLine:
                 case AlignmentEntityType.LineSpiral:
                 case AlignmentEntityType.SpiralSpiral:
-                var modeunts = entity as AlignmentSTS;
+                var sts = entity as AlignmentSTS;
                 try
                 {
-                    result.Add(modeunts.SpiralIn);
+                    result.Add(sts.SpiralIn);
                 }
                 catch { }
                 try
                 {
-                    result.Add(modeunts.Tangent);
+                    result.Add(sts.Tangent);
                 }
                 catch { }
                 try
                 {
-                    result.Add(modeunts.SpiralOut);
+                    result.Add(sts.SpiralOut);
                 }
                 catch { }
                 break;
