@@ -27,16 +27,16 @@ namespace AlignmentCalc
 
             // With an increment of 1000, a station of 12345.6 gives "12+345.600000". The "00"
             // keeps at least two digits before the decimal point.
-            double m = Math.Floor(stationIndex / stationIndexIncrement);
-            double km = Math.Round(stationIndex % stationIndexIncrement, 6);
-            return $"{equationMark}{m}+{km:00.000000}";
+            double km = Math.Floor(stationIndex / stationIndexIncrement);
+            double m = Math.Round(stationIndex % stationIndexIncrement, 6);
+            return $"{equationMark}{km}+{m:00.000000}";
         }
 
         protected private string FormatStation(double station, double stationIndexIncrement)
         {
-            double m = Math.Floor(station / stationIndexIncrement);
-            double km = Math.Round(station % stationIndexIncrement, 6);
-            return $"{m}+{km:00.000000}";
+            double km = Math.Floor(station / stationIndexIncrement);
+            double m = Math.Round(station % stationIndexIncrement, 6);
+            return $"{km}+{m:00.000000}";
         }
 
         /// <summary>
@@ -44,9 +44,9 @@ namespace AlignmentCalc
         /// </summary>
         protected private double DeformatStation(string station, double stationIndexIncrement)
         {
-            double m = Convert.ToDouble(station.Split('+')[0]);
-            double km = Convert.ToDouble(station.Split('+')[1]);
-            return m * stationIndexIncrement + km;
+            double km = Convert.ToDouble(station.Split('+')[0]);
+            double m = Convert.ToDouble(station.Split('+')[1]);
+            return km * stationIndexIncrement + m;
         }
 
         protected private double CalculateDirection(double startPointX, double startPointY, double endPointX, double endPointY)
