@@ -60,8 +60,8 @@ namespace AlignmentCalc
 
         protected private double CalculateLength(double startPointX, double startPointY, double endPointX, double endPointY)
         {
-            Vector streach = new(endPointX - startPointX, endPointY - startPointY);
-            return streach.Length;
+            Vector stretch = new(endPointX - startPointX, endPointY - startPointY);
+            return stretch.Length;
         }
 
         protected private double ConvertAngleUnit(double angle)
