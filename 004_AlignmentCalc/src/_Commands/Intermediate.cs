@@ -40,24 +40,24 @@ internal class Intermediate
         if (alignId == ObjectId.Null) return;
         var align = ts.GetObject(alignId, OpenMode.ForRead) as Alignment;
         // 編集中の図面に PointGroup があるか
-        double pntGroupCol
+        double pntGroupCount
             = civDoc.PointGroups
                 .Cast<ObjectId>()
                 .Select(id => ts.GetObject(id, OpenMode.ForRead) as PointGroup)
                 .Where(item => item.Name.Contains("IntermediatePnts"))
                 .Count();
-        double udpStationIndexCol = 0;
+        double udpStationIndexCount = 0;
         var udpStaCol
             = civDoc.PointUDPs
                 .Where(item => item.Name == "sta");
         // The imported path is taken only when the point group exists and the "sta" UDP is
-        // present; udpStationIndexCol stays 0 otherwise, which sends a single-group drawing to the
+        // present; udpStationIndexCount stays 0 otherwise, which sends a single-group drawing to the
         // raw-data path.
-        if (pntGroupCol != 0 && udpStaCol != null && udpStaCol.Any())
+        if (pntGroupCount != 0 && udpStaCol != null && udpStaCol.Any())
         {
             // Counts COGO points whose "sta" value is non-empty, across all points in the drawing,
             // not just the IntermediatePnts group.
-            udpStationIndexCol
+            udpStationIndexCount
                 = civDoc.CogoPoints
                     .Cast<ObjectId>()
                     .Select(id => ts.GetObject(id, OpenMode.ForRead) as CogoPoint)
@@ -69,19 +69,19 @@ internal class Intermediate
         var midPointCol = new List<MidPoint>();
         // The branch order matters: two or more matching groups abort before any export, so
         // neither data source is ever mixed.
-        if (pntGroupCol >= 2)
+        if (pntGroupCount >= 2)
         {
             // IntermediatePnts が複数ある場合、インポートした点群を交差評価した可能性が高い
             IO.UrgeImportWithJtool();
             return;
         }
-        else if (pntGroupCol == 0)
+        else if (pntGroupCount == 0)
         {
             // OP 点レポートの拡張機能初回出力時
             // IntermediatePnts がない場合、線形追加の際に導出点が追加されていない可能性が高い
             midPointCol = GetMidPointColFromRawData(civDoc, ts, align);
         }
-        else if (udpStationIndexCol == 0)
+        else if (udpStationIndexCount == 0)
         {
             // OP 点レポートの拡張機能時出力時の 2 回目以降
             IO.UrgeAddStation();
