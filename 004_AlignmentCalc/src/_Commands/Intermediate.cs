@@ -154,13 +154,13 @@ internal class Intermediate
                         stationEquationCollection));
             else
             {
-                var n_1MidPointCol = midPointCol.ElementAt(index - 1);
+                var previousMidPoint = midPointCol.ElementAt(index - 1);
                 midPointCol.Add
                     (new MidPoint
                         (intermediatePnt,
                         staName,
                         tangentDirectionAngle,
-                        n_1MidPointCol,
+                        previousMidPoint,
                         stationIndex,
                         stationEquationCollection));
             }
@@ -196,7 +196,7 @@ internal class Intermediate
                     (new MidPoint(align, profile, station, stationIndex, stationEquationsCollection));
             else
             {
-                var n_1MidPointCol = midPointColumns.ElementAt(index - 1);
+                var previousMidPoint = midPointColumns.ElementAt(index - 1);
                 midPointColumns.Add
                     (new MidPoint
                         (align,
@@ -204,7 +204,7 @@ internal class Intermediate
                         station,
                         stationIndex,
                         stationEquationsCollection,
-                        n_1MidPointCol));
+                        previousMidPoint));
             }
         }
         return midPointColumns;
