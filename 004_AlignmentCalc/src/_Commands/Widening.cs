@@ -54,9 +54,9 @@ namespace AlignmentCalc._Commands
                 // smallest right offset and Last on the negative side is the left offset closest
                 // to zero.
                 var AlignOffsetFromRight = alignOffsetList
-                    .Where(oidMaxOffset => oidMaxOffset.MaxOffset > 0);
+                    .Where(alignOffset => alignOffset.MaxOffset > 0);
                 var AlignOffsetFromLeft = alignOffsetList
-                    .Where(oidMaxOffset => oidMaxOffset.MaxOffset < 0);
+                    .Where(alignOffset => alignOffset.MaxOffset < 0);
 
                 // 右オフセットの作成
                 if (AlignOffsetFromRight != null && AlignOffsetFromRight.Any())
@@ -114,7 +114,7 @@ namespace AlignmentCalc._Commands
                 return null;
             }
 
-            List<AlignOffset> oidMaxOffsetCol = new List<AlignOffset>();
+            List<AlignOffset> alignOffsetCol = new List<AlignOffset>();
             foreach(var align in allOffsetAligns)
             {
                 var offsetValues = align.OffsetAlignmentInfo.Regions
@@ -123,10 +123,10 @@ namespace AlignmentCalc._Commands
                 // positive, otherwise the smallest. Regions of 3.5 and 4.0 give 4.0, and regions
                 // of -3.5 and -4.0 give -4.0. A line with zero as its value lands in neither side.
                 var maxOffset = offsetValues.Max() > 0 ? offsetValues.Max() : offsetValues.Min();
-                oidMaxOffsetCol.Add(new AlignOffset(align, maxOffset)); 
+                alignOffsetCol.Add(new AlignOffset(align, maxOffset)); 
             }
 
-            return oidMaxOffsetCol.OrderBy(oidMaxOffset => oidMaxOffset.MaxOffset).ToList();
+            return alignOffsetCol.OrderBy(alignOffset => alignOffset.MaxOffset).ToList();
         }
 
         /// <summary>
