@@ -53,7 +53,6 @@ namespace AlignmentCalc._Commands
                     alig.GetStationList_MajorMinorWithEquation(stationEquations)
                         .Where(item => prof.StartingStation + 0.01 < item && item < prof.EndingStation - 0.01)
                         .Union(prof.PVIs.Select(item => item.Station))
-                        .Select(item => item)
                         .OrderBy(item => item);
 
                 List<AlignmentCalc.Elevation> elevationList = new();
