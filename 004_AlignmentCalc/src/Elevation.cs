@@ -36,8 +36,8 @@ namespace AlignmentCalc
         /// </summary>
         private double CalculateElevationTangent(Profile prof, double station)
         {
-            var nextPVIs = prof.PVIs.Where(item => item.RawStation != prof.EndingStation).Where(item => item.RawStation <= station);
-            ProfilePVI pviPassed = nextPVIs.Last();
+            var passedPVIs = prof.PVIs.Where(item => item.RawStation != prof.EndingStation).Where(item => item.RawStation <= station);
+            ProfilePVI pviPassed = passedPVIs.Last();
 
             return pviPassed.Elevation + pviPassed.GradeOut * (station - pviPassed.RawStation);
         }
