@@ -75,12 +75,12 @@ Public Class frmDmTree
             ' The preview read from SelectDmfile is replaced by a full read (ReadReal = True, with
             ' the drawing options); its LayerMode and the layer list (ElmCode) are carried over. The
             ' path comes from the label, so it must still hold the selected file.
-            Dim lm_renamed As Integer = oDmInfo.LayerMode
-            Dim ec_renamed As Collection = oDmInfo.ElmCode
+            Dim keptLayerMode As Integer = oDmInfo.LayerMode
+            Dim keptElmCode As Collection = oDmInfo.ElmCode
             oDmInfo = Nothing
             oDmInfo = New CdmInfo()
-            oDmInfo.LayerMode = lm_renamed
-            oDmInfo.ElmCode = ec_renamed
+            oDmInfo.LayerMode = keptLayerMode
+            oDmInfo.ElmCode = keptElmCode
             With oDmInfo
                 .ReadReal = True
                 .optdm = fDmOpt
