@@ -18,7 +18,7 @@ Public Class COptionDm
     Public Draw3D As Boolean = True ''<z値外し "A"
 
     Public HasAttributes As Boolean = True
-    Public OverrideDefaults As Boolean = True
+    Public AttachObjectData As Boolean = True
 
     '属性単位
     Public Enum eZokuseiUnit

@@ -103,32 +103,32 @@ Public Class frmDmTree
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
                                 If fType = "Point2d" Then
                                     ' Colour 256 is ByLayer in AutoCAD.
-                                    Call Lwply2DPoints(Sta.figData, Sta.ContElv, layName, 256, False, Sta, fDmOpt.OverrideDefaults)
+                                    Call Lwply2DPoints(Sta.figData, Sta.ContElv, layName, 256, False, Sta, fDmOpt.AttachObjectData)
                                 ElseIf fType = "Point3d" Then
-                                    Call drw3dply(Sta.figData, layName, 256, Sta, fDmOpt.OverrideDefaults)
+                                    Call drw3dply(Sta.figData, layName, 256, Sta, fDmOpt.AttachObjectData)
                                 End If
                             End If
                         Case "E3"
                             If (CHECK_TF(nodes.Nodes, layKeyCode)) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
-                                Call drwCircle(Sta.figData, layName, 256, Sta, fDmOpt.OverrideDefaults)
+                                Call drwCircle(Sta.figData, layName, 256, Sta, fDmOpt.AttachObjectData)
                             End If
                         Case "E4"
                             If (CHECK_TF(nodes.Nodes, layKeyCode)) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
-                                Call drwArc(Sta.figData, layName, 256, Sta, fDmOpt.OverrideDefaults)
+                                Call drwArc(Sta.figData, layName, 256, Sta, fDmOpt.AttachObjectData)
                             End If
                         Case "E5"
                             If (CHECK_TF(nodes.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
                                 Call dmSymbol(Sta.figData, Sta.LayCode, Sta.ObjCode, layName, 256,
-                      CInt(Me.oDmInfo.optdm.MapSym), Sta, fDmOpt.OverrideDefaults, oDmInfo.LayerMode)
+                      CInt(Me.oDmInfo.optdm.MapSym), Sta, fDmOpt.AttachObjectData, oDmInfo.LayerMode)
                             End If
                         Case "E7"
                             If (CHECK_TF(nodes.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
                                 Call dmDrwDescript(Sta.figData, Sta.LayCode, Sta.ObjCode,
-                                                layName, 256, Me.oDmInfo.fheaders.version, Sta, fDmOpt.OverrideDefaults)
+                                                layName, 256, Me.oDmInfo.fheaders.version, Sta, fDmOpt.AttachObjectData)
                             End If
                     End Select
                     Me.ProgressBar.Increment(1)

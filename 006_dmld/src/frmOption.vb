@@ -65,7 +65,7 @@ Public Class frmOption
         UpdateControlEnabled()
 
         'オブジェクトデータ
-        If DmOpt.OverrideDefaults = True Then
+        If DmOpt.AttachObjectData = True Then
             Me.optODon.Checked = True
             Me.optODoff.Checked = False
         Else
@@ -105,9 +105,9 @@ Public Class frmOption
 
         'オブジェクトデータ
         If Me.optODon.Checked = True Then
-            DmOpt.OverrideDefaults = True
+            DmOpt.AttachObjectData = True
         Else
-            DmOpt.OverrideDefaults = False
+            DmOpt.AttachObjectData = False
         End If
 
         'Zの単位
