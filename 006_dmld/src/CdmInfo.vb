@@ -183,7 +183,7 @@ Public Class CdmInfo
                         Next
                         el.figData = ReadPoints(body, nPts, is3d)
                         ' 2次元データの標高は三次元・属性値のときだけ属性値 (単位は ZokuseiUnit) から
-                        If optdm.Draw3D AndAlso optdm.HasAttributes AndAlso Not is3d Then el.ContElv = elev / ZokuseiDiv()
+                        If optdm.Draw3D AndAlso optdm.ElevationFromAttribute AndAlso Not is3d Then el.ContElv = elev / ZokuseiDiv()
                         If typ = "E3" Then el.Radius = param / 1000.0 * optdm.GeoScale
                         If typ = "E5" OrElse typ = "E7" Then el.Angle = param * Math.PI / 1800.0
                     End If

@@ -17,7 +17,7 @@ Public Class COptionDm
 
     Public Draw3D As Boolean = True ''<z値外し "A"
 
-    Public HasAttributes As Boolean = True
+    Public ElevationFromAttribute As Boolean = True
     Public AttachObjectData As Boolean = True
 
     '属性単位

@@ -49,8 +49,8 @@ Public Class frmOption
         Me.optZokuseiCM.Enabled = True
         Me.optZokuseiM.Enabled = True
         Me.Chk3D.Checked = DmOpt.Draw3D
-        Me.OptZokusei.Checked = DmOpt.HasAttributes
-        Me.OptZVal.Checked = Not DmOpt.HasAttributes
+        Me.OptZokusei.Checked = DmOpt.ElevationFromAttribute
+        Me.OptZVal.Checked = Not DmOpt.ElevationFromAttribute
         ' A unit value outside these three cases leaves the unit buttons as they were.
         Select Case DmOpt.ZokuseiUnit
             Case COptionDm.eZokuseiUnit.Millimeter
@@ -87,19 +87,19 @@ Public Class frmOption
     End Sub
 
     ''' <summary>
-    ''' When 3D is off, HasAttributes is forced False whatever the radio state, and the unit is
+    ''' When 3D is off, ElevationFromAttribute is forced False whatever the radio state, and the unit is
     ''' still written even though its buttons are disabled.
     ''' </summary>
     Public Sub GetData(ByRef DmOpt As COptionDm)
         If Me.Chk3D.Checked Then
             DmOpt.Draw3D = True
             If Me.OptZokusei.Checked Then
-                DmOpt.HasAttributes = True
+                DmOpt.ElevationFromAttribute = True
             Else
-                DmOpt.HasAttributes = False
+                DmOpt.ElevationFromAttribute = False
             End If
         Else
-            DmOpt.HasAttributes = False
+            DmOpt.ElevationFromAttribute = False
             DmOpt.Draw3D = False
         End If
 
