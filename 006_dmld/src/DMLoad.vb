@@ -53,7 +53,7 @@ Public Class COptionDm
     Public FolderExt As eFolderSelct = eFolderSelct.DmFolder
 
     ''Default Path 
-    Public FloderDefualtPath As String = "C:\"
+    Public FolderDefaultPath As String = "C:\"
 
 
 End Class
