@@ -65,9 +65,9 @@ Public Class frmDmTree
         ' During loading, the bar is moved to x = 0, over the file-name label.
         Me.ProgressBar.Location = Pos
         Try
-            Dim nodes As TreeNode = Nothing
+            Dim topNode As TreeNode = Nothing
             If Me.TrView.Nodes.Count > 0 Then
-                nodes = Me.TrView.Nodes(0)
+                topNode = Me.TrView.Nodes(0)
             End If
             Dim Sta As CdmInfo.ElemRec
             Dim layName As String, layKeyCode As String
@@ -96,7 +96,7 @@ Public Class frmDmTree
                     layKeyCode = oDmInfo.figCodeName(Sta.LayCode)
                     Select Case Sta.RecType
                         Case "E1", "E2", "E6"
-                            If (CHECK_TF(nodes.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) AndAlso (Sta.figData.Count > 0) Then
+                            If (CHECK_TF(topNode.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) AndAlso (Sta.figData.Count > 0) Then
                                 ' The type of the entry at index 1 picks a 2D or 3D polyline. Any
                                 ' other type draws nothing.
                                 fType = Sta.figData.Item(1).GetType.Name
@@ -109,23 +109,23 @@ Public Class frmDmTree
                                 End If
                             End If
                         Case "E3"
-                            If (CHECK_TF(nodes.Nodes, layKeyCode)) Then
+                            If (CHECK_TF(topNode.Nodes, layKeyCode)) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
                                 Call drwCircle(Sta.figData, layName, 256, Sta, fDmOpt.AttachObjectData)
                             End If
                         Case "E4"
-                            If (CHECK_TF(nodes.Nodes, layKeyCode)) Then
+                            If (CHECK_TF(topNode.Nodes, layKeyCode)) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
                                 Call drwArc(Sta.figData, layName, 256, Sta, fDmOpt.AttachObjectData)
                             End If
                         Case "E5"
-                            If (CHECK_TF(nodes.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) Then
+                            If (CHECK_TF(topNode.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
                                 Call dmSymbol(Sta.figData, Sta.LayCode, Sta.ObjCode, layName, 256,
                       CInt(Me.oDmInfo.optdm.MapSym), Sta, fDmOpt.AttachObjectData, oDmInfo.LayerMode)
                             End If
                         Case "E7"
-                            If (CHECK_TF(nodes.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) Then
+                            If (CHECK_TF(topNode.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
                                 Call dmDrwDescript(Sta.figData, Sta.LayCode, Sta.ObjCode,
                                                 layName, 256, Me.oDmInfo.fheaders.version, Sta, fDmOpt.AttachObjectData)
