@@ -241,7 +241,7 @@ Public Class frmDmTree
             .objInfo = oDmInfo
         End With
         Call Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(
-                CType(fLV, System.Windows.Forms.Form))
+                fLV)
     End Sub
 
     Private Sub MenuItem3_Click_1(ByVal sender As Object, ByVal e As EventArgs) Handles MenuItem3.Click
@@ -298,7 +298,6 @@ Public Class frmDmTree
     End Sub
 
     Private Sub frmDmTree_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        Dim fInfo As CdmInfo = oDmInfo
     End Sub
 
 End Class

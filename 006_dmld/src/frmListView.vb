@@ -102,7 +102,7 @@ Public Class frmListView
             Call initLayerListCombo(cmbLayList)
             ' With no ElmCode entries TopItem is Nothing, so this throws and the two settings
             ' below are skipped.
-            cmbLayList.Text = CType(ListView1.TopItem.SubItems.Item(2).Text, String)
+            cmbLayList.Text = ListView1.TopItem.SubItems.Item(2).Text
             cmbLayList.MaxDropDownItems = 30
             cmbLayList.Visible = False
 
