@@ -17,8 +17,8 @@ Public Class COptionDm
 
     Public Draw3D As Boolean = True ''<z値外し "A"
 
-    Public HasAttributes As Boolean = True
-    Public OverrideDefaults As Boolean = True
+    Public ElevationFromAttribute As Boolean = True
+    Public AttachObjectData As Boolean = True
 
     '属性単位
     Public Enum eZokuseiUnit
@@ -53,7 +53,7 @@ Public Class COptionDm
     Public FolderExt As eFolderSelct = eFolderSelct.DmFolder
 
     ''Default Path 
-    Public FloderDefualtPath As String = "C:\"
+    Public FolderDefaultPath As String = "C:\"
 
 
 End Class

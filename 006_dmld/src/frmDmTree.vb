@@ -65,9 +65,9 @@ Public Class frmDmTree
         ' During loading, the bar is moved to x = 0, over the file-name label.
         Me.ProgressBar.Location = Pos
         Try
-            Dim nodes As TreeNode = Nothing
+            Dim topNode As TreeNode = Nothing
             If Me.TrView.Nodes.Count > 0 Then
-                nodes = Me.TrView.Nodes(0)
+                topNode = Me.TrView.Nodes(0)
             End If
             Dim Sta As CdmInfo.ElemRec
             Dim layName As String, layKeyCode As String
@@ -75,12 +75,12 @@ Public Class frmDmTree
             ' The preview read from SelectDmfile is replaced by a full read (ReadReal = True, with
             ' the drawing options); its LayerMode and the layer list (ElmCode) are carried over. The
             ' path comes from the label, so it must still hold the selected file.
-            Dim lm_renamed As Integer = oDmInfo.LayerMode
-            Dim ec_renamed As Collection = oDmInfo.ElmCode
+            Dim keptLayerMode As Integer = oDmInfo.LayerMode
+            Dim keptElmCode As Collection = oDmInfo.ElmCode
             oDmInfo = Nothing
             oDmInfo = New CdmInfo()
-            oDmInfo.LayerMode = lm_renamed
-            oDmInfo.ElmCode = ec_renamed
+            oDmInfo.LayerMode = keptLayerMode
+            oDmInfo.ElmCode = keptElmCode
             With oDmInfo
                 .ReadReal = True
                 .optdm = fDmOpt
@@ -96,39 +96,39 @@ Public Class frmDmTree
                     layKeyCode = oDmInfo.figCodeName(Sta.LayCode)
                     Select Case Sta.RecType
                         Case "E1", "E2", "E6"
-                            If (CHECK_TF(nodes.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) AndAlso (Sta.figData.Count > 0) Then
+                            If (CHECK_TF(topNode.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) AndAlso (Sta.figData.Count > 0) Then
                                 ' The type of the entry at index 1 picks a 2D or 3D polyline. Any
                                 ' other type draws nothing.
                                 fType = Sta.figData.Item(1).GetType.Name
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
                                 If fType = "Point2d" Then
                                     ' Colour 256 is ByLayer in AutoCAD.
-                                    Call Lwply2DPoints(Sta.figData, Sta.ContElv, layName, 256, False, Sta, fDmOpt.OverrideDefaults)
+                                    Call Lwply2DPoints(Sta.figData, Sta.ContElv, layName, 256, False, Sta, fDmOpt.AttachObjectData)
                                 ElseIf fType = "Point3d" Then
-                                    Call drw3dply(Sta.figData, layName, 256, Sta, fDmOpt.OverrideDefaults)
+                                    Call drw3dply(Sta.figData, layName, 256, Sta, fDmOpt.AttachObjectData)
                                 End If
                             End If
                         Case "E3"
-                            If (CHECK_TF(nodes.Nodes, layKeyCode)) Then
+                            If (CHECK_TF(topNode.Nodes, layKeyCode)) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
-                                Call drwCircle(Sta.figData, layName, 256, Sta, fDmOpt.OverrideDefaults)
+                                Call drwCircle(Sta.figData, layName, 256, Sta, fDmOpt.AttachObjectData)
                             End If
                         Case "E4"
-                            If (CHECK_TF(nodes.Nodes, layKeyCode)) Then
+                            If (CHECK_TF(topNode.Nodes, layKeyCode)) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
-                                Call drwArc(Sta.figData, layName, 256, Sta, fDmOpt.OverrideDefaults)
+                                Call drwArc(Sta.figData, layName, 256, Sta, fDmOpt.AttachObjectData)
                             End If
                         Case "E5"
-                            If (CHECK_TF(nodes.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) Then
+                            If (CHECK_TF(topNode.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
                                 Call dmSymbol(Sta.figData, Sta.LayCode, Sta.ObjCode, layName, 256,
-                      CInt(Me.oDmInfo.optdm.MapSym), Sta, fDmOpt.OverrideDefaults, oDmInfo.LayerMode)
+                      CInt(Me.oDmInfo.optdm.MapSym), Sta, fDmOpt.AttachObjectData, oDmInfo.LayerMode)
                             End If
                         Case "E7"
-                            If (CHECK_TF(nodes.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) Then
+                            If (CHECK_TF(topNode.Nodes, layKeyCode)) AndAlso (Sta.figData IsNot Nothing) Then
                                 layName = oDmInfo.figCodeLayName(Sta.LayCode, Sta.ObjCode, Sta.FigTyp, Sta.DivType)
                                 Call dmDrwDescript(Sta.figData, Sta.LayCode, Sta.ObjCode,
-                                                layName, 256, Me.oDmInfo.fheaders.version, Sta, fDmOpt.OverrideDefaults)
+                                                layName, 256, Me.oDmInfo.fheaders.version, Sta, fDmOpt.AttachObjectData)
                             End If
                     End Select
                     Me.ProgressBar.Increment(1)
@@ -241,7 +241,7 @@ Public Class frmDmTree
             .objInfo = oDmInfo
         End With
         Call Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(
-                CType(fLV, System.Windows.Forms.Form))
+                fLV)
     End Sub
 
     Private Sub MenuItem3_Click_1(ByVal sender As Object, ByVal e As EventArgs) Handles MenuItem3.Click
@@ -298,7 +298,6 @@ Public Class frmDmTree
     End Sub
 
     Private Sub frmDmTree_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        Dim fInfo As CdmInfo = oDmInfo
     End Sub
 
 End Class
