@@ -30,8 +30,8 @@ public class OutputLandXml
         // Every query below depends on this namespace, so a file in another LandXML version
         // matches nothing.
         ns.AddNamespace("prefix", "http://www.landxml.org/schema/LandXML-1.2");
-        List<object> alignmentKk = ((IEnumerable<object>)xDoc.XPathEvaluate(".//prefix:Alignments/prefix:Alignment", ns)).ToList();
-        List<object> landXmlNameSpace = ((IEnumerable<object>)xDoc.XPathEvaluate(".//prefix:Alignments", ns)).ToList();
+        List<object> alignments = ((IEnumerable<object>)xDoc.XPathEvaluate(".//prefix:Alignments/prefix:Alignment", ns)).ToList();
+        List<object> alignmentGroups = ((IEnumerable<object>)xDoc.XPathEvaluate(".//prefix:Alignments", ns)).ToList();
         List<object> cgLoc = ((IEnumerable<object>)xDoc.XPathEvaluate(".//prefix:CgPoints", ns)).ToList();
         List<object> allSurface = ((IEnumerable<object>)xDoc.XPathEvaluate(".//prefix:Surfaces/prefix:Surface", ns)).ToList();
         List<object> allSurfacepnt = ((IEnumerable<object>)xDoc.XPathEvaluate(".//prefix:Surfaces/prefix:Surface/prefix:Feature/prefix:Property", ns)).ToList();
@@ -59,24 +59,23 @@ public class OutputLandXml
         Dictionary<string, String> name_dictionary = new Dictionary<string, String >();
         // Key and value are both the alignment name; a duplicate or missing name makes Add throw
         // before the dialog opens.
-        alignmentKk.ForEach(__ =>
+        alignments.ForEach(alignment =>
                                 {
-                                    XAttribute __index = ((XElement)__).Attribute("name");
-                                    XAttribute __val = ((XElement)__).Attribute("name");
-                                    name_dictionary.Add((string)__val, (string)__index);
+                                    XAttribute name = ((XElement)alignment).Attribute("name");
+                                    name_dictionary.Add((string)name, (string)name);
                                 });
 
-        DataSelectForm column_form = new DataSelectForm(name_dictionary);
-        column_form.ShowDialog();
-        lineName = column_form.getLineName();
+        DataSelectForm selectForm = new DataSelectForm(name_dictionary);
+        selectForm.ShowDialog();
+        lineName = selectForm.getLineName();
         // An empty name means the dialog was cancelled or nothing was chosen.
         if (string.Empty.Equals(lineName))
         {
             return false;
         }
-        foreach (var i in landXmlNameSpace)
+        foreach (var i in alignmentGroups)
         {
-            XElement element = (XElement)(XNode)i;
+            XElement element = (XElement)i;
             foreach (XElement child in element.Elements())
             {
                 foreach (XAttribute attribute in child.Attributes())
@@ -145,7 +144,7 @@ public class OutputLandXml
                         prefix + "Alignments",
                         new XAttribute("name", element.Attribute("name")?.Value ?? ""),
                         element.Elements().Select(item => item));
-                        foreach (var ele in alignmentKk)
+                        foreach (var ele in alignments)
                         {
                             string name = ((XElement)ele).Attribute("name").Value;
                             if (name.Equals(lineName))
@@ -281,7 +280,7 @@ public class OutputLandXml
 
         foreach (XElement xsf in surface)
         {
-            string db = xsf.Attribute("name").Value;
+            string surfaceName = xsf.Attribute("name").Value;
             string sfsName = "";
             if (xsf.Parent.Attribute("name")!=null)
             {
@@ -292,7 +291,7 @@ public class OutputLandXml
             {
                 // surfaceRefs is a space-separated list, so a surface is kept when its name is one
                 // of those entries.
-                if (thisRoad.Attribute("surfaceRefs").Value.Split(' ', StringSplitOptions.RemoveEmptyEntries).Contains(db))
+                if (thisRoad.Attribute("surfaceRefs").Value.Split(' ', StringSplitOptions.RemoveEmptyEntries).Contains(surfaceName))
                 {
                     string firstAttrValue = xsf.FirstAttribute.Value;
                     // Surfaces are de-duplicated by the value of their first attribute.
@@ -368,8 +367,8 @@ public class OutputLandXml
 
         var ns = new XmlNamespaceManager(xr.NameTable);
         ns.AddNamespace("prefix", "http://www.landxml.org/schema/LandXML-1.2");
-        List<object> alignmentKk = ((IEnumerable<object>)xDoc.XPathEvaluate(".//prefix:Alignments/prefix:Alignment", ns)).ToList();
-        if (alignmentKk.Count >= 2)
+        List<object> alignments = ((IEnumerable<object>)xDoc.XPathEvaluate(".//prefix:Alignments/prefix:Alignment", ns)).ToList();
+        if (alignments.Count >= 2)
         {
             return true;
         }
