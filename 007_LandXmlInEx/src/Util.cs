@@ -74,7 +74,7 @@ namespace LandXmlInEx
             {
                 try
                 {
-                    var tobj = (Autodesk.AutoCAD.DatabaseServices.DBObject)trans.GetObject(targetObjectId, OpenMode.ForWrite);
+                    var tobj = trans.GetObject(targetObjectId, OpenMode.ForWrite);
                     if (tobj != null)
                     {
                         PropertyDataServices.AddPropertySet(tobj, propSetDef.ObjectId);

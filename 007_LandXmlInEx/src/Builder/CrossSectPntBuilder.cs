@@ -218,7 +218,7 @@ namespace LandXmlInEx.Builder
                         // A new polyline normally has no record, so the first branch creates one.
                         // Fields 2 to 4 stay at their InitRecord defaults when their inputs are
                         // empty.
-                        using (Records records = ODTable.GetObjectTableRecords(Convert.ToUInt32(0)
+                        using (Records records = ODTable.GetObjectTableRecords(0
                             , pl3.Id, Autodesk.Gis.Map.Constants.OpenMode.OpenForWrite, true))
                         {
                             if (records.Count == 0)

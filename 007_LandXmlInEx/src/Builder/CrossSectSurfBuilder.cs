@@ -93,7 +93,7 @@ namespace LandXmlInEx.Builder
                     provider.BlockTableRecord.AppendEntity(pl3);
                     provider.Transaction.AddNewlyCreatedDBObject(pl3, true);
 
-                    using (Records records = ODTable.GetObjectTableRecords(Convert.ToUInt32(0)
+                    using (Records records = ODTable.GetObjectTableRecords(0
                         , pl3.Id, Autodesk.Gis.Map.Constants.OpenMode.OpenForWrite, true))
                     {
                         if (records.Count == 0)

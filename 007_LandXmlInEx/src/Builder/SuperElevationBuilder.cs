@@ -619,7 +619,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
             {
                 foreach (var item in (element as XElement).Elements())
                 {
-                    nextStation = nextStation + double.Parse(item.Attribute("length").Value.ToString(), CultureInfo.InvariantCulture);
+                    nextStation = nextStation + double.Parse(item.Attribute("length").Value, CultureInfo.InvariantCulture);
                     nodes.Add(nextStation);
                     // The end of the element after a Curve is recorded as a region break;
                     // AlignmentEnd is appended after each geometry group.
@@ -657,7 +657,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
                 {
                     // 距離以外に値2値ある場合
                     // [distance, slopeA, slopeB]
-                    var match = Regex.Matches(featureElement.LastAttribute.Value.ToString(), @"-?\d+(\.\d+)?");
+                    var match = Regex.Matches(featureElement.LastAttribute.Value, @"-?\d+(\.\d+)?");
                     var numbers = new List<double>();
                     foreach (Match m in match)
                     {

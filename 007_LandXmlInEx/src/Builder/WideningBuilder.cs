@@ -73,8 +73,8 @@ internal class WideningBuilder : Builder<WideningBuilder>
             //横断グループタグをまわす
             foreach (var crossSectGroup in crossSectList)
             {
-                var sta = (crossSectGroup as XElement).Attribute("sta").Value.ToString();
-                var desc = (crossSectGroup as XElement).Attribute("name").Value.ToString();
+                var sta = (crossSectGroup as XElement).Attribute("sta").Value;
+                var desc = (crossSectGroup as XElement).Attribute("name").Value;
 
                 // Default widening width in metres, used when neither the design classification
                 // nor the cross-section data supplies one.
@@ -99,7 +99,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
 
 
                     //「道路面」の方で比較するのが失敗したらこっちを使う
-                    if (isNotCarried && (crossSect as XElement).Attribute("name").Value.ToString() == "道路面")
+                    if (isNotCarried && (crossSect as XElement).Attribute("name").Value == "道路面")
                     {
 
                         // The point list is split on spaces and sorted; the value just below the
@@ -135,7 +135,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
 
 
                     //横断面の走査：名前で比較するやり方
-                    if ((crossSect as XElement).Attribute("name").Value.ToString() == "Carriageway" && (crossSect as XElement).Attribute("desc").Value.ToString() == "道路面")
+                    if ((crossSect as XElement).Attribute("name").Value == "Carriageway" && (crossSect as XElement).Attribute("desc").Value == "道路面")
                     {
                         //横断面を走査
                         foreach (var point in ((IEnumerable<object>)(crossSect as XElement).XPathEvaluate("./prefix:CrossSectPnt", namespaceManager)).ToList())
@@ -493,15 +493,15 @@ internal class WideningBuilder : Builder<WideningBuilder>
                 {
                     var test = widening.LastAttribute.Value;
                     //拡幅：左側(widthLeftValue)
-                    if (widening.FirstAttribute.Value.ToString() == "widthLeftValue")
+                    if (widening.FirstAttribute.Value == "widthLeftValue")
                     {
-                        wideningLeftList.Add(widening.LastAttribute.Value.ToString());
+                        wideningLeftList.Add(widening.LastAttribute.Value);
                     }
                     //拡幅：左側以外(widthRightValue)
                     else
                     {
                         //始点, 終点, 幅員量の３パターンのみ↓
-                        wideningRightList.Add(widening.LastAttribute.Value.ToString());
+                        wideningRightList.Add(widening.LastAttribute.Value);
                     }
                 }
             }

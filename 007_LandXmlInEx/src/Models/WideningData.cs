@@ -162,7 +162,7 @@ namespace LandXmlInEx.Models
             {
                 var data = wData.Split(' ');
                 double sta = 0.0;
-                double.TryParse(data[0].ToString(), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out sta);
+                double.TryParse(data[0], NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out sta);
 
                 string floorsta = "";
                 double d_4 = Math.Floor(sta * 10000) / 10000;
