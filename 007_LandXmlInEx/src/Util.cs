@@ -20,7 +20,6 @@ namespace LandXmlInEx
         public static PropertySetDefinition CreatePsetDefinition(Document doc, string propSetDefName, string propSetDefDescription, string targetObjectName,List<PropertyDefinition> propertyDefinitionList)
         {
             Database db = doc.Database;
-            var ed = doc.Editor;
             try
             {
                 PropertySetDefinition def = new PropertySetDefinition();

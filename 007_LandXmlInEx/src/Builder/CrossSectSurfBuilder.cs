@@ -58,7 +58,6 @@ namespace LandXmlInEx.Builder
             Autodesk.Civil.ApplicationServices.CivilDocument doc = Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument;
             
             // 左側の方向が逆のようだが、ここではそういう設定。
-            var abssta = (sta < 0) ? Math.Abs(sta) : sta;
 
             Models.VectorOfPoint vop = SingletonBase<Stack>.Instance.VectorsInSTA[sta.ToString("F6")];
             if (string.IsNullOrEmpty(crossSectsName))

@@ -11,9 +11,7 @@ namespace LandXmlInEx.Builder
             Autodesk.AutoCAD.DatabaseServices.Database db = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database;
             var newDwgProp = new DatabaseSummaryInfoBuilder(db.SummaryInfo);
             newDwgProp.CustomPropertyTable[key] = value;
-            DatabaseSummaryInfo infoData = newDwgProp.ToDatabaseSummaryInfo();
-
-            db.SummaryInfo = infoData;
+            db.SummaryInfo = newDwgProp.ToDatabaseSummaryInfo();
         }
         public void SetCustomProperty(string key, object value)
         {

@@ -670,8 +670,7 @@ public class SuperElevationBuilder : Builder<SuperElevationBuilder>
                     // indexing throws.
                     if (numbers.Count < 3)
                     {
-                        double dupeSlopeValue = numbers[1];
-                        numbers.Add(dupeSlopeValue);
+                        numbers.Add(numbers[1]);
                     }
 
                     var distance = numbers[0];

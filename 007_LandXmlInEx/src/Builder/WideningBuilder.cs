@@ -185,7 +185,6 @@ internal class WideningBuilder : Builder<WideningBuilder>
                     //TransactionManagerを取得
                     using (Transaction docLock = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction())
                     {
-                        ObjectIdCollection alignmentIds = civDoc.GetAlignmentIds();
                         // A null style id ends the build with no offset alignment created and the
                         // transaction left uncommitted. A style left by an earlier import is reused.
                         var alignmentStyleId = civDoc.Styles.AlignmentStyles.Contains("Widening") ? civDoc.Styles.AlignmentStyles["Widening"] : civDoc.Styles.AlignmentStyles.Add("Widening");
@@ -453,9 +452,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
 
                     // A copy is stored because tmpDataList is cleared and reused for the next
                     // group.
-                    var tmpDateListChild = new List<string>(tmpDataList);
-
-                    dataList.Add(tmpDateListChild);
+                    dataList.Add(new List<string>(tmpDataList));
                     tmpDataList.RemoveRange(0, tmpDataList.Count);
                 }
 
@@ -491,7 +488,6 @@ internal class WideningBuilder : Builder<WideningBuilder>
                 // anything else, whatever its content, goes to the right list.
                 foreach (XElement widening in (widenings as XElement).Elements())
                 {
-                    var test = widening.LastAttribute.Value;
                     //拡幅：左側(widthLeftValue)
                     if (widening.FirstAttribute.Value == "widthLeftValue")
                     {
