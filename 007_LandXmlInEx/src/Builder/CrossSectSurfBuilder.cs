@@ -141,7 +141,7 @@ namespace LandXmlInEx.Builder
                         sampleline.StyleId = doc.Styles.SampleLineStyles[0];
                         // The lock state is saved, cleared so the station can be set, and restored
                         // on every path, including failure.
-                        var dummy = sampleline.LockToStation;
+                        var wasLocked = sampleline.LockToStation;
                         sampleline.LockToStation = false;
                         try
                         {
@@ -151,7 +151,7 @@ namespace LandXmlInEx.Builder
                             {
                                 if (sampleline.Station < sta)
                                 {
-                                    sampleline.LockToStation = dummy;
+                                    sampleline.LockToStation = wasLocked;
                                 }
                             }
                             else
@@ -161,12 +161,12 @@ namespace LandXmlInEx.Builder
                                 sampleline.Station = sta;//ここで表示が更新される
                                 sampleline.Station = 1.0;
                                 sampleline.Station = sta;
-                                sampleline.LockToStation = dummy;
+                                sampleline.LockToStation = wasLocked;
                             }
                         }
                         catch (Exception)
                         {
-                            sampleline.LockToStation = dummy;
+                            sampleline.LockToStation = wasLocked;
                         }
 
                     }

@@ -173,17 +173,17 @@ internal class WideningBuilder : Builder<WideningBuilder>
             var wideningDataList = this.MakeWideningData(allWideningLeftList, allwideningRightList, crossSectsForWideningDataList);
 
             ////まずは道路線形取得
-            using (var trans = provider.Transaction.GetObject(id, OpenMode.ForRead) as DBObject)
+            using (var obj = provider.Transaction.GetObject(id, OpenMode.ForRead))
             {
-                if (trans is Alignment)
+                if (obj is Alignment)
                 {
-                    var mainAlignment = trans as Alignment;
+                    var mainAlignment = obj as Alignment;
                     // The main alignment must be writable before offset alignments are created
                     // from it.
                     mainAlignment.UpgradeOpen();
 
                     //TransactionManagerを取得
-                    using (Transaction docLock = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction())
+                    using (Transaction tr = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction())
                     {
                         // A null style id ends the build with no offset alignment created and the
                         // transaction left uncommitted. A style left by an earlier import is reused.
@@ -263,7 +263,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
                         }
 
                         // Nothing created here is kept unless this commit is reached.
-                        docLock.Commit();
+                        tr.Commit();
                     }
                     _alignmentNameDic.Clear();
                 }
@@ -547,10 +547,10 @@ internal class WideningBuilder : Builder<WideningBuilder>
             if (offsetAlignment != null)
             {
                 //拡幅用のデータ
-                var keyValuePair = new Dictionary<string, Object>();
+                var values = new Dictionary<string, Object>();
 
                 //propertySetDefinition.Name  "道路中心線の属性"にしないと「LandXML属性」ブロックに属性が記録されてしまう
-                keyValuePair.Add("[Alignment::WideningType]", wideningType);
+                values.Add("[Alignment::WideningType]", wideningType);
 
                 //改めてトランザクション
                 using (var transaction = offsetAlignment.ObjectId.Database.TransactionManager.StartTransaction())
@@ -576,7 +576,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
                             //拡幅の属性ブロックを見つけたら値セットする
                             if (propertySet.PropertySetDefinitionName == "LandXMLの属性 [Widening]")
                             {
-                                Util.SetPropertySetValues(propertySet, keyValuePair);
+                                Util.SetPropertySetValues(propertySet, values);
                                 break;
                             }
                         }
