@@ -156,8 +156,8 @@ namespace LandXmlInEx.Builder
                             }
                             else
                             {
-                                // Setting the station to 1.0 and back forces a display refresh, as
-                                // the existing comment says. The final value is sta.
+                                // Setting the station to 1.0 and back forces a display refresh; the
+                                // final value is sta.
                                 sampleline.Station = sta;//ここで表示が更新される
                                 sampleline.Station = 1.0;
                                 sampleline.Station = sta;
