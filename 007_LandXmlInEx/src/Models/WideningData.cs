@@ -146,15 +146,15 @@ namespace LandXmlInEx.Models
         /// </summary>
         private Dictionary<string, string> MakeDistanceMakerLengthDic(List<string> wideningList, List<CrossSectsForWideningData> crossSectForWideningDataList)
         {
-            Dictionary<string, string> crossA1Dic = new Dictionary<string, string>();
+            Dictionary<string, string> crossNameDic = new Dictionary<string, string>();
             foreach (var crossData in crossSectForWideningDataList)
             {
                 double inputsta = 0.0;
                 double.TryParse(crossData.CrossSta, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out inputsta);
                 double floorsta = Math.Floor(inputsta * 10000) / 10000;
-                if (!crossA1Dic.ContainsKey(floorsta.ToString()))
+                if (!crossNameDic.ContainsKey(floorsta.ToString()))
                 {
-                    crossA1Dic.Add(floorsta.ToString(), crossData.CrossName);
+                    crossNameDic.Add(floorsta.ToString(), crossData.CrossName);
                 }
             }
             Dictionary<string, string> pairDic = new Dictionary<string, string>();
@@ -170,13 +170,13 @@ namespace LandXmlInEx.Models
                 double d_3 = Math.Floor(sta * 1000) / 1000;
                 string floorsta_3 = d_3.ToString();
 
-                if (crossA1Dic.ContainsKey(floorsta))
+                if (crossNameDic.ContainsKey(floorsta))
                 {
-                    pairDic.Add(data[0], crossA1Dic[floorsta]);
+                    pairDic.Add(data[0], crossNameDic[floorsta]);
                 }
-                else if (crossA1Dic.ContainsKey(floorsta_3))
+                else if (crossNameDic.ContainsKey(floorsta_3))
                 {
-                    pairDic.Add(data[0], crossA1Dic[floorsta_3]);
+                    pairDic.Add(data[0], crossNameDic[floorsta_3]);
                 }
             }
             // Kept so that the station getters can read the first and last paired keys.
