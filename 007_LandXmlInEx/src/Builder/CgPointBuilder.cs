@@ -34,29 +34,29 @@ namespace LandXmlInEx.Builder
             if (!isFormation)
             {
                 string ptName = "sta" + getValue(sta) + "_cl";
-                double sta2 = Convert.ToDouble(getValue(sta), CultureInfo.InvariantCulture);
+                double station = Convert.ToDouble(getValue(sta), CultureInfo.InvariantCulture);
                 // Stations within 1e-5 of an earlier one count as duplicates. The second gets
                 // "(2)", the third "(3)", and so on, so names stay distinct while both stations
                 // are kept.
-                int cnt = stas.Count(ano => Math.Abs(ano.Value - sta2) < 1e-5);
+                int cnt = stas.Count(ano => Math.Abs(ano.Value - station) < 1e-5);
                 if (cnt > 0)
                 {
                     ptName += $"({cnt + 1})";
                 }
 
-                stas.Add(new KeyValuePair<string, double>(ptName, sta2));
+                stas.Add(new KeyValuePair<string, double>(ptName, station));
             }
             else
             {
                 string ptName = "sta" + getValue(sta) + "_wl";
-                double sta2 = Convert.ToDouble(getValue(sta), CultureInfo.InvariantCulture);
-                int cnt = stas.Count(ano => Math.Abs(ano.Value - sta2) < 1e-5);
+                double station = Convert.ToDouble(getValue(sta), CultureInfo.InvariantCulture);
+                int cnt = stas.Count(ano => Math.Abs(ano.Value - station) < 1e-5);
                 if (cnt > 0)
                 {
                     ptName += $"({cnt + 1})";
                 }
 
-                stas.Add(new KeyValuePair<string, double>(ptName, sta2));
+                stas.Add(new KeyValuePair<string, double>(ptName, station));
             }
         }
 
@@ -109,17 +109,17 @@ namespace LandXmlInEx.Builder
                                     // Length - 1e-5], keeping the derivative off the exact ends. A
                                     // station before the start still gets the tangent at the
                                     // start.
-                                    double delta2 = delta;
-                                    if (delta2 <= 0)
+                                    double tangentDist = delta;
+                                    if (tangentDist <= 0)
                                     {
-                                        delta2 = 1e-5;
+                                        tangentDist = 1e-5;
                                     }
-                                    if (delta2 > alignment.Length - 1e-5)
+                                    if (tangentDist > alignment.Length - 1e-5)
                                     {
-                                        delta2 = alignment.Length - 1e-5;
+                                        tangentDist = alignment.Length - 1e-5;
                                     }
 
-                                    Vector3d vec = alignment.GetFirstDerivative(alignment.GetPointAtDist(delta2));
+                                    Vector3d vec = alignment.GetFirstDerivative(alignment.GetPointAtDist(tangentDist));
                                     // The key is the station formatted to six decimals. The
                                     // cross-section builders look it up with the same "F6" format,
                                     // so both sides must format identically. The first alignment
