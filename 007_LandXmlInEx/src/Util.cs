@@ -20,7 +20,6 @@ namespace LandXmlInEx
         public static PropertySetDefinition CreatePsetDefinition(Document doc, string propSetDefName, string propSetDefDescription, string targetObjectName,List<PropertyDefinition> propertyDefinitionList)
         {
             Database db = doc.Database;
-            var ed = doc.Editor;
             try
             {
                 PropertySetDefinition def = new PropertySetDefinition();
@@ -74,7 +73,7 @@ namespace LandXmlInEx
             {
                 try
                 {
-                    var tobj = (Autodesk.AutoCAD.DatabaseServices.DBObject)trans.GetObject(targetObjectId, OpenMode.ForWrite);
+                    var tobj = trans.GetObject(targetObjectId, OpenMode.ForWrite);
                     if (tobj != null)
                     {
                         PropertyDataServices.AddPropertySet(tobj, propSetDef.ObjectId);

@@ -58,7 +58,6 @@ namespace LandXmlInEx.Builder
             Autodesk.Civil.ApplicationServices.CivilDocument doc = Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument;
             
             // 左側の方向が逆のようだが、ここではそういう設定。
-            var abssta = (sta < 0) ? Math.Abs(sta) : sta;
 
             Models.VectorOfPoint vop = SingletonBase<Stack>.Instance.VectorsInSTA[sta.ToString("F6")];
             if (string.IsNullOrEmpty(crossSectsName))
@@ -93,7 +92,7 @@ namespace LandXmlInEx.Builder
                     provider.BlockTableRecord.AppendEntity(pl3);
                     provider.Transaction.AddNewlyCreatedDBObject(pl3, true);
 
-                    using (Records records = ODTable.GetObjectTableRecords(Convert.ToUInt32(0)
+                    using (Records records = ODTable.GetObjectTableRecords(0
                         , pl3.Id, Autodesk.Gis.Map.Constants.OpenMode.OpenForWrite, true))
                     {
                         if (records.Count == 0)
@@ -142,7 +141,7 @@ namespace LandXmlInEx.Builder
                         sampleline.StyleId = doc.Styles.SampleLineStyles[0];
                         // The lock state is saved, cleared so the station can be set, and restored
                         // on every path, including failure.
-                        var dummy = sampleline.LockToStation;
+                        var wasLocked = sampleline.LockToStation;
                         sampleline.LockToStation = false;
                         try
                         {
@@ -152,22 +151,22 @@ namespace LandXmlInEx.Builder
                             {
                                 if (sampleline.Station < sta)
                                 {
-                                    sampleline.LockToStation = dummy;
+                                    sampleline.LockToStation = wasLocked;
                                 }
                             }
                             else
                             {
-                                // Setting the station to 1.0 and back forces a display refresh, as
-                                // the existing comment says. The final value is sta.
+                                // Setting the station to 1.0 and back forces a display refresh; the
+                                // final value is sta.
                                 sampleline.Station = sta;//ここで表示が更新される
                                 sampleline.Station = 1.0;
                                 sampleline.Station = sta;
-                                sampleline.LockToStation = dummy;
+                                sampleline.LockToStation = wasLocked;
                             }
                         }
                         catch (Exception)
                         {
-                            sampleline.LockToStation = dummy;
+                            sampleline.LockToStation = wasLocked;
                         }
 
                     }

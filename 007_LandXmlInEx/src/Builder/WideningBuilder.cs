@@ -73,8 +73,8 @@ internal class WideningBuilder : Builder<WideningBuilder>
             //横断グループタグをまわす
             foreach (var crossSectGroup in crossSectList)
             {
-                var sta = (crossSectGroup as XElement).Attribute("sta").Value.ToString();
-                var desc = (crossSectGroup as XElement).Attribute("name").Value.ToString();
+                var sta = (crossSectGroup as XElement).Attribute("sta").Value;
+                var desc = (crossSectGroup as XElement).Attribute("name").Value;
 
                 // Default widening width in metres, used when neither the design classification
                 // nor the cross-section data supplies one.
@@ -99,7 +99,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
 
 
                     //「道路面」の方で比較するのが失敗したらこっちを使う
-                    if (isNotCarried && (crossSect as XElement).Attribute("name").Value.ToString() == "道路面")
+                    if (isNotCarried && (crossSect as XElement).Attribute("name").Value == "道路面")
                     {
 
                         // The point list is split on spaces and sorted; the value just below the
@@ -135,7 +135,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
 
 
                     //横断面の走査：名前で比較するやり方
-                    if ((crossSect as XElement).Attribute("name").Value.ToString() == "Carriageway" && (crossSect as XElement).Attribute("desc").Value.ToString() == "道路面")
+                    if ((crossSect as XElement).Attribute("name").Value == "Carriageway" && (crossSect as XElement).Attribute("desc").Value == "道路面")
                     {
                         //横断面を走査
                         foreach (var point in ((IEnumerable<object>)(crossSect as XElement).XPathEvaluate("./prefix:CrossSectPnt", namespaceManager)).ToList())
@@ -173,19 +173,18 @@ internal class WideningBuilder : Builder<WideningBuilder>
             var wideningDataList = this.MakeWideningData(allWideningLeftList, allwideningRightList, crossSectsForWideningDataList);
 
             ////まずは道路線形取得
-            using (var trans = provider.Transaction.GetObject(id, OpenMode.ForRead) as DBObject)
+            using (var obj = provider.Transaction.GetObject(id, OpenMode.ForRead))
             {
-                if (trans is Alignment)
+                if (obj is Alignment)
                 {
-                    var mainAlignment = trans as Alignment;
+                    var mainAlignment = obj as Alignment;
                     // The main alignment must be writable before offset alignments are created
                     // from it.
                     mainAlignment.UpgradeOpen();
 
                     //TransactionManagerを取得
-                    using (Transaction docLock = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction())
+                    using (Transaction tr = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction())
                     {
-                        ObjectIdCollection alignmentIds = civDoc.GetAlignmentIds();
                         // A null style id ends the build with no offset alignment created and the
                         // transaction left uncommitted. A style left by an earlier import is reused.
                         var alignmentStyleId = civDoc.Styles.AlignmentStyles.Contains("Widening") ? civDoc.Styles.AlignmentStyles["Widening"] : civDoc.Styles.AlignmentStyles.Add("Widening");
@@ -264,7 +263,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
                         }
 
                         // Nothing created here is kept unless this commit is reached.
-                        docLock.Commit();
+                        tr.Commit();
                     }
                     _alignmentNameDic.Clear();
                 }
@@ -453,9 +452,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
 
                     // A copy is stored because tmpDataList is cleared and reused for the next
                     // group.
-                    var tmpDateListChild = new List<string>(tmpDataList);
-
-                    dataList.Add(tmpDateListChild);
+                    dataList.Add(new List<string>(tmpDataList));
                     tmpDataList.RemoveRange(0, tmpDataList.Count);
                 }
 
@@ -491,17 +488,16 @@ internal class WideningBuilder : Builder<WideningBuilder>
                 // anything else, whatever its content, goes to the right list.
                 foreach (XElement widening in (widenings as XElement).Elements())
                 {
-                    var test = widening.LastAttribute.Value;
                     //拡幅：左側(widthLeftValue)
-                    if (widening.FirstAttribute.Value.ToString() == "widthLeftValue")
+                    if (widening.FirstAttribute.Value == "widthLeftValue")
                     {
-                        wideningLeftList.Add(widening.LastAttribute.Value.ToString());
+                        wideningLeftList.Add(widening.LastAttribute.Value);
                     }
                     //拡幅：左側以外(widthRightValue)
                     else
                     {
                         //始点, 終点, 幅員量の３パターンのみ↓
-                        wideningRightList.Add(widening.LastAttribute.Value.ToString());
+                        wideningRightList.Add(widening.LastAttribute.Value);
                     }
                 }
             }
@@ -551,10 +547,10 @@ internal class WideningBuilder : Builder<WideningBuilder>
             if (offsetAlignment != null)
             {
                 //拡幅用のデータ
-                var keyValuePair = new Dictionary<string, Object>();
+                var values = new Dictionary<string, Object>();
 
                 //propertySetDefinition.Name  "道路中心線の属性"にしないと「LandXML属性」ブロックに属性が記録されてしまう
-                keyValuePair.Add("[Alignment::WideningType]", wideningType);
+                values.Add("[Alignment::WideningType]", wideningType);
 
                 //改めてトランザクション
                 using (var transaction = offsetAlignment.ObjectId.Database.TransactionManager.StartTransaction())
@@ -580,7 +576,7 @@ internal class WideningBuilder : Builder<WideningBuilder>
                             //拡幅の属性ブロックを見つけたら値セットする
                             if (propertySet.PropertySetDefinitionName == "LandXMLの属性 [Widening]")
                             {
-                                Util.SetPropertySetValues(propertySet, keyValuePair);
+                                Util.SetPropertySetValues(propertySet, values);
                                 break;
                             }
                         }
