@@ -104,8 +104,8 @@ Partial Public Class frmSetting
             Return
         End If
         DKanri.CopyFIle(templateName, fileName)
-        Dim xls As New ClosdXMLExcel
-        If xls.SdataExportClosdXMLExcel(fileName, "計算用シート", surGridVolSurf, DKanri.GetActiveAcadDocumentName()) Then
+        Dim xls As New ClosedXMLExcel
+        If xls.SdataExportClosedXMLExcel(fileName, "計算用シート", surGridVolSurf, DKanri.GetActiveAcadDocumentName()) Then
             Application.ShowAlertDialog(fileName & " を出力しました。")
         End If
     End Sub

@@ -1,12 +1,12 @@
 Imports ClosedXML.Excel
 
-Public Class ClosdXMLExcel
-    Public Function SdataExportClosdXMLExcel(filename As String, sheetname As String, _
+Public Class ClosedXMLExcel
+    Public Function SdataExportClosedXMLExcel(filename As String, sheetname As String, _
                                              ByVal surfData As SurfDataInfo, AdocName As String) As Boolean
 
         ' Last surface index; a count of 1 or less leaves the loop empty.
         Dim arcount As Integer = surfData.surfDataNo - 1
-        SdataExportClosdXMLExcel = False
+        SdataExportClosedXMLExcel = False
 
         Using wb As New XLWorkbook(filename)
 
@@ -40,7 +40,7 @@ Public Class ClosdXMLExcel
 
             wb.Save()
             ' True is set only once Save has returned.
-            SdataExportClosdXMLExcel = True
+            SdataExportClosedXMLExcel = True
 
         End Using
 
