@@ -9,7 +9,6 @@ Imports Autodesk.Civil.DatabaseServices.Styles
 Imports acApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
 Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.AutoCAD.Colors
-Imports LanreRen.PointGeometry
 Partial Public Class Dekigatakanri
     Implements IExtensionApplication
     ''' <summary>

@@ -4,7 +4,6 @@ Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
 Imports ClosedXML.Excel
 Imports LanreRen.Dekigatakanri
-Imports LanreRen.ExportRectSurface
 Imports System.Text
 Partial Public Class frmSetting
     Inherits System.Windows.Forms.Form
