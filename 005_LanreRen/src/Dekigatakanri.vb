@@ -357,7 +357,7 @@ Partial Public Class Dekigatakanri
 
                 surface.BoundariesDefinition. _
                     AddBoundaries(New ObjectIdCollection(curveIds), _
-                               1.0, _
+                               BOUNDARY_INTERVAL, _
                               Autodesk.Civil.SurfaceBoundaryType.DataClip, _
                               True)
 
@@ -761,15 +761,14 @@ Partial Public Class Dekigatakanri
                 Dim surface As GridVolumeSurface = _
                   GridVolSurfId.GetObject(OpenMode.ForWrite)
 
-                ' This value goes in the midordinate-distance argument of AddBoundaries. It
+                ' BOUNDARY_INTERVAL goes in the midordinate-distance argument of AddBoundaries. It
                 ' controls how finely curved boundary segments are tessellated.
-                Dim IsLand As Double = BOUNDARY_INTERVAL
                 ' A DataClip boundary restricts the grid to data inside the feature line. The
                 ' final True requests a non-destructive boundary.
                 surface.BoundariesDefinition. _
                     AddBoundaries( _
                       New ObjectIdCollection(curveIds), _
-                      IsLand, _
+                      BOUNDARY_INTERVAL, _
                       Autodesk.Civil.SurfaceBoundaryType.DataClip, _
                       True)
 
@@ -1232,7 +1231,7 @@ Partial Public Class Dekigatakanri
         ' プレビューイメージを作成する
         Using prevImg As Object = oDocument.CapturePreviewImage(Convert.ToUInt32(docSize.Width), Convert.ToUInt32(docSize.Height))
             ' イメージをファイルにセーブする
-            prevImg.Save(fileName, (CType(GetFormat(fileName), System.Drawing.Imaging.ImageFormat)))
+            prevImg.Save(fileName, GetFormat(fileName))
 
         End Using
 
