@@ -802,11 +802,11 @@ Public Class ACADVBDotNetCls
         Next i
         ' The result is the midpoint of the min/max box of the vertices read above, not an
         ' area-weighted centroid. Example: x from 0 to 10 and y from 0 to 4 gives (5,2).
-        Dim Area As New Point2d((xMax + xMin) * (1.0 / 2.0), _
+        Dim CenterPoint As New Point2d((xMax + xMin) * (1.0 / 2.0), _
                               (yMax + yMin) * (1.0 / 2.0))
 
         '１－３．中心点座標を求める
-        Return Area
+        Return CenterPoint
 
 
     End Function

@@ -1284,8 +1284,8 @@ Partial Public Class Dekigatakanri
         Dim GridY1 As Double = 99999999.99
         Dim GridX2 As Double = -99999999.99
         Dim GridY2 As Double = -99999999.99
-        Dim zmin As Double
-        Dim zmax As Double
+        Dim CornerX As Double
+        Dim CornerY As Double
         Dim PointNoX As Integer
         Dim PointNoY As Integer
 
@@ -1298,15 +1298,15 @@ Partial Public Class Dekigatakanri
         Next
 
         'ｸﾞﾘｯﾄﾞ起点を算出する
-        zmin = Gx - ((Int((Gx - GridX1) / GridInterval) + 1.0) * GridInterval)
-        zmax = Gy - ((Int((Gy - GridY1) / GridInterval) + 1.0) * GridInterval)
-        GridX1 = zmin
-        GridY1 = zmax
+        CornerX = Gx - ((Int((Gx - GridX1) / GridInterval) + 1.0) * GridInterval)
+        CornerY = Gy - ((Int((Gy - GridY1) / GridInterval) + 1.0) * GridInterval)
+        GridX1 = CornerX
+        GridY1 = CornerY
         'ｸﾞﾘｯﾄﾞ終点を算出する
-        zmin = Gx + ((Int((GridX2 - Gx) / GridInterval) + 1.0) * GridInterval)
-        zmax = Gy + ((Int((GridY2 - Gy) / GridInterval) + 1.0) * GridInterval)
-        GridX2 = zmin
-        GridY2 = zmax
+        CornerX = Gx + ((Int((GridX2 - Gx) / GridInterval) + 1.0) * GridInterval)
+        CornerY = Gy + ((Int((GridY2 - Gy) / GridInterval) + 1.0) * GridInterval)
+        GridX2 = CornerX
+        GridY2 = CornerY
 
         'ｸﾞﾘｯﾄﾞ分割数を求める
         PointNoX = CInt((GridX2 - GridX1) / GridInterval)
