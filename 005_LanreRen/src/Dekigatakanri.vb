@@ -1172,11 +1172,7 @@ Partial Public Class Dekigatakanri
     '新規図面のアクティブドキュメントの名称（ファイルパスを含む）を取得する。
     Public Function GetActiveAcadDocumentName() As String
 
-        Dim activedocName As String
-
-        activedocName = Application.DocumentManager.MdiActiveDocument.Name
-
-        Return activedocName
+        Return Application.DocumentManager.MdiActiveDocument.Name
 
     End Function
 

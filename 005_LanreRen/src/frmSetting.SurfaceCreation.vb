@@ -420,8 +420,6 @@ Partial Public Class frmSetting
         GridInterval = GetGridIntervalFromView()
 
         If txtDesignSurface.Text <> "" And txtPointXloudSurface.Text <> "" Then
-            Dim strSurfaceData As String = txtDesignSurface.Text
-            Dim strPointCloud As String = txtPointXloudSurface.Text
 
             ' False is reported to the user as a missing design area.
             If DKanri.makeGridVolume2(txtDesignSurface.Text, txtPointXloudSurface.Text) = True Then
