@@ -4,7 +4,7 @@ Imports Autodesk.AutoCAD.Geometry
 Imports LanreRen
 Imports Xunit
 
-''' <summary>Issue 5: the small commands as the runner calls them.</summary>
+''' <summary>The small commands as the runner calls them.</summary>
 Public Class CommandTests
     <Fact>
     Public Sub TheSendCommandsQueueTheirHostCommandsEachEndedBySpaceOrEnter()

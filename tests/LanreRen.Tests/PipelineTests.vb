@@ -8,7 +8,7 @@ Imports ClosedXML.Excel
 Imports LanreRen
 Imports Xunit
 
-''' <summary>Issue 6: the pipeline from a design and a measured surface to the results and their files.</summary>
+''' <summary>The pipeline from a design and a measured surface to the results and their files.</summary>
 Public Class PipelineTests
     ''' <summary>10 x 10 m design plane at z = 10; measured 0.03 higher with a 0.2 bump at (5,5); area 2..8 x 2..8.</summary>
     Private Shared Function Drawing(Optional measured As Boolean = True) As Database

@@ -2,7 +2,7 @@ Imports System.IO
 Imports LanreRen
 Imports Xunit
 
-''' <summary>Issue 5: LanreRen opens frmSetting; its settings tab, criteria and legend files, menus.</summary>
+''' <summary>LanreRen opens frmSetting; its settings tab, criteria and legend files, menus.</summary>
 Public Class SettingsTests
     Private Shared Function TabNames(f As frmSetting) As String()
         Return f.TabControl1.TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray()
