@@ -203,7 +203,6 @@ Public Class ACADVBDotNetCls
         'start transaction
         Using acTrans As Transaction = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction()
             Try
-                Dim oDoc As Document = Application.DocumentManager.MdiActiveDocument
                 'Get the document object
                 Dim acDoc As AcadDocument
                 acDoc = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication.ActiveDocument

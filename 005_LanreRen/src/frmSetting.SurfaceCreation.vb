@@ -22,7 +22,6 @@ Partial Public Class frmSetting
 
         Dim filename As String = ""
         Dim folderpath As String = ""
-        Dim filepath As String = ""
         If textname <> "" Then
             ' Everything after the last backslash is the file name. If textname ends in a
             ' backslash, the file name is empty, the folder part is not used, and the dialog falls
