@@ -1146,7 +1146,7 @@ Partial Public Class Dekigatakanri
         Dim per As PromptEntityResult = ed.GetEntity(peo)
 
         If per.Status = PromptStatus.OK Then
-            Dim pipeId As ObjectId = per.ObjectId
+            Dim ftLineId As ObjectId = per.ObjectId
 
             Using trans As Transaction = _
                 Application. _
@@ -1154,10 +1154,10 @@ Partial Public Class Dekigatakanri
                 Database.TransactionManager. _
                 StartTransaction()
 
-                Dim polyline As FeatureLine = _
-                DirectCast(pipeId.GetObject(OpenMode.ForWrite), FeatureLine)
+                Dim ftLine As FeatureLine = _
+                DirectCast(ftLineId.GetObject(OpenMode.ForWrite), FeatureLine)
 
-                SelectFautureLine = polyline
+                SelectFautureLine = ftLine
 
             End Using
 
