@@ -9,7 +9,6 @@ Imports Autodesk.Civil.DatabaseServices.Styles
 Imports acApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
 Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.AutoCAD.Colors
-Imports LanreRen.PointGeometry
 Partial Public Class Dekigatakanri
     Implements IExtensionApplication
     ''' <summary>
@@ -358,7 +357,7 @@ Partial Public Class Dekigatakanri
 
                 surface.BoundariesDefinition. _
                     AddBoundaries(New ObjectIdCollection(curveIds), _
-                               1.0, _
+                               BOUNDARY_INTERVAL, _
                               Autodesk.Civil.SurfaceBoundaryType.DataClip, _
                               True)
 
@@ -762,15 +761,14 @@ Partial Public Class Dekigatakanri
                 Dim surface As GridVolumeSurface = _
                   GridVolSurfId.GetObject(OpenMode.ForWrite)
 
-                ' This value goes in the midordinate-distance argument of AddBoundaries. It
+                ' BOUNDARY_INTERVAL goes in the midordinate-distance argument of AddBoundaries. It
                 ' controls how finely curved boundary segments are tessellated.
-                Dim IsLand As Double = BOUNDARY_INTERVAL
                 ' A DataClip boundary restricts the grid to data inside the feature line. The
                 ' final True requests a non-destructive boundary.
                 surface.BoundariesDefinition. _
                     AddBoundaries( _
                       New ObjectIdCollection(curveIds), _
-                      IsLand, _
+                      BOUNDARY_INTERVAL, _
                       Autodesk.Civil.SurfaceBoundaryType.DataClip, _
                       True)
 
@@ -1148,7 +1146,7 @@ Partial Public Class Dekigatakanri
         Dim per As PromptEntityResult = ed.GetEntity(peo)
 
         If per.Status = PromptStatus.OK Then
-            Dim pipeId As ObjectId = per.ObjectId
+            Dim ftLineId As ObjectId = per.ObjectId
 
             Using trans As Transaction = _
                 Application. _
@@ -1156,10 +1154,10 @@ Partial Public Class Dekigatakanri
                 Database.TransactionManager. _
                 StartTransaction()
 
-                Dim polyline As FeatureLine = _
-                DirectCast(pipeId.GetObject(OpenMode.ForWrite), FeatureLine)
+                Dim ftLine As FeatureLine = _
+                DirectCast(ftLineId.GetObject(OpenMode.ForWrite), FeatureLine)
 
-                SelectFautureLine = polyline
+                SelectFautureLine = ftLine
 
             End Using
 
@@ -1174,11 +1172,7 @@ Partial Public Class Dekigatakanri
     '新規図面のアクティブドキュメントの名称（ファイルパスを含む）を取得する。
     Public Function GetActiveAcadDocumentName() As String
 
-        Dim activedocName As String
-
-        activedocName = Application.DocumentManager.MdiActiveDocument.Name
-
-        Return activedocName
+        Return Application.DocumentManager.MdiActiveDocument.Name
 
     End Function
 
@@ -1233,7 +1227,7 @@ Partial Public Class Dekigatakanri
         ' プレビューイメージを作成する
         Using prevImg As Object = oDocument.CapturePreviewImage(Convert.ToUInt32(docSize.Width), Convert.ToUInt32(docSize.Height))
             ' イメージをファイルにセーブする
-            prevImg.Save(fileName, (CType(GetFormat(fileName), System.Drawing.Imaging.ImageFormat)))
+            prevImg.Save(fileName, GetFormat(fileName))
 
         End Using
 
@@ -1286,8 +1280,8 @@ Partial Public Class Dekigatakanri
         Dim GridY1 As Double = 99999999.99
         Dim GridX2 As Double = -99999999.99
         Dim GridY2 As Double = -99999999.99
-        Dim zmin As Double
-        Dim zmax As Double
+        Dim CornerX As Double
+        Dim CornerY As Double
         Dim PointNoX As Integer
         Dim PointNoY As Integer
 
@@ -1300,15 +1294,15 @@ Partial Public Class Dekigatakanri
         Next
 
         'ｸﾞﾘｯﾄﾞ起点を算出する
-        zmin = Gx - ((Int((Gx - GridX1) / GridInterval) + 1.0) * GridInterval)
-        zmax = Gy - ((Int((Gy - GridY1) / GridInterval) + 1.0) * GridInterval)
-        GridX1 = zmin
-        GridY1 = zmax
+        CornerX = Gx - ((Int((Gx - GridX1) / GridInterval) + 1.0) * GridInterval)
+        CornerY = Gy - ((Int((Gy - GridY1) / GridInterval) + 1.0) * GridInterval)
+        GridX1 = CornerX
+        GridY1 = CornerY
         'ｸﾞﾘｯﾄﾞ終点を算出する
-        zmin = Gx + ((Int((GridX2 - Gx) / GridInterval) + 1.0) * GridInterval)
-        zmax = Gy + ((Int((GridY2 - Gy) / GridInterval) + 1.0) * GridInterval)
-        GridX2 = zmin
-        GridY2 = zmax
+        CornerX = Gx + ((Int((GridX2 - Gx) / GridInterval) + 1.0) * GridInterval)
+        CornerY = Gy + ((Int((GridY2 - Gy) / GridInterval) + 1.0) * GridInterval)
+        GridX2 = CornerX
+        GridY2 = CornerY
 
         'ｸﾞﾘｯﾄﾞ分割数を求める
         PointNoX = CInt((GridX2 - GridX1) / GridInterval)

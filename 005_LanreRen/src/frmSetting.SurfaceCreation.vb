@@ -4,7 +4,6 @@ Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
 Imports ClosedXML.Excel
 Imports LanreRen.Dekigatakanri
-Imports LanreRen.ExportRectSurface
 Imports System.Text
 Partial Public Class frmSetting
     Inherits System.Windows.Forms.Form
@@ -23,7 +22,6 @@ Partial Public Class frmSetting
 
         Dim filename As String = ""
         Dim folderpath As String = ""
-        Dim filepath As String = ""
         If textname <> "" Then
             ' Everything after the last backslash is the file name. If textname ends in a
             ' backslash, the file name is empty, the folder part is not used, and the dialog falls
@@ -421,8 +419,6 @@ Partial Public Class frmSetting
         GridInterval = GetGridIntervalFromView()
 
         If txtDesignSurface.Text <> "" And txtPointXloudSurface.Text <> "" Then
-            Dim strSurfaceData As String = txtDesignSurface.Text
-            Dim strPointCloud As String = txtPointXloudSurface.Text
 
             ' False is reported to the user as a missing design area.
             If DKanri.makeGridVolume2(txtDesignSurface.Text, txtPointXloudSurface.Text) = True Then
