@@ -19,8 +19,8 @@ namespace AeccCustomDraw
     {
         /// <summary>
         /// Draws the horizontal-geometry band of a profile view as a curvature diagram. The
-        /// baseline sits at mid-height of the band (l / 2 above m.Y), and one station unit maps to
-        /// one drawing unit along X, so X = station - j + m.X. Curves are offset from the baseline
+        /// baseline sits at mid-height of the band (dscale / 2 above varOriginBand1.Y), and one station unit maps to
+        /// one drawing unit along X, so X = station - dStart + varOriginBand1.X. Curves are offset from the baseline
         /// by 1000 * dmScale / R: right-hand (clockwise) curves go up, left-hand curves go down.
         /// </summary>
         private static void DrawHeimen2(AeccDisplayOrientation viewMode, IAeccProfileView profileView, int nBandIndex, Point3d varOriginBand, string titletxt, bool Is2009, WorldDraw wd, AcrxEntryPoint acrxEntryPoint)
@@ -31,28 +31,28 @@ namespace AeccCustomDraw
 
 
 
-            double j;
-            double k;
-            double l = 50;
-            j = pView.StationStart;
-            k = pView.StationEnd;
+            double dStart;
+            double dEnd;
+            double dscale = 50;
+            dStart = pView.StationStart;
+            dEnd = pView.StationEnd;
             // These two calls run with false before their results are taken by the calls below.
-            // Only the second pair is assigned back to j and k.
-            acrxEntryPoint.getBackSta(k, ref stationEquations, false);  //视图的结束桩号
-            acrxEntryPoint.getBackSta1(j, ref stationEquations, false);  //视图的起点桩号
-            // From here on, j and k are the view's start and end stations after the
+            // Only the second pair is assigned back to dStart and dEnd.
+            acrxEntryPoint.getBackSta(dEnd, ref stationEquations, false);  //视图的结束桩号
+            acrxEntryPoint.getBackSta1(dStart, ref stationEquations, false);  //视图的起点桩号
+            // From here on, dStart and dEnd are the view's start and end stations after the
             // station-equation mapping. Every in-view test below compares entity stations against
             // this pair.
-            j = acrxEntryPoint.getBackSta1(j, ref stationEquations);
-            k = acrxEntryPoint.getBackSta(k, ref stationEquations);
-            Point3d m = varOriginBand;
+            dStart = acrxEntryPoint.getBackSta1(dStart, ref stationEquations);
+            dEnd = acrxEntryPoint.getBackSta(dEnd, ref stationEquations);
+            Point3d varOriginBand1 = varOriginBand;
 
             AeccProfileViewBandSetItem band = pView.BandSet.Item(nBandIndex);
             double dHeight = 0;
             dHeight = band.BandStyle.Height;
-            // The band height is converted into drawing units. l then decides the baseline
-            // position (l / 2) and the vertical room available to the curve offsets.
-            l = acrxEntryPoint.processunits(dHeight);
+            // The band height is converted into drawing units. dscale then decides the baseline
+            // position (dscale / 2) and the vertical room available to the curve offsets.
+            dscale = acrxEntryPoint.processunits(dHeight);
             IAeccDisplayStyle pBorderDisplayStyle = null;
             IAeccDisplayStyle pTitleBoxDisplayStyle = null;
             IAeccDisplayStyle pTitleBoxTextDisplayStyle = null;
@@ -66,24 +66,24 @@ namespace AeccCustomDraw
             label = string.Empty;
             String strLayer = pTitleBoxTextDisplayStyle.Layer;
             // In the Is2009 path, the band's X origin is moved to the X of the view start station
-            // j (at elevation 0), and Y and Z stay as they were. In the other path, DrawObiFrame
-            // draws the frame and can adjust m by reference.
+            // dStart (at elevation 0), and Y and Z stay as they were. In the other path, DrawObiFrame
+            // draws the frame and can adjust varOriginBand1 by reference.
             if (Is2009)
             {
                 double xOrigin;
                 double yOrigin;
                 object gridProjectStation;
-                profileView.FindXYAtStationAndElevation(j, 0, out xOrigin, out yOrigin, out gridProjectStation);
-                m = new Point3d(xOrigin, m.Y, m.Z);
+                profileView.FindXYAtStationAndElevation(dStart, 0, out xOrigin, out yOrigin, out gridProjectStation);
+                varOriginBand1 = new Point3d(xOrigin, varOriginBand1.Y, varOriginBand1.Z);
             }
             else
-                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref m, wd, (int)ObiItem.obiAll);
+                acrxEntryPoint.DrawObiFrame(profileView, nBandIndex, ref varOriginBand1, wd, (int)ObiItem.obiAll);
             
 
             // These are initial placeholders. The arc branches overwrite pStart and pEnd before
             // any use.
-            Point3d pStart = new Point3d(m.X, l / 2 + m.Y, 0);
-            Point3d pEnd = new Point3d(k - j + m.X, l / 2 + m.Y, 0);
+            Point3d pStart = new Point3d(varOriginBand1.X, dscale / 2 + varOriginBand1.Y, 0);
+            Point3d pEnd = new Point3d(dEnd - dStart + varOriginBand1.X, dscale / 2 + varOriginBand1.Y, 0);
             int color = 256;
             double bandtxtheight = acrxEntryPoint.bandtxtheight;
             string strForm = acrxEntryPoint.dbstrForm;
@@ -102,8 +102,8 @@ namespace AeccCustomDraw
             int ecount = 0;
             int mcount = 0;
             // The first pass over the entities picks a vertical scale so that the sharpest curve
-            // still fits. It starts at 10 and halves dmScale until 1000 * dmScale / |R| < 0.9 * l
-            // / 2. For example, with l = 20 and R = 200: 10 gives an offset of 50 (too big), 5
+            // still fits. It starts at 10 and halves dmScale until 1000 * dmScale / |R| < 0.9 * dscale
+            // / 2. For example, with dscale = 20 and R = 200: 10 gives an offset of 50 (too big), 5
             // gives 25, 2.5 gives 12.5, 1.25 gives 6.25, and 0.625 gives 3.125, which is below 9.
             // A radius of 0 would never leave the loop.
             double dmScale = 10;
@@ -120,10 +120,10 @@ namespace AeccCustomDraw
                     {
                         double ldbR = 0;
                         ldbR = hqa.Radius;
-                        // The test is rewritten as |R| < 2000 * dmScale / (0.9 * l), which means
+                        // The test is rewritten as |R| < 2000 * dmScale / (0.9 * dscale), which means
                         // the offset 1000 * dmScale / |R| must stay under 90% of half the band
                         // height.
-                        while (Math.Abs(ldbR) < 1000 * dmScale * 2 / (l * 9 / 10))
+                        while (Math.Abs(ldbR) < 1000 * dmScale * 2 / (dscale * 9 / 10))
                         {
                             dmScale = dmScale / 2;
                         }
@@ -138,7 +138,7 @@ namespace AeccCustomDraw
                     {
                         double ldbR = 0;
                         ldbR = hqa.Radius;
-                        while (Math.Abs(ldbR) < 1000 * dmScale * 2 / (l * 9 / 10))
+                        while (Math.Abs(ldbR) < 1000 * dmScale * 2 / (dscale * 9 / 10))
                         {
                             dmScale = dmScale / 2;
                         }
@@ -154,14 +154,14 @@ namespace AeccCustomDraw
             // untouched coordinate.
             Point3d pStart1 = new Point3d(), pEnd1 = new Point3d();
             Point3d ptmp = new Point3d();
-            pStart1 = new Point3d(m.X, l / 2 + m.Y, pStart1.Z);
-            pEnd1 = new Point3d(m.X, l / 2 + m.Y, pEnd1.Z);
+            pStart1 = new Point3d(varOriginBand1.X, dscale / 2 + varOriginBand1.Y, pStart1.Z);
+            pEnd1 = new Point3d(varOriginBand1.X, dscale / 2 + varOriginBand1.Y, pEnd1.Z);
             // This is the running IP number shown in the curve labels. It goes up only for arcs
             // and for complete spiral-curve-spiral groups, and tangents and standalone spirals do
             // not advance it.
             int isstart = 0;
             mcount = 0;
-            // The second pass draws each entity, clipped to [j, k]. Three overlap cases are tested
+            // The second pass draws each entity, clipped to [dStart, dEnd]. Three overlap cases are tested
             // in order: the start is inside the view; only the end is inside; or the entity spans
             // the whole view. Anything else is skipped.
             while (mcount < ecount)
@@ -179,39 +179,39 @@ namespace AeccCustomDraw
                         bool bdraw = false;
                         // Tangents are drawn on the baseline itself, because their curvature is
                         // zero.
-                        if (dmStationStart >= j && dmStationStart < k)
+                        if (dmStationStart >= dStart && dmStationStart < dEnd)
                         {
-                            pStart1 = new Point3d(dmStationStart - j + m.X, pStart1.Y, pStart1.Z);
-                            if (dmStationEnd >= j && dmStationEnd <= k)
+                            pStart1 = new Point3d(dmStationStart - dStart + varOriginBand1.X, pStart1.Y, pStart1.Z);
+                            if (dmStationEnd >= dStart && dmStationEnd <= dEnd)
                             {
                                 pEnd1 = new Point3d(pStart1.X + dmStationEnd - dmStationStart, pEnd1.Y, pEnd1.Z);
 
                             }
                             else
                             {
-                                pEnd1 = new Point3d(pStart1.X + k - dmStationStart, pEnd1.Y, pEnd1.Z);
+                                pEnd1 = new Point3d(pStart1.X + dEnd - dmStationStart, pEnd1.Y, pEnd1.Z);
                             }
                             bdraw = true;
                         }
-                        else if (dmStationEnd > j && dmStationEnd < k)
+                        else if (dmStationEnd > dStart && dmStationEnd < dEnd)
                         {
                             bdraw = true;
-                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
-                            pEnd1 = new Point3d(pStart1.X + dmStationEnd - j, pEnd1.Y, pEnd1.Z);
+                            pStart1 = new Point3d(varOriginBand1.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + dmStationEnd - dStart, pEnd1.Y, pEnd1.Z);
                         }
-                        else if (j > dmStationStart && j < dmStationEnd)
+                        else if (dStart > dmStationStart && dStart < dmStationEnd)
                         {
                             bdraw = true;
-                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
-                            pEnd1 = new Point3d(pStart1.X + k - j, pEnd1.Y, pEnd1.Z);
+                            pStart1 = new Point3d(varOriginBand1.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + dEnd - dStart, pEnd1.Y, pEnd1.Z);
 
                         }
                         else
                             bdraw = false;
                         if (bdraw)
                         {
-                            pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
-                            pStart1 = new Point3d(pStart1.X, l / 2 + m.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pEnd1.X, dscale / 2 + varOriginBand1.Y, pEnd1.Z);
+                            pStart1 = new Point3d(pStart1.X, dscale / 2 + varOriginBand1.Y, pStart1.Z);
                             Line line = new Line(pStart1, pEnd1);
                             line.Layer = strLayer;
                             line.ColorIndex = color;
@@ -242,18 +242,18 @@ namespace AeccCustomDraw
                             ldbR = -1 * ldbR;
                         }
                         bool bdraw = false;
-                        if (dmStationStart >= j && dmStationStart < k)
+                        if (dmStationStart >= dStart && dmStationStart < dEnd)
                         {
-                            pStart1 = new Point3d(dmStationStart - j + m.X, pStart1.Y, pStart1.Z);
-                            if (dmStationEnd >= j && dmStationEnd <= k)
+                            pStart1 = new Point3d(dmStationStart - dStart + varOriginBand1.X, pStart1.Y, pStart1.Z);
+                            if (dmStationEnd >= dStart && dmStationEnd <= dEnd)
                             {
                                 pEnd1 = new Point3d(pStart1.X + dmStationEnd - dmStationStart, pEnd1.Y, pEnd1.Z);
                                 // A vertical tick is drawn at the arc end, from the curve offset
                                 // down to the baseline. It is drawn only when neither neighbour is
                                 // a spiral. Next to a spiral, the sloped spiral line already joins
                                 // the baseline to the offset.
-                                pStart = new Point3d(dmStationEnd - j + m.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart.Z);
-                                pEnd = new Point3d(pStart.X, l / 2 + m.Y, pEnd.Z);
+                                pStart = new Point3d(dmStationEnd - dStart + varOriginBand1.X, dscale / 2 + 1000 * dmScale / ldbR + varOriginBand1.Y, pStart.Z);
+                                pEnd = new Point3d(pStart.X, dscale / 2 + varOriginBand1.Y, pEnd.Z);
                                 en_Before = 0;
                                 en_After = 0;
                                 // EntityBefore and EntityAfter are entity ids, and 0 or less means
@@ -294,7 +294,7 @@ namespace AeccCustomDraw
                             }
                             else
                             {
-                                pEnd1 = new Point3d(pStart1.X + k - dmStationStart, pEnd1.Y, pEnd1.Z);
+                                pEnd1 = new Point3d(pStart1.X + dEnd - dmStationStart, pEnd1.Y, pEnd1.Z);
                             }
                             // Besides the offset line and the IP data below, this branch draws
                             // the arc's start and end ticks and the BC and EC labels.
@@ -328,8 +328,8 @@ namespace AeccCustomDraw
                             if (typeBefore != AeccAlignmentEntityType.aeccSpiral
                                    && typeAfter != AeccAlignmentEntityType.aeccSpiral)
                             {
-                                pStart = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart.Z);
-                                pEnd = new Point3d(pStart1.X, l / 2 + m.Y, pEnd.Z);
+                                pStart = new Point3d(pStart1.X, dscale / 2 + 1000 * dmScale / ldbR + varOriginBand1.Y, pStart.Z);
+                                pEnd = new Point3d(pStart1.X, dscale / 2 + varOriginBand1.Y, pEnd.Z);
                                 Line line = new Line(pStart, pEnd);
                                 line.ColorIndex = color;
                                 line.Layer = strLayer;
@@ -355,9 +355,9 @@ namespace AeccCustomDraw
                             ct.TextString = string.Format(label, acrxEntryPoint.getAheadSta(dmStationStart, ref stationEquations).ToString("F3"));
                             ct.TextHeight = acrxEntryPoint.bandtxtheight;
                             if (ldbR > 0)
-                                ptmp = new Point3d(pStart1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pStart1.Z);
+                                ptmp = new Point3d(pStart1.X, dscale / 2 + acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pStart1.Z);
                             else
-                                ptmp = new Point3d(pStart1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pStart1.Z);
+                                ptmp = new Point3d(pStart1.X, dscale / 2 - acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pStart1.Z);
                             ct.Location = ptmp;
                             ct.Create(wd);
 
@@ -372,20 +372,20 @@ namespace AeccCustomDraw
                             ct1.TextString = string.Format(label, acrxEntryPoint.getAheadSta(dmStationEnd, ref stationEquations).ToString("F3"));
                             ct1.TextHeight = acrxEntryPoint.bandtxtheight;
                             if (ldbR > 0)
-                                ptmp = new Point3d(pEnd1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                                ptmp = new Point3d(pEnd1.X, dscale / 2 + acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pEnd1.Z);
                             else
-                                ptmp = new Point3d(pEnd1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                                ptmp = new Point3d(pEnd1.X, dscale / 2 - acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pEnd1.Z);
                             ct1.Location = ptmp;
                             ct1.Create(wd);
 
                         }
-                        else if (dmStationEnd > j && dmStationEnd < k)
+                        else if (dmStationEnd > dStart && dmStationEnd < dEnd)
                         {
                             bdraw = true;
-                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
-                            pEnd1 = new Point3d(pStart1.X + dmStationEnd - j, pEnd1.Y, pEnd1.Z);
-                            pStart = new Point3d(dmStationEnd - j + m.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart.Z);
-                            pEnd = new Point3d(pStart.X, l / 2 + m.Y, pEnd.Z);
+                            pStart1 = new Point3d(varOriginBand1.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + dmStationEnd - dStart, pEnd1.Y, pEnd1.Z);
+                            pStart = new Point3d(dmStationEnd - dStart + varOriginBand1.X, dscale / 2 + 1000 * dmScale / ldbR + varOriginBand1.Y, pStart.Z);
+                            pEnd = new Point3d(pStart.X, dscale / 2 + varOriginBand1.Y, pEnd.Z);
                             en_Before = 0;
                             en_After = 0;
                             en_Before = hqa.EntityBefore;
@@ -431,17 +431,17 @@ namespace AeccCustomDraw
                             ct1.TextString = string.Format(label, acrxEntryPoint.getAheadSta(dmStationEnd, ref stationEquations).ToString("F3"));
                             ct1.TextHeight = acrxEntryPoint.bandtxtheight;
                             if (ldbR > 0)
-                                ptmp = new Point3d(pEnd1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                                ptmp = new Point3d(pEnd1.X, dscale / 2 + acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pEnd1.Z);
                             else
-                                ptmp = new Point3d(pEnd1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                                ptmp = new Point3d(pEnd1.X, dscale / 2 - acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pEnd1.Z);
                             ct1.Location = ptmp;
                             ct1.Create(wd);
                         }
-                        else if (j > dmStationStart && j < dmStationEnd)
+                        else if (dStart > dmStationStart && dStart < dmStationEnd)
                         {
                             bdraw = true;
-                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
-                            pEnd1 = new Point3d(pStart1.X + k - j, pEnd1.Y, pEnd1.Z);
+                            pStart1 = new Point3d(varOriginBand1.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + dEnd - dStart, pEnd1.Y, pEnd1.Z);
                         }
                         else
                         {
@@ -449,8 +449,8 @@ namespace AeccCustomDraw
                         }
                         if (bdraw)
                         {
-                            pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
-                            pStart1 = new Point3d(pStart1.X, l / 2 + m.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pEnd1.X, dscale / 2 + varOriginBand1.Y, pEnd1.Z);
+                            pStart1 = new Point3d(pStart1.X, dscale / 2 + varOriginBand1.Y, pStart1.Z);
                             // This horizontal line at the curve offset is the curvature-diagram
                             // level for a constant radius R.
                             pStart = new Point3d(pStart1.X, pStart1.Y + 1000 * dmScale / ldbR, pStart.Z);
@@ -493,9 +493,9 @@ namespace AeccCustomDraw
                             // The curve-data block is centred over the offset line. It sits 0.1
                             // text heights outside it, above for left curves and below for right
                             // curves, so it stays inside the band.
-                            ptmp = new Point3d((pStart.X + pEnd.X) / 2, l / 2 + 1000 * dmScale / ldbR + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+                            ptmp = new Point3d((pStart.X + pEnd.X) / 2, dscale / 2 + 1000 * dmScale / ldbR + acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, ptmp.Z);
                             if (ldbR > 0)
-                                ptmp = new Point3d(ptmp.X, l / 2 + 1000 * dmScale / ldbR - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+                                ptmp = new Point3d(ptmp.X, dscale / 2 + 1000 * dmScale / ldbR - acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, ptmp.Z);
                             ct1.Location = ptmp;
                             ct1.Create(wd);
                         }
@@ -558,80 +558,80 @@ namespace AeccCustomDraw
                                 ldbR = ldbRI;
                         }
                         bool flagtype = false;
-                        if (dmStationStart >= j && dmStationStart < k)
+                        if (dmStationStart >= dStart && dmStationStart < dEnd)
                         {
-                            pStart1 = new Point3d(dmStationStart - j + m.X, pStart1.Y, pStart1.Z);
-                            if (dmStationEnd >= j && dmStationEnd <= k)
+                            pStart1 = new Point3d(dmStationStart - dStart + varOriginBand1.X, pStart1.Y, pStart1.Z);
+                            if (dmStationEnd >= dStart && dmStationEnd <= dEnd)
                             {
                                 pEnd1 = new Point3d(pStart1.X + dmStationEnd - dmStationStart, pEnd1.Y, pEnd1.Z);
                                 if (iType == 0)
                                 {
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + m.Y, pStart1.Z);
-                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pEnd1.Z);
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + varOriginBand1.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, dscale / 2 + 1000 * dmScale / ldbR + varOriginBand1.Y, pEnd1.Z);
                                 }
                                 else
                                 {
-                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, dscale / 2 + varOriginBand1.Y, pEnd1.Z);
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + 1000 * dmScale / ldbR + varOriginBand1.Y, pStart1.Z);
                                 }
 
                             }
                             else
                             {
-                                pEnd1 = new Point3d(pStart1.X + k - dmStationStart, pEnd1.Y, pEnd1.Z);
+                                pEnd1 = new Point3d(pStart1.X + dEnd - dmStationStart, pEnd1.Y, pEnd1.Z);
                                 if (iType == 0)
                                 {
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + m.Y, pStart1.Z);
-                                    // The spiral is cut at k, and Y is scaled by the fraction of
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + varOriginBand1.Y, pStart1.Z);
+                                    // The spiral is cut at dEnd, and Y is scaled by the fraction of
                                     // its length inside the view. For example, if a 100-long
-                                    // spiral has 40 units past k, then (k - start) / length = 0.6.
-                                    // This product scales the offset above the baseline l / 2.
-                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR * (k - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
+                                    // spiral has 40 units past dEnd, then (dEnd - start) / length = 0.6.
+                                    // This product scales the offset above the baseline dscale / 2.
+                                    pEnd1 = new Point3d(pEnd1.X, dscale / 2 + 1000 * dmScale / ldbR * (dEnd - dmStationStart) / (dmStationEnd - dmStationStart) + varOriginBand1.Y, pEnd1.Z);
                                 }
                                 else
                                 {
-                                    // The curved start gets the full offset; the end cut at k keeps what
+                                    // The curved start gets the full offset; the end cut at dEnd keeps what
                                     // is left of it before the tangent end.
-                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, dscale / 2 + 1000 * dmScale / ldbR * (dmStationEnd - dEnd) / (dmStationEnd - dmStationStart) + varOriginBand1.Y, pEnd1.Z);
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + 1000 * dmScale / ldbR + varOriginBand1.Y, pStart1.Z);
                                 }
 
                             }
                             flagtype = true;
 
                         }
-                        else if (dmStationEnd > j && dmStationEnd < k)
+                        else if (dmStationEnd > dStart && dmStationEnd < dEnd)
                         {
                             flagtype = true;
-                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
-                            pEnd1 = new Point3d(pStart1.X + dmStationEnd - j, pEnd1.Y, pEnd1.Z);
+                            pStart1 = new Point3d(varOriginBand1.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + dmStationEnd - dStart, pEnd1.Y, pEnd1.Z);
                             if (iType == 0)
                             {
-                                pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR * (j - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
-                                pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR + m.Y, pEnd1.Z);
+                                pStart1 = new Point3d(pStart1.X, dscale / 2 + 1000 * dmScale / ldbR * (dStart - dmStationStart) / (dmStationEnd - dmStationStart) + varOriginBand1.Y, pStart1.Z);
+                                pEnd1 = new Point3d(pEnd1.X, dscale / 2 + 1000 * dmScale / ldbR + varOriginBand1.Y, pEnd1.Z);
                             }
                             else
                             {
-                                pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
-                                pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - j) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                pEnd1 = new Point3d(pEnd1.X, dscale / 2 + varOriginBand1.Y, pEnd1.Z);
+                                pStart1 = new Point3d(pStart1.X, dscale / 2 + 1000 * dmScale / ldbR * (dmStationEnd - dStart) / (dmStationEnd - dmStationStart) + varOriginBand1.Y, pStart1.Z);
                             }
                         }
-                        else if (j > dmStationStart && j < dmStationEnd)
+                        else if (dStart > dmStationStart && dStart < dmStationEnd)
                         {
                             flagtype = true;
-                            pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
-                            pEnd1 = new Point3d(pStart1.X + k - j, pEnd1.Y, pEnd1.Z);
+                            pStart1 = new Point3d(varOriginBand1.X, pStart1.Y, pStart1.Z);
+                            pEnd1 = new Point3d(pStart1.X + dEnd - dStart, pEnd1.Y, pEnd1.Z);
                             if (iType == 0)
                             {
                                 // The spiral spans the view, so both ends are interpolated
-                                // linearly along its length at j and k.
-                                pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR * (j - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
-                                pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR * (k - dmStationStart) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
+                                // linearly along its length at dStart and dEnd.
+                                pStart1 = new Point3d(pStart1.X, dscale / 2 + 1000 * dmScale / ldbR * (dStart - dmStationStart) / (dmStationEnd - dmStationStart) + varOriginBand1.Y, pStart1.Z);
+                                pEnd1 = new Point3d(pEnd1.X, dscale / 2 + 1000 * dmScale / ldbR * (dEnd - dmStationStart) / (dmStationEnd - dmStationStart) + varOriginBand1.Y, pEnd1.Z);
                             }
                             else
                             {
-                                pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - k) / (dmStationEnd - dmStationStart) + m.Y, pEnd1.Z);
-                                pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / ldbR * (dmStationEnd - j) / (dmStationEnd - dmStationStart) + m.Y, pStart1.Z);
+                                pEnd1 = new Point3d(pEnd1.X, dscale / 2 + 1000 * dmScale / ldbR * (dmStationEnd - dEnd) / (dmStationEnd - dmStationStart) + varOriginBand1.Y, pEnd1.Z);
+                                pStart1 = new Point3d(pStart1.X, dscale / 2 + 1000 * dmScale / ldbR * (dmStationEnd - dStart) / (dmStationEnd - dmStationStart) + varOriginBand1.Y, pStart1.Z);
                             }
 
                         }
@@ -646,7 +646,7 @@ namespace AeccCustomDraw
                                 // KA is labelled only where the tangent-side start is strictly
                                 // inside the view. For iType 1 spirals, KE is labelled only where
                                 // the end is strictly inside.
-                                if (dmStationStart > j && dmStationStart < k)
+                                if (dmStationStart > dStart && dmStationStart < dEnd)
                                 {
                                     CMText ct = new CMText();
                                     ct.LayerName = strLayer;
@@ -662,9 +662,9 @@ namespace AeccCustomDraw
 
                                     ct.TextHeight = acrxEntryPoint.bandtxtheight;
                                     if (ldbR > 0)
-                                        ptmp = new Point3d(pStart1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+                                        ptmp = new Point3d(pStart1.X, dscale / 2 + acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, ptmp.Z);
                                     else
-                                        ptmp = new Point3d(pStart1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+                                        ptmp = new Point3d(pStart1.X, dscale / 2 - acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, ptmp.Z);
 
                                     ct.Location = ptmp;
                                     ct.Create(wd);
@@ -672,7 +672,7 @@ namespace AeccCustomDraw
                             }
                             else
                             {
-                                if (dmStationEnd > j && dmStationEnd < k)
+                                if (dmStationEnd > dStart && dmStationEnd < dEnd)
                                 {
                                     CMText ct1 = new CMText();
                                     ct1.LayerName = strLayer;
@@ -686,9 +686,9 @@ namespace AeccCustomDraw
                                     ct1.TextString = string.Format(label, acrxEntryPoint.getAheadSta(dmStationEnd, ref stationEquations).ToString("F3"));
                                     ct1.TextHeight = acrxEntryPoint.bandtxtheight;
                                     if (ldbR > 0)
-                                        ptmp = new Point3d(pEnd1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                                        ptmp = new Point3d(pEnd1.X, dscale / 2 + acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pEnd1.Z);
                                     else
-                                        ptmp = new Point3d(pEnd1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pEnd1.Z);
+                                        ptmp = new Point3d(pEnd1.X, dscale / 2 - acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pEnd1.Z);
                                     ct1.Location = ptmp;
                                     ct1.Create(wd);
                                 }
@@ -785,45 +785,45 @@ namespace AeccCustomDraw
                             // Part 1 is the incoming spiral, from the group start (baseline) to
                             // the arc start (offset). When the spiral has zero length, the divisor
                             // is 0, so those branches use the full offset directly.
-                            if (dStaStart >= j && dStaStart < k)
+                            if (dStaStart >= dStart && dStaStart < dEnd)
                             {
-                                pStart1 = new Point3d(dStaStart - j + m.X, l / 2 + m.Y, 0);
-                                if (gdbSta >= j && gdbSta < k)
+                                pStart1 = new Point3d(dStaStart - dStart + varOriginBand1.X, dscale / 2 + varOriginBand1.Y, 0);
+                                if (gdbSta >= dStart && gdbSta < dEnd)
                                 {
-                                    pEnd1 = new Point3d(gdbSta - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                    pEnd1 = new Point3d(gdbSta - dStart + varOriginBand1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, pEnd1.Z);
                                 }
                                 else
                                 {
-                                    pEnd1 = new Point3d(k - j + m.X, pEnd1.Y, pEnd1.Z);
+                                    pEnd1 = new Point3d(dEnd - dStart + varOriginBand1.X, pEnd1.Y, pEnd1.Z);
                                     if (gdbSta - dStaStart == 0)
-                                        pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                        pEnd1 = new Point3d(pEnd1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, pEnd1.Z);
                                     else
-                                        pEnd1 = new Point3d(pEnd1.X, l / 2 + ((k - dStaStart)) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + m.Y, pEnd1.Z);
+                                        pEnd1 = new Point3d(pEnd1.X, dscale / 2 + ((dEnd - dStaStart)) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + varOriginBand1.Y, pEnd1.Z);
                                 }
                             }
-                            else if (gdbSta > j && gdbSta < k)
+                            else if (gdbSta > dStart && gdbSta < dEnd)
                             {
                                 if (gdbSta - dStaStart == 0)
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pStart1.Z);
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, pStart1.Z);
                                 else
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + ((j - dStaStart)) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + m.Y, pStart1.Z);
-                                pStart1 = new Point3d(m.X, pStart1.Y, pStart1.Z);
-                                pEnd1 = new Point3d(gdbSta - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + ((dStart - dStaStart)) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + varOriginBand1.Y, pStart1.Z);
+                                pStart1 = new Point3d(varOriginBand1.X, pStart1.Y, pStart1.Z);
+                                pEnd1 = new Point3d(gdbSta - dStart + varOriginBand1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, 0);
                             }
-                            else if (j > dStaStart && j < gdbSta)
+                            else if (dStart > dStaStart && dStart < gdbSta)
                             {
                                 if (gdbSta - dStaStart == 0)
                                 {
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pStart1.Z);
-                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, pEnd1.Z);
                                 }
                                 else
                                 {
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + (j - dStaStart) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + m.Y, pStart1.Z);
-                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + (k - dStaStart) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + m.Y, pEnd1.Z);
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + (dStart - dStaStart) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + varOriginBand1.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, dscale / 2 + (dEnd - dStaStart) * (1000 * dmScale / gdbLR) / (gdbSta - dStaStart) + varOriginBand1.Y, pEnd1.Z);
                                 }
-                                pStart1 = new Point3d(m.X, pStart1.Y, 0);
-                                pEnd1 = new Point3d(k - j + m.X, pEnd1.Y, 0);
+                                pStart1 = new Point3d(varOriginBand1.X, pStart1.Y, 0);
+                                pEnd1 = new Point3d(dEnd - dStart + varOriginBand1.X, pEnd1.Y, 0);
                             }
                             else
                                 bdraw = false;
@@ -865,7 +865,7 @@ namespace AeccCustomDraw
                                     pTmp = new Point3d(ptmp.X + acrxEntryPoint.bandtxtheight * 0.1 * mValue / Math.Sqrt(1 + mValue * mValue), ptmp.Y - acrxEntryPoint.bandtxtheight * 0.1 / Math.Sqrt(1 + mValue * mValue), ptmp.Z);
                                     sLength.Location = pTmp;
                                     sLength.Create(wd);
-                                    if (dStaStart >= j && dStaStart < k)
+                                    if (dStaStart >= dStart && dStaStart < dEnd)
                                     {
                                         CMText ctScsStartKA = new CMText();
                                         ctScsStartKA.LayerName = strLayer;
@@ -878,17 +878,17 @@ namespace AeccCustomDraw
                                         if (gdbLR < 0)
                                         {
                                             ctScsStartKA.Align = 8;
-                                            pTmp = new Point3d(pStart1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pTmp.Z);
+                                            pTmp = new Point3d(pStart1.X, dscale / 2 + acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pTmp.Z);
                                         }
                                         else
                                         {
                                             ctScsStartKA.Align = 2;
-                                            pTmp = new Point3d(pStart1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pTmp.Z);
+                                            pTmp = new Point3d(pStart1.X, dscale / 2 - acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pTmp.Z);
                                         }
                                         ctScsStartKA.Location = pTmp;
                                         ctScsStartKA.Create(wd);
                                     }
-                                    if (gdbSta >= j && gdbSta < k)
+                                    if (gdbSta >= dStart && gdbSta < dEnd)
                                     {
                                         CMText rowsScsStartBC = new CMText();
                                         rowsScsStartBC.Color = (ushort)color;
@@ -940,27 +940,27 @@ namespace AeccCustomDraw
                             }
                             // Part 2 is the constant-radius arc, a horizontal line at the offset
                             // carrying the IP data block.
-                            if (gdbSta >= j && gdbSta < k)
+                            if (gdbSta >= dStart && gdbSta < dEnd)
                             {
-                                pStart1 = new Point3d(gdbSta - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
-                                if (gdbSte >= j && gdbSte < k)
+                                pStart1 = new Point3d(gdbSta - dStart + varOriginBand1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, 0);
+                                if (gdbSte >= dStart && gdbSte < dEnd)
                                 {
-                                    pEnd1 = new Point3d(gdbSte - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                    pEnd1 = new Point3d(gdbSte - dStart + varOriginBand1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, pEnd1.Z);
                                 }
                                 else
                                 {
-                                    pEnd1 = new Point3d(k - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                    pEnd1 = new Point3d(dEnd - dStart + varOriginBand1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, pEnd1.Z);
                                 }
                             }
-                            else if (gdbSte > j && gdbSte < k)
+                            else if (gdbSte > dStart && gdbSte < dEnd)
                             {
-                                pStart1 = new Point3d(m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
-                                pEnd1 = new Point3d(gdbSte - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                pStart1 = new Point3d(varOriginBand1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, 0);
+                                pEnd1 = new Point3d(gdbSte - dStart + varOriginBand1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, pEnd1.Z);
                             }
-                            else if (j > gdbSta && j < gdbSte)
+                            else if (dStart > gdbSta && dStart < gdbSte)
                             {
-                                pStart1 = new Point3d(m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
-                                pEnd1 = new Point3d(k - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
+                                pStart1 = new Point3d(varOriginBand1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, 0);
+                                pEnd1 = new Point3d(dEnd - dStart + varOriginBand1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, 0);
                             }
                             else
                                 bdraw2 = false;
@@ -1000,54 +1000,54 @@ namespace AeccCustomDraw
 
                                 scs.TextString = string.Format(label, isstart.ToString("D"), str_x, (IA).ToString("F3"), (Math.Abs(gdbLR)).ToString("F3"), (TL).ToString("F3"), (CL).ToString("F3"), (SL).ToString("F3"));
                                 scs.TextHeight = acrxEntryPoint.bandtxtheight;
-                                ptmp = new Point3d((pStart1.X + pEnd1.X) / 2, l / 2 + 1000 * dmScale / gdbLR + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+                                ptmp = new Point3d((pStart1.X + pEnd1.X) / 2, dscale / 2 + 1000 * dmScale / gdbLR + acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, ptmp.Z);
                                 if (gdbLR > 0)
-                                    ptmp = new Point3d(ptmp.X, l / 2 + 1000 * dmScale / gdbLR - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, ptmp.Z);
+                                    ptmp = new Point3d(ptmp.X, dscale / 2 + 1000 * dmScale / gdbLR - acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, ptmp.Z);
                                 scs.Location = ptmp;
                                 scs.Create(wd);
                             }
                             // Part 3 is the outgoing spiral, from the arc end (offset) back down
                             // to the baseline at the group end. Its clipping mirrors Part 1 but
                             // interpolates from dStaEnd backwards.
-                            if (gdbSte >= j && gdbSte < k)
+                            if (gdbSte >= dStart && gdbSte < dEnd)
                             {
-                                pStart1 = new Point3d(gdbSte - j + m.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, 0);
-                                if (dStaEnd >= j && dStaEnd < k)
+                                pStart1 = new Point3d(gdbSte - dStart + varOriginBand1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, 0);
+                                if (dStaEnd >= dStart && dStaEnd < dEnd)
                                 {
-                                    pEnd1 = new Point3d(dStaEnd - j + m.X, l / 2 + m.Y, pEnd1.Z);
+                                    pEnd1 = new Point3d(dStaEnd - dStart + varOriginBand1.X, dscale / 2 + varOriginBand1.Y, pEnd1.Z);
                                 }
                                 else
                                 {
-                                    pEnd1 = new Point3d(k - j + m.X, pEnd1.Y, pEnd1.Z);
+                                    pEnd1 = new Point3d(dEnd - dStart + varOriginBand1.X, pEnd1.Y, pEnd1.Z);
                                     if (dStaEnd - gdbSte == 0)
-                                        pEnd1 = new Point3d(pEnd1.X, l / 2 + m.Y, pEnd1.Z);
+                                        pEnd1 = new Point3d(pEnd1.X, dscale / 2 + varOriginBand1.Y, pEnd1.Z);
                                     else
-                                        pEnd1 = new Point3d(pEnd1.X, l / 2 + (dStaEnd - k) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + m.Y, pEnd1.Z);
+                                        pEnd1 = new Point3d(pEnd1.X, dscale / 2 + (dStaEnd - dEnd) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + varOriginBand1.Y, pEnd1.Z);
                                 }
                             }
-                            else if (dStaEnd > j && dStaEnd < k)
+                            else if (dStaEnd > dStart && dStaEnd < dEnd)
                             {
                                 if (dStaEnd - gdbSte == 0)
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pStart1.Z);
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, pStart1.Z);
                                 else
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + (dStaEnd - j) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + m.Y, pStart1.Z);
-                                pStart1 = new Point3d(m.X, pStart1.Y, 0);
-                                pEnd1 = new Point3d(dStaEnd - j + m.X, l / 2 + m.Y, 0);
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + (dStaEnd - dStart) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + varOriginBand1.Y, pStart1.Z);
+                                pStart1 = new Point3d(varOriginBand1.X, pStart1.Y, 0);
+                                pEnd1 = new Point3d(dStaEnd - dStart + varOriginBand1.X, dscale / 2 + varOriginBand1.Y, 0);
                             }
-                            else if (j > gdbSte && k < dStaEnd)
+                            else if (dStart > gdbSte && dEnd < dStaEnd)
                             {
                                 if (dStaEnd - gdbSte == 0)
                                 {
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pStart1.Z);
-                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + 1000 * dmScale / gdbLR + m.Y, pEnd1.Z);
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, dscale / 2 + 1000 * dmScale / gdbLR + varOriginBand1.Y, pEnd1.Z);
                                 }
                                 else
                                 {
-                                    pStart1 = new Point3d(pStart1.X, l / 2 + (dStaEnd - j) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + m.Y, pStart1.Z);
-                                    pEnd1 = new Point3d(pEnd1.X, l / 2 + (dStaEnd - k) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + m.Y, pEnd1.Z);
+                                    pStart1 = new Point3d(pStart1.X, dscale / 2 + (dStaEnd - dStart) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + varOriginBand1.Y, pStart1.Z);
+                                    pEnd1 = new Point3d(pEnd1.X, dscale / 2 + (dStaEnd - dEnd) * (1000 * dmScale / gdbLR) / (dStaEnd - gdbSte) + varOriginBand1.Y, pEnd1.Z);
                                 }
-                                pStart1 = new Point3d(m.X, pStart1.Y, 0);
-                                pEnd1 = new Point3d(k - j + m.X, pEnd1.Y, 0);
+                                pStart1 = new Point3d(varOriginBand1.X, pStart1.Y, 0);
+                                pEnd1 = new Point3d(dEnd - dStart + varOriginBand1.X, pEnd1.Y, 0);
                             }
 
                             else
@@ -1064,7 +1064,7 @@ namespace AeccCustomDraw
                                 // With a zero-length out-spiral, only an EC label at the group end
                                 // is placed. Otherwise the A and L labels go along the spiral,
                                 // plus EC at the arc end and KE at the group end, each drawn only
-                                // when it falls inside [j, k).
+                                // when it falls inside [dStart, dEnd).
                                 if (scsLengthO > 0)
                                 {
                                     CMText scs = new CMText() { Color = (ushort)color, LayerName = strLayer, Angle = 180 * Math.Atan((pEnd1.Y - pStart1.Y) / (pEnd1.X - pStart1.X)) / Math.PI, Align = 8 };
@@ -1093,7 +1093,7 @@ namespace AeccCustomDraw
                                     pTmp = new Point3d(ptmp.X + acrxEntryPoint.bandtxtheight * 0.1 * mValue / Math.Sqrt(1 + mValue * mValue), ptmp.Y - acrxEntryPoint.bandtxtheight * 0.1 / Math.Sqrt(1 + mValue * mValue), ptmp.Z);
                                     sLength.Location = pTmp;
                                     sLength.Create(wd);
-                                    if (gdbSte >= j && gdbSte < k)
+                                    if (gdbSte >= dStart && gdbSte < dEnd)
                                     {
                                         CMText rowsScsStartEC = new CMText();
                                         rowsScsStartEC.Color = (ushort)color;
@@ -1116,7 +1116,7 @@ namespace AeccCustomDraw
                                         rowsScsStartEC.Location = pTmp;
                                         rowsScsStartEC.Create(wd);
                                     }
-                                    if (dStaEnd >= j && dStaEnd < k)
+                                    if (dStaEnd >= dStart && dStaEnd < dEnd)
                                     {
                                         CMText rowsScsStartKE = new CMText();
                                         rowsScsStartKE.Color = (ushort)color;
@@ -1129,12 +1129,12 @@ namespace AeccCustomDraw
                                         if (gdbLR < 0)
                                         {
                                             rowsScsStartKE.Align = 8;
-                                            pTmp = new Point3d(pEnd1.X, l / 2 + acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pTmp.Z);
+                                            pTmp = new Point3d(pEnd1.X, dscale / 2 + acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pTmp.Z);
                                         }
                                         else
                                         {
                                             rowsScsStartKE.Align = 2;
-                                            pTmp = new Point3d(pEnd1.X, l / 2 - acrxEntryPoint.bandtxtheight * 0.1 + m.Y, pTmp.Z);
+                                            pTmp = new Point3d(pEnd1.X, dscale / 2 - acrxEntryPoint.bandtxtheight * 0.1 + varOriginBand1.Y, pTmp.Z);
                                         }
                                         rowsScsStartKE.Location = pTmp;
                                         rowsScsStartKE.Create(wd);
